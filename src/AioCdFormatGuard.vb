@@ -40,25 +40,25 @@ Friend NotInheritable Class AioCdFormatGuard
             End If
 
             Dim salesStockLineCount As Integer = 0
-            ' Each check below is guarded by File.Exists, so a file skipped as optional is also
+            ' Each check below is guarded by System.IO.File.Exists, so a file skipped as optional is also
             ' skipped here.
-            If File.Exists(salesStockPath) Then
-                Dim salesStockLines() As String = File.ReadAllLines(salesStockPath, Encoding.UTF8)
+            If System.IO.File.Exists(salesStockPath) Then
+                Dim salesStockLines() As String = System.IO.File.ReadAllLines(salesStockPath, Encoding.UTF8)
                 salesStockLineCount = salesStockLines.Length
                 If Not ValidateSalesStockSequence(salesStockLines, detail) Then Return False
                 If Not TryGetSalesStockRange(salesStockLines, salesStockRangeStart, salesStockRangeEnd, detail) Then Return False
             End If
-            If File.Exists(salesPath) AndAlso _
+            If System.IO.File.Exists(salesPath) AndAlso _
                Not ValidateHeader(salesPath, "BuyerCode|ProductCode|BillNumber|BillDate|Quantity|FreeQuantity|Rate|amount|Batch|ExpiryDate|GST|TranType", detail) Then
                 Return False
             End If
             ' The comparison is ordinal and exact, so the space before Email must be present in
             ' the file.
-            If File.Exists(customerPath) AndAlso _
+            If System.IO.File.Exists(customerPath) AndAlso _
                Not ValidateHeader(customerPath, "UserId|Code|Name|Address1|Address2|Address3|City|State|Area|Pincode|KeyPerson|Cell|Phone| Email|DrugLic1|DrugLic2|DrugLic3|DrugLic4|DrugLic5|DrugLic6|PAN|GSTN", detail) Then
                 Return False
             End If
-            If File.Exists(pincodeSalesPath) AndAlso _
+            If System.IO.File.Exists(pincodeSalesPath) AndAlso _
                Not ValidateHeader(pincodeSalesPath, "Pincode|ProductCode|Quantity|FreeQuantity|Batch|ExpiryDate|GST|TranType", detail) Then
                 Return False
             End If
@@ -80,7 +80,7 @@ Friend NotInheritable Class AioCdFormatGuard
         Dim salesStockRangeStart As Date
         Dim salesStockRangeEnd As Date
         Try
-            If String.IsNullOrWhiteSpace(zipPath) OrElse Not File.Exists(zipPath) Then
+            If String.IsNullOrWhiteSpace(zipPath) OrElse Not System.IO.File.Exists(zipPath) Then
                 detail = "ZIP file was not found"
                 Return False
             End If
@@ -252,7 +252,7 @@ Friend NotInheritable Class AioCdFormatGuard
     End Function
 
     ''' <summary>
-    ''' A missing file passes when it is not required and is not counted. File.Exists is False for a
+    ''' A missing file passes when it is not required and is not counted. System.IO.File.Exists is False for a
     ''' null or empty path, so those end up here too.
     ''' </summary>
     Private Shared Function NormalizeIfSelected(ByVal filePath As String, _
@@ -260,7 +260,7 @@ Friend NotInheritable Class AioCdFormatGuard
                                                 ByRef removedBlankLines As Integer, _
                                                 ByRef validatedFiles As Integer, _
                                                 ByRef detail As String) As Boolean
-        If Not File.Exists(filePath) Then
+        If Not System.IO.File.Exists(filePath) Then
             If required Then
                 detail = "Required AIOCD file is missing: " & If(filePath, "<empty>")
                 Return False
@@ -279,12 +279,12 @@ Friend NotInheritable Class AioCdFormatGuard
     Private Shared Function NormalizeFile(ByVal filePath As String, _
                                          ByRef removedBlankLines As Integer, _
                                          ByRef detail As String) As Boolean
-        If String.IsNullOrWhiteSpace(filePath) OrElse Not File.Exists(filePath) Then
+        If String.IsNullOrWhiteSpace(filePath) OrElse Not System.IO.File.Exists(filePath) Then
             detail = "Required AIOCD file is missing: " & If(filePath, "<empty>")
             Return False
         End If
 
-        Dim lines() As String = File.ReadAllLines(filePath, Encoding.UTF8)
+        Dim lines() As String = System.IO.File.ReadAllLines(filePath, Encoding.UTF8)
         If lines.Length = 0 Then
             detail = "Required AIOCD file is empty: " & filePath
             Return False
@@ -307,7 +307,7 @@ Friend NotInheritable Class AioCdFormatGuard
         If blankCount > 0 Then
             ' The file is rewritten only when something was removed. It is written as UTF-8 with a
             ' byte order mark, and every line, including the last, gets Environment.NewLine.
-            File.WriteAllLines(filePath, cleaned.ToArray(), New UTF8Encoding(True))
+            System.IO.File.WriteAllLines(filePath, cleaned.ToArray(), New UTF8Encoding(True))
             removedBlankLines += blankCount
         End If
         Return True
@@ -316,7 +316,7 @@ Friend NotInheritable Class AioCdFormatGuard
     Private Shared Function ValidateHeader(ByVal filePath As String, _
                                           ByVal expectedHeader As String, _
                                           ByRef detail As String) As Boolean
-        Dim lines() As String = File.ReadAllLines(filePath, Encoding.UTF8)
+        Dim lines() As String = System.IO.File.ReadAllLines(filePath, Encoding.UTF8)
         Return ValidateHeaderLines(lines, Path.GetFileName(filePath), expectedHeader, detail)
     End Function
 

@@ -43,7 +43,7 @@ Module AutoUploadDiagnostics
     Function IsDebugTriggerEnabled() As Boolean
         ' An exception while checking the marker counts as tracing disabled.
         Try
-            Return File.Exists(GetDebugTriggerFilePath())
+            Return System.IO.File.Exists(GetDebugTriggerFilePath())
         Catch
             Return False
         End Try
@@ -190,7 +190,7 @@ Module AutoUploadDiagnostics
             ' Every outcome returns a string, including an inspection error, so callers can always
             ' log the result.
             If String.IsNullOrWhiteSpace(pathValue) Then Return "Path=<empty>"
-            If Not File.Exists(pathValue) Then Return "Path=" & pathValue & "; Exists=False"
+            If Not System.IO.File.Exists(pathValue) Then Return "Path=" & pathValue & "; Exists=False"
 
             Dim info As New FileInfo(pathValue)
             Return "Path=" & pathValue &

@@ -26,7 +26,7 @@ Friend NotInheritable Class ErrorLogRotator
         If text Is Nothing Then
             text = String.Empty
         End If
-        If Not File.Exists(logPath) Then
+        If Not System.IO.File.Exists(logPath) Then
             Return
         End If
 
@@ -43,7 +43,7 @@ Friend NotInheritable Class ErrorLogRotator
                 End If
                 ' Checked again under the locks because another writer may have just moved the
                 ' log to an archive.
-                If Not File.Exists(logPath) Then
+                If Not System.IO.File.Exists(logPath) Then
                     Return
                 End If
 
@@ -103,7 +103,7 @@ Friend NotInheritable Class ErrorLogRotator
                     End Try
                 End If
                 ' Failures here reach the caller; failures in rotation do not.
-                File.AppendAllText(logPath, text)
+                System.IO.File.AppendAllText(logPath, text)
             Finally
                 If coordinationAcquired AndAlso coordinationMutex IsNot Nothing Then
                     Try
@@ -157,7 +157,7 @@ Friend NotInheritable Class ErrorLogRotator
         ByVal text As String, _
         ByVal maximumBytes As Long, _
         ByVal maximumArchives As Integer)
-        If Not File.Exists(logPath) Then
+        If Not System.IO.File.Exists(logPath) Then
             Return
         End If
 
@@ -179,7 +179,7 @@ Friend NotInheritable Class ErrorLogRotator
         Try
             ' If the move fails, nothing is archived or pruned, and the caller appends to the
             ' same file.
-            File.Move(logPath, archivePath)
+            System.IO.File.Move(logPath, archivePath)
         Catch
             Return
         End Try
@@ -201,7 +201,7 @@ Friend NotInheritable Class ErrorLogRotator
         Dim archivePath As String = Path.Combine(directoryPath, stem & "_" & timestamp & extension)
         Dim suffix As Integer = 1
         ' Archives made within the same second get "_1", "_2" and so on after the timestamp.
-        Do While File.Exists(archivePath)
+        Do While System.IO.File.Exists(archivePath)
             archivePath = Path.Combine( _
                 directoryPath, stem & "_" & timestamp & "_" & suffix.ToString() & extension)
             suffix += 1

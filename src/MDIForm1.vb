@@ -105,7 +105,7 @@ Friend Class MDIForm1
 
 
                 Try
-                    Dim objws As New PmsPatch.com.telsavia.pmsWebService
+                    Dim objws As New PmsPatch.org.telsavia.pmsDcrService
                     Dim Msg As String = "", firm As String = ""
                     Msg = objws.asWSCheckServices(2, regno, Format(Now(), "dd/MM/yyyy"), True)
                     If Msg = "FAILED" Then

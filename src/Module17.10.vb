@@ -463,7 +463,7 @@ Partial Module Module17
             ' The zip name is the last four digits of the code, the day of cdt1, the day of
             ' cdt2, then an extension made of the month and the last digit of the year. For
             ' example, code 123 over 01/04/2018 to 30/04/2018 gives 01230130.048.
-            newdir = Right(Format(st, "0000"), 4) & Format(Day(cdt1), "00") & Format(Day(cdt2), "00") & "." & Format(Month(cdt1), "00") & Right(LTrim(Str(Year(cdt1))), 1)
+            newdir = Right(Format(st, "0000"), 4) & Format(Microsoft.VisualBasic.Day(cdt1), "00") & Format(Microsoft.VisualBasic.Day(cdt2), "00") & "." & Format(Month(cdt1), "00") & Right(LTrim(Str(Year(cdt1))), 1)
 
             ' ?????DTL.DBF matches names of five characters followed by DTL, so both
             ' SALE_DTL.DBF and DIST_DTL.DBF go into the archive.

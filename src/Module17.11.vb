@@ -908,7 +908,7 @@ Partial Module Module17
         ' The archive name is R, the start day and end day as two digits each, the start month as
         ' two digits, and the last digit of the start year. Day 31, day 1, month 3 and a year
         ' ending in 5 give "R3101035".
-        yr = "R" & Format(Day(cdt1), "00") & Format(Day(cdt2), "00") & Format(Month(cdt1), "00") & Right(LTrim(Str(Year(cdt1))), 1)
+        yr = "R" & Format(Microsoft.VisualBasic.Day(cdt1), "00") & Format(Microsoft.VisualBasic.Day(cdt2), "00") & Format(Month(cdt1), "00") & Right(LTrim(Str(Year(cdt1))), 1)
         ' The rar program is started from WArea. The ? in the mask matches exactly one character,
         ' so it picks up today's C, P and T files.
         Backup = WArea & ("\rar a -y-std-av " + yr + "  " + WArea + "\?" + Format(Today, "DDMMYY") + "1" + ".Txt")

@@ -428,7 +428,7 @@ Partial Module Module17
 
         '........................ Transaction Backup
 
-        TF1 = Right(Format(acode1, "0000"), 4) & Format(Day(cdt1), "00") & Format(Day(cdt2), "00") & "." & Format(Month(cdt1), "00") & _
+        TF1 = Right(Format(acode1, "0000"), 4) & Format(Microsoft.VisualBasic.Day(cdt1), "00") & Format(Microsoft.VisualBasic.Day(cdt2), "00") & "." & Format(Month(cdt1), "00") & _
          Right(LTrim(Str(Year(cdt1))), 1)
         ' Anything other than letters, digits and the dot is removed, so the name can go into the
         ' command line unquoted.

@@ -5,7 +5,7 @@ Partial Module Module17
         On Error Resume Next
         Dim pprice, auto, sr, reply, dirName As Object
         Dim productname, batchtable, petable, petable1 As Object
-        Dim dbs As DAO.Database, fs$, rs As DAO.Recordset
+        Dim dbs As DAO.Database, fs As String, rs As DAO.Recordset
         ' DefaultButton2 makes No the default, so pressing Enter cancels before the index is
         ' switched.
         reply = MsgBox("Convert Customer ? ", MsgBoxStyle.Information + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2)

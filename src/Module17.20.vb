@@ -315,7 +315,7 @@ Partial Module Module17
         ' The name is the last four digits of the code, padded with zeros, then day of cdt1, day
         ' of cdt2, a dot, month of cdt1 and the last digit of its year. Example: code 123 with
         ' 31/03/2007 and 01/04/2008 gives 01233101.037, an 8.3 name.
-        sqlf = Right(Format(ack, "0000"), 4) & Format(Day(cdt1), "00") & Format(Day(cdt2), "00") & "." & Format(Month(cdt1), "00") & Right(LTrim(Str(Year(cdt1))), 1)
+        sqlf = Right(Format(ack, "0000"), 4) & Format(Microsoft.VisualBasic.Day(cdt1), "00") & Format(Microsoft.VisualBasic.Day(cdt2), "00") & "." & Format(Month(cdt1), "00") & Right(LTrim(Str(Year(cdt1))), 1)
         ' Every A*.DBF file in the work folder goes into the archive, not only the two export
         ' files.
         r = WArea & "\pkzip " & WArea & "\" + sqlf + " " + WArea + "\A*.DBF"

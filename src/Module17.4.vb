@@ -68,10 +68,10 @@ Partial Module Module17
 
         ' The copies overwrite any earlier export with the same name, so a rerun for the same code
         ' and period starts again from the template files instead of adding to old rows.
-        File.Copy(WArea & "\p.dbf", WArea & "\" & qr1 & ".dbf", True)
-        File.Copy(WArea & "\s.dbf", WArea & "\" & qr2 & ".dbf", True)
-        File.Copy(WArea & "\c.dbf", WArea & "\" & qr3 & ".dbf", True)
-        File.Copy(WArea & "\m.dbf", WArea & "\" & qr4 & ".dbf", True)
+        System.IO.File.Copy(WArea & "\p.dbf", WArea & "\" & qr1 & ".dbf", True)
+        System.IO.File.Copy(WArea & "\s.dbf", WArea & "\" & qr2 & ".dbf", True)
+        System.IO.File.Copy(WArea & "\c.dbf", WArea & "\" & qr3 & ".dbf", True)
+        System.IO.File.Copy(WArea & "\m.dbf", WArea & "\" & qr4 & ".dbf", True)
 
         ' With the FoxPro ISAM the folder W is the database and each .dbf file is a table named
         ' without its extension. That is why the qr names are opened bare.

@@ -18,7 +18,7 @@ Partial Module Module17
         Dim Mp As String, MW As String = "", mr As New ADODB.Recordset
         Dim Mv As String
         Dim C As Integer
-        Dim mY As New ADODB.Recordset, mZ As New ADODB.Recordset, mK As Boolean, J As Integer, MODTABLE As String
+        Dim mY_ As New ADODB.Recordset, mZ As New ADODB.Recordset, mK As Boolean, J As Integer, MODTABLE As String
         Dim Resp As Integer, MyTable As String, MyTableDist As String
         Dim R As Integer, Mck1 As New ADODB.Recordset
         Dim DB As DAO.Database, RsImport As DAO.Recordset
@@ -272,11 +272,11 @@ Partial Module Module17
         ' 4-5, then 1-2, then 7-10 are joined as MM-dd-yyyy for the # literal, so the string form
         ' must be dd/MM/yyyy. For example, 31/03/2018 becomes #03-31-2018#.
         Mv = "select saledetail.* from saledetail where ((invno in (select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#)) and (pno1 in (select pno1 from product where company in (select dinteger from temp))))"
-        mY.Open(Mv, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
+        mY_.Open(Mv, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
         MW = "select creditdetail.* from creditdetail where ((creditno in (select credit.creditno from credit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#)) and (pno1 in (select pno1 from product where company in (select dinteger from temp))))"
         mZ.Open(MW, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
         If mr.RecordCount > 0 Then mr.MoveFirst()
-        If mY.RecordCount > 0 Then mY.MoveFirst()
+        If mY_.RecordCount > 0 Then mY_.MoveFirst()
         ' AbsolutePosition starts at 1 and ends at RecordCount, so a maximum of RecordCount + 1
         ' keeps the progress bar value in range.
         Wait.ProgressBar1.Maximum = mr.RecordCount + 1

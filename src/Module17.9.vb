@@ -497,7 +497,7 @@ Partial Module Module17
             ' Builds an 8.3 file name: the last four characters of the code, the day of cdt1, the
             ' day of cdt2, a dot, the month of cdt1 and the last digit of its year. Code 4567,
             ' cdt1 day 31 month 03 in a year ending in 8, and cdt2 day 01 give 45673101.038.
-            strs_1 = Right(Format(mcode, "0000"), 4) + Format(Day(cdt1), "00") + Format(Day(cdt2), "00") + "." + Format(Month(cdt1), "00") + Right(LTrim(Str(Year(cdt1))), 1)
+            strs_1 = Right(Format(mcode, "0000"), 4) + Format(Microsoft.VisualBasic.Day(cdt1), "00") + Format(Microsoft.VisualBasic.Day(cdt2), "00") + "." + Format(Month(cdt1), "00") + Right(LTrim(Str(Year(cdt1))), 1)
 
             ' ?????DTL.DBF matches both SALE_DTL.DBF and DIST_DTL.DBF, so both go into the one
             ' archive.

@@ -114,7 +114,7 @@ Partial Module Module17
                 PrcType = 3
             End If
             Try
-                Dim ObjSMS As com.telsavia.pmsWebService = New com.telsavia.pmsWebService
+                Dim ObjSMS As org.telsavia.pmsDcrService = New org.telsavia.pmsDcrService
                 Dim ResponseSev As String = ""
                 Dim str As String = ""
                 ResponseSev = ObjSMS.asWSCheckServices(PrcType, REGNO, Format(Now, "dd/MM/yyyy"), True)

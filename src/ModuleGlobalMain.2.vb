@@ -571,7 +571,7 @@ nextl:
         Dim ct As Integer = 0
         Dim row As DataRow
         If mpstrList.Length > 0 Then
-            For Each str In mpstrList
+            For Each str As String In mpstrList
                 mpst = str
                 mpdt1 = New DataTable
                 ' Fill opens mpcon if it is closed and closes it again afterwards; an mpcon that

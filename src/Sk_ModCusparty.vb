@@ -8,16 +8,16 @@ Module Sk_ModCusparty
     ''' P_GetGridNDef, P_GetTextDef and P_GetCheckDef flags load and save choices under P_ReportName
     ''' and P_CuspartyNo.
     ''' </summary>
-    Public Function Sk_LoadCusparty(ByVal P_RSql1, ByVal P_SqlType1 As Integer, ByVal P_Header1, ByVal P_ColWidth1, ByVal P_Align1, ByVal P_SelType1 As Integer, ByVal P_Cnn1 As ADODB.Connection, _
-                                    Optional ByVal P_AutoResize As Integer = 0, Optional ByVal P_Txthead As String = "", Optional ByVal P_ChkBoxCap As String = "", Optional ByVal P_RSql2 = Nothing, Optional ByVal P_SqlType2 As Integer = 0, Optional ByVal P_Header2 = Nothing, _
-                                    Optional ByVal P_ColWidth2 = Nothing, Optional ByVal P_Align2 = Nothing, Optional ByVal P_SelType2 As Integer = 0, Optional ByVal P_Cnn2 As ADODB.Connection = Nothing, _
-                                    Optional ByVal P_RSql3 = Nothing, Optional ByVal P_SqlType3 As Integer = 0, Optional ByVal P_Header3 = Nothing, _
-                                    Optional ByVal P_ColWidth3 = Nothing, Optional ByVal P_Align3 = Nothing, Optional ByVal P_SelType3 As Integer = 0, Optional ByVal P_Cnn3 As ADODB.Connection = Nothing, _
-                                    Optional ByVal P_RSql4 = Nothing, Optional ByVal P_SqlType4 As Integer = 0, Optional ByVal P_Header4 = Nothing, _
-                                    Optional ByVal P_ColWidth4 = Nothing, Optional ByVal P_Align4 = Nothing, Optional ByVal P_SelType4 As Integer = 0, Optional ByVal P_Cnn4 As ADODB.Connection = Nothing, _
+    Public Function Sk_LoadCusparty(ByVal P_RSql1 As Object, ByVal P_SqlType1 As Integer, ByVal P_Header1 As Object, ByVal P_ColWidth1 As Object, ByVal P_Align1 As Object, ByVal P_SelType1 As Integer, ByVal P_Cnn1 As ADODB.Connection, _
+                                    Optional ByVal P_AutoResize As Integer = 0, Optional ByVal P_Txthead As String = "", Optional ByVal P_ChkBoxCap As String = "", Optional ByVal P_RSql2 As Object = Nothing, Optional ByVal P_SqlType2 As Integer = 0, Optional ByVal P_Header2 As Object = Nothing, _
+                                    Optional ByVal P_ColWidth2 As Object = Nothing, Optional ByVal P_Align2 As Object = Nothing, Optional ByVal P_SelType2 As Integer = 0, Optional ByVal P_Cnn2 As ADODB.Connection = Nothing, _
+                                    Optional ByVal P_RSql3 As Object = Nothing, Optional ByVal P_SqlType3 As Integer = 0, Optional ByVal P_Header3 As Object = Nothing, _
+                                    Optional ByVal P_ColWidth3 As Object = Nothing, Optional ByVal P_Align3 As Object = Nothing, Optional ByVal P_SelType3 As Integer = 0, Optional ByVal P_Cnn3 As ADODB.Connection = Nothing, _
+                                    Optional ByVal P_RSql4 As Object = Nothing, Optional ByVal P_SqlType4 As Integer = 0, Optional ByVal P_Header4 As Object = Nothing, _
+                                    Optional ByVal P_ColWidth4 As Object = Nothing, Optional ByVal P_Align4 As Object = Nothing, Optional ByVal P_SelType4 As Integer = 0, Optional ByVal P_Cnn4 As ADODB.Connection = Nothing, _
                                     Optional ByVal P_ReportName As String = "", Optional ByVal P_CuspartyNo As Integer = 0, Optional ByVal P_GetGrid1Def As Integer = 0, Optional ByVal P_GetGrid2Def As Integer = 0, Optional ByVal P_GetGrid3Def As Integer = 0, Optional ByVal P_GetGrid4Def As Integer = 0, Optional ByVal P_GetTextDef As Integer = 0, Optional ByVal P_GetCheckDef As Integer = 0, _
                                     Optional ByVal ShowGird1Act As Boolean = False, Optional ByVal Grid1Action As Int16 = 0, Optional ByVal Grid1ActionColNo As String = "1:N", Optional ByVal ShowGird2Act As Boolean = False, Optional ByVal Grid2Action As Int16 = 0, Optional ByVal Grid2ActionColNo As String = "1:N", Optional ByVal ShowGird3Act As Boolean = False, Optional ByVal Grid3Action As Int16 = 0, Optional ByVal Grid3ActionColNo As String = "1:N", Optional ByVal ShowGird4Act As Boolean = False, Optional ByVal Grid4Action As Int16 = 0, Optional ByVal Grid4ActionColNo As String = "1:N", _
-                                    Optional ByVal EditableColFlx = Nothing, Optional ByVal ValidationRequiredFlx = Nothing, Optional ByVal ValidationCriteriaFlx = Nothing, Optional ByVal InputValueValidationCriteriaFlx = Nothing, _
+                                    Optional ByVal EditableColFlx As Object = Nothing, Optional ByVal ValidationRequiredFlx As Object = Nothing, Optional ByVal ValidationCriteriaFlx As Object = Nothing, Optional ByVal InputValueValidationCriteriaFlx As Object = Nothing, _
                                     Optional ByVal ReportTitle As String = "Select The Range")
         On Error GoTo Err_Sk_LoadCusparty
 
@@ -393,7 +393,7 @@ Err_Sk_LoadCusparty:
         Resume Next
     End Function
 
-    Public Function Sk_GetCuspartyDefault(ByRef P_ReportName As String, ByRef P_CuspartyNo As Integer, ByRef P_GetGrid1Def As Integer, ByRef P_GetGrid2Def As Integer, ByRef P_GetGrid3Def As Integer, ByRef P_GetGrid4Def As Integer, ByRef P_GetTextDef As Integer, ByRef P_GetCheckDef As Integer, ByRef P_SelType1, ByRef P_SelType2, ByRef P_SelType3, ByRef P_SelType4)
+    Public Function Sk_GetCuspartyDefault(ByRef P_ReportName As String, ByRef P_CuspartyNo As Integer, ByRef P_GetGrid1Def As Integer, ByRef P_GetGrid2Def As Integer, ByRef P_GetGrid3Def As Integer, ByRef P_GetGrid4Def As Integer, ByRef P_GetTextDef As Integer, ByRef P_GetCheckDef As Integer, ByRef P_SelType1 As Object, ByRef P_SelType2 As Object, ByRef P_SelType3 As Object, ByRef P_SelType4 As Object)
         On Error Resume Next
 
         Dim SqlResult As String = ""
@@ -499,7 +499,7 @@ Err_Sk_LoadCusparty:
     ''' i+1, so "1,0,1" selects rows 1 and 3 and clears row 2. Flags are matched by position, not by
     ''' key, so a list saved against a different row order marks different items.
     ''' </summary>
-    Public Function Sk_GetGridCuspartyDef(ByRef P_Tgt As AxMSHierarchicalFlexGridLib.AxMSHFlexGrid, ByRef P_DefVal, ByRef P_SelType)
+    Public Function Sk_GetGridCuspartyDef(ByRef P_Tgt As AxMSHierarchicalFlexGridLib.AxMSHFlexGrid, ByRef P_DefVal As Object, ByRef P_SelType As Object)
 
         On Error Resume Next
 
@@ -678,7 +678,7 @@ Err_Sk_LoadCusparty:
     ''' selection picture, column 1 holds the hidden 0/1 flag, and data starts at column 2. Tag
     ''' receives the select type, which SK_CuspartyMultiSelection reads.
     ''' </summary>
-    Public Function Sk_PrepareCuspartyGrid(ByRef P_Tgt As AxMSHierarchicalFlexGridLib.AxMSHFlexGrid, ByRef P_Sql, ByRef P_SqlType, ByRef P_Header, ByRef P_ColWidth, ByRef P_Align, ByRef P_SelType, ByRef P_Cnn As ADODB.Connection, ByRef P_GridNo)
+    Public Function Sk_PrepareCuspartyGrid(ByRef P_Tgt As AxMSHierarchicalFlexGridLib.AxMSHFlexGrid, ByRef P_Sql As Object, ByRef P_SqlType As Object, ByRef P_Header As Object, ByRef P_ColWidth As Object, ByRef P_Align As Object, ByRef P_SelType As Object, ByRef P_Cnn As ADODB.Connection, ByRef P_GridNo As Object)
         On Error Resume Next
 
         Dim ColHeader() As String, ColWidth() As String, ColAlign() As String, GetCTP() As String
@@ -896,7 +896,7 @@ Err_Sk_LoadCusparty:
 
     End Function
 
-    Public Function SK_CuspartyMultiSelection(ByRef P_Frm, ByRef KeyCode, ByRef P_Tgt As AxMSHierarchicalFlexGridLib.AxMSHFlexGrid, ByRef Shift)
+    Public Function SK_CuspartyMultiSelection(ByRef P_Frm As Object, ByRef KeyCode As Object, ByRef P_Tgt As AxMSHierarchicalFlexGridLib.AxMSHFlexGrid, ByRef Shift As Object)
 
         On Error Resume Next
         Dim LineNoC As Integer, PrevRowNo As Integer, PrevColNo As Integer, FromRowNo As Integer, ToRowNo As Integer, LineNoB As Integer, LineNoA As Integer

@@ -117,7 +117,7 @@ Partial Module clsConvert
             wby = Mytable307_.Fields("batchno").Value
         End If
 
-        wby1 = InputBox("ENTER YOUR CODE GIVEN FROM AIOCD ", Default:=wby)
+        wby1 = InputBox("ENTER YOUR CODE GIVEN FROM AIOCD ", DefaultResponse:=wby)
         ' A blank or all-space code stops here, before Mytable307_ or any dBase table is touched.
         If Len(LTrim(RTrim(wby1))) > 0 Then
             MsgBox(wby1)

@@ -174,20 +174,20 @@ Partial Module clsConvert
         Dim mSaleFile As String = "c" & BatchNo & fdate & fMonth & fMonth
         Dim mMSale As String = "m" & BatchNo & fdate & fMonth & fMonth
 
-        If File.Exists(WArea & "\" & mPartyFile & ".dbf") Then
-            File.Delete(WArea & "\" & mPartyFile & ".dbf")
+        If System.IO.File.Exists(WArea & "\" & mPartyFile & ".dbf") Then
+            System.IO.File.Delete(WArea & "\" & mPartyFile & ".dbf")
         End If
 
-        If File.Exists(WArea & "\" & mProdFile & ".dbf") Then
-            File.Delete(WArea & "\" & mProdFile & ".dbf")
+        If System.IO.File.Exists(WArea & "\" & mProdFile & ".dbf") Then
+            System.IO.File.Delete(WArea & "\" & mProdFile & ".dbf")
         End If
 
-        If File.Exists(WArea & "\" & mSaleFile & ".dbf") Then
-            File.Delete(WArea & "\" & mSaleFile & ".dbf")
+        If System.IO.File.Exists(WArea & "\" & mSaleFile & ".dbf") Then
+            System.IO.File.Delete(WArea & "\" & mSaleFile & ".dbf")
         End If
 
-        If File.Exists(WArea & "\" & mMSale & ".dbf") Then
-            File.Delete(WArea & "\" & mMSale & ".dbf")
+        If System.IO.File.Exists(WArea & "\" & mMSale & ".dbf") Then
+            System.IO.File.Delete(WArea & "\" & mMSale & ".dbf")
         End If
 
         Dim mTextPartyFile As String = ""
@@ -204,24 +204,24 @@ Partial Module clsConvert
         mTextMSale = "M" & BatchNo & fdate & fMonth & fyear & ".txt"
         mTextSas = "Sas" & BatchNo & fdate & fMonth & fyear & ".txt"
 
-        If File.Exists(WArea & "\" & mTextPartyFile) Then
-            File.Delete(WArea & "\" & mTextPartyFile)
+        If System.IO.File.Exists(WArea & "\" & mTextPartyFile) Then
+            System.IO.File.Delete(WArea & "\" & mTextPartyFile)
         End If
 
-        If File.Exists(WArea & "\" & mTextProduct) Then
-            File.Delete(WArea & "\" & mTextProduct)
+        If System.IO.File.Exists(WArea & "\" & mTextProduct) Then
+            System.IO.File.Delete(WArea & "\" & mTextProduct)
         End If
 
-        If File.Exists(WArea & "\" & mTextSale) Then
-            File.Delete(WArea & "\" & mTextSale)
+        If System.IO.File.Exists(WArea & "\" & mTextSale) Then
+            System.IO.File.Delete(WArea & "\" & mTextSale)
         End If
 
-        If File.Exists(WArea & "\" & mTextMSale) Then
-            File.Delete(WArea & "\" & mTextMSale)
+        If System.IO.File.Exists(WArea & "\" & mTextMSale) Then
+            System.IO.File.Delete(WArea & "\" & mTextMSale)
         End If
 
-        If File.Exists(WArea & "\" & mTextSas) Then
-            File.Delete(WArea & "\" & mTextSas)
+        If System.IO.File.Exists(WArea & "\" & mTextSas) Then
+            System.IO.File.Delete(WArea & "\" & mTextSas)
         End If
 
         Dim mJSOnPartyFile As String = ""
@@ -236,24 +236,24 @@ Partial Module clsConvert
         mJSONMSale = "M" & BatchNo & fdate & fMonth & fyear & ".json"
         mJSONSas = "Sas" & BatchNo & fdate & fMonth & fyear & ".json"
 
-        If File.Exists(WArea & "\" & mJSOnPartyFile) Then
-            File.Delete(WArea & "\" & mJSOnPartyFile)
+        If System.IO.File.Exists(WArea & "\" & mJSOnPartyFile) Then
+            System.IO.File.Delete(WArea & "\" & mJSOnPartyFile)
         End If
 
-        If File.Exists(WArea & "\" & mJSONProduct) Then
-            File.Delete(WArea & "\" & mJSONProduct)
+        If System.IO.File.Exists(WArea & "\" & mJSONProduct) Then
+            System.IO.File.Delete(WArea & "\" & mJSONProduct)
         End If
 
-        If File.Exists(WArea & "\" & mJSONSale) Then
-            File.Delete(WArea & "\" & mJSONSale)
+        If System.IO.File.Exists(WArea & "\" & mJSONSale) Then
+            System.IO.File.Delete(WArea & "\" & mJSONSale)
         End If
 
-        If File.Exists(WArea & "\" & mJSONMSale) Then
-            File.Delete(WArea & "\" & mJSONMSale)
+        If System.IO.File.Exists(WArea & "\" & mJSONMSale) Then
+            System.IO.File.Delete(WArea & "\" & mJSONMSale)
         End If
 
-        If File.Exists(WArea & "\" & mJSONSas) Then
-            File.Delete(WArea & "\" & mJSONSas)
+        If System.IO.File.Exists(WArea & "\" & mJSONSas) Then
+            System.IO.File.Delete(WArea & "\" & mJSONSas)
         End If
 
         ' Step 1 Insert Party Record 
@@ -792,8 +792,8 @@ Partial Module clsConvert
 
             Mycount = Mycount + 1
         End While
-        If File.Exists(WArea & "\" & mTextSale) Then
-            File.Delete(WArea & "\" & mTextSale)
+        If System.IO.File.Exists(WArea & "\" & mTextSale) Then
+            System.IO.File.Delete(WArea & "\" & mTextSale)
         End If
         My.Computer.FileSystem.WriteAllText((WArea & "\" & mTextSale), _
                                             str3.ToString, False)
@@ -1638,8 +1638,8 @@ Partial Module clsConvert
 
         End While
         ' The timing log is deleted first, so each run leaves only its own timings.
-        If File.Exists(WArea & "\OPERATION\IMSTIMECHECK.TXT") Then
-            File.Delete(WArea & "\OPERATION\IMSTIMECHECK.TXT")
+        If System.IO.File.Exists(WArea & "\OPERATION\IMSTIMECHECK.TXT") Then
+            System.IO.File.Delete(WArea & "\OPERATION\IMSTIMECHECK.TXT")
         End If
         My.Computer.FileSystem.WriteAllText((WArea & "\OPERATION\IMSTIMECHECK.TXT"), sas2.ToString, True)
         My.Computer.FileSystem.WriteAllText((WArea & "\" & mTextSas), sw7.ToString, True)
@@ -1703,7 +1703,7 @@ Partial Module clsConvert
         zip.Dispose()
 
         ' Success is judged only by the zip existing after Save. DateActive stays 0 otherwise.
-        If File.Exists(mTemp) Then
+        If System.IO.File.Exists(mTemp) Then
             DateActive = 1
         End If
 
@@ -1719,7 +1719,7 @@ Partial Module clsConvert
 ERR1:
         ' The error's description and number are logged, and mode 0 is used only when the log file
         ' is missing.
-        If File.Exists(mStr1) Then
+        If System.IO.File.Exists(mStr1) Then
             Call mpWriteToTextFile(mStr1, Err.Description & " " & Err.Number, 1)
         Else
             Call mpWriteToTextFile(mStr1, Err.Description & " " & Err.Number, 0)

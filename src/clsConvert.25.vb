@@ -82,17 +82,17 @@ Partial Module clsConvert
 178:  Dim Sfilename As String = "s" & stockist & mmn & mmn1 & mmn1
 179:  Dim cfilename As String = "c" & stockist & mmn & mmn1 & mmn1
 180:  Dim mfilename As String = "m" & stockist & mmn & mmn1 & mmn1
-181:  If File.Exists(WArea & "\" & Pfilename & ".dbf") Then
-182:      File.Delete(WArea & "\" & Pfilename & ".dbf")
+181:  If System.IO.File.Exists(WArea & "\" & Pfilename & ".dbf") Then
+182:      System.IO.File.Delete(WArea & "\" & Pfilename & ".dbf")
 183:  End If
-184:  If File.Exists(WArea & "\" & Sfilename & ".dbf") Then
-185:      File.Delete(WArea & "\" & Sfilename & ".dbf")
+184:  If System.IO.File.Exists(WArea & "\" & Sfilename & ".dbf") Then
+185:      System.IO.File.Delete(WArea & "\" & Sfilename & ".dbf")
 186:  End If
-187:  If File.Exists(WArea & "\" & cfilename & ".dbf") Then
-188:      File.Delete(WArea & "\" & cfilename & ".dbf")
+187:  If System.IO.File.Exists(WArea & "\" & cfilename & ".dbf") Then
+188:      System.IO.File.Delete(WArea & "\" & cfilename & ".dbf")
 189:  End If
-190:  If File.Exists(WArea & "\" & mfilename & ".dbf") Then
-191:      File.Delete(WArea & "\" & mfilename & ".dbf")
+190:  If System.IO.File.Exists(WArea & "\" & mfilename & ".dbf") Then
+191:      System.IO.File.Delete(WArea & "\" & mfilename & ".dbf")
 192:  End If
 193:  Dim fnm1 As String = ""
 194:  Dim fnm2 As String = ""
@@ -104,20 +104,20 @@ Partial Module clsConvert
 200:  fnm3 = "C" & stockist & mmn & mmn1 & mmn2 & ".txt"
 201:  fnm7 = "M" & stockist & mmn & mmn1 & mmn2 & ".txt"
 202:  fnm8 = "Sas" & stockist & mmn & mmn1 & mmn2 & ".txt"
-203:  If File.Exists(WArea & "\" & fnm1) Then
-204:      File.Delete(WArea & "\" & fnm1)
+203:  If System.IO.File.Exists(WArea & "\" & fnm1) Then
+204:      System.IO.File.Delete(WArea & "\" & fnm1)
 205:  End If
-206:  If File.Exists(WArea & "\" & fnm2) Then
-207:      File.Delete(WArea & "\" & fnm2)
+206:  If System.IO.File.Exists(WArea & "\" & fnm2) Then
+207:      System.IO.File.Delete(WArea & "\" & fnm2)
 208:  End If
-209:  If File.Exists(WArea & "\" & fnm3) Then
-210:      File.Delete(WArea & "\" & fnm3)
+209:  If System.IO.File.Exists(WArea & "\" & fnm3) Then
+210:      System.IO.File.Delete(WArea & "\" & fnm3)
 211:  End If
-212:  If File.Exists(WArea & "\" & fnm7) Then
-213:      File.Delete(WArea & "\" & fnm7)
+212:  If System.IO.File.Exists(WArea & "\" & fnm7) Then
+213:      System.IO.File.Delete(WArea & "\" & fnm7)
 214:  End If
-215:  If File.Exists(WArea & "\" & fnm8) Then
-216:      File.Delete(WArea & "\" & fnm8)
+215:  If System.IO.File.Exists(WArea & "\" & fnm8) Then
+216:      System.IO.File.Delete(WArea & "\" & fnm8)
 217:  End If
 218:  Dim jsonfnm1 As String = ""
 219:  Dim jsonfnm2 As String = ""
@@ -129,20 +129,20 @@ Partial Module clsConvert
 225:  jsonfnm3 = "C" & stockist & mmn & mmn1 & mmn2 & ".json"
 226:  jsonfnm7 = "M" & stockist & mmn & mmn1 & mmn2 & ".json"
 227:  jsonfnm8 = "Sas" & stockist & mmn & mmn1 & mmn2 & ".json"
-228:  If File.Exists(WArea & "\" & jsonfnm1) Then
-229:      File.Delete(WArea & "\" & jsonfnm1)
+228:  If System.IO.File.Exists(WArea & "\" & jsonfnm1) Then
+229:      System.IO.File.Delete(WArea & "\" & jsonfnm1)
 230:  End If
-231:  If File.Exists(WArea & "\" & jsonfnm2) Then
-232:      File.Delete(WArea & "\" & jsonfnm2)
+231:  If System.IO.File.Exists(WArea & "\" & jsonfnm2) Then
+232:      System.IO.File.Delete(WArea & "\" & jsonfnm2)
 233:  End If
-234:  If File.Exists(WArea & "\" & jsonfnm3) Then
-235:      File.Delete(WArea & "\" & jsonfnm3)
+234:  If System.IO.File.Exists(WArea & "\" & jsonfnm3) Then
+235:      System.IO.File.Delete(WArea & "\" & jsonfnm3)
 236:  End If
-237:  If File.Exists(WArea & "\" & jsonfnm7) Then
-238:      File.Delete(WArea & "\" & jsonfnm7)
+237:  If System.IO.File.Exists(WArea & "\" & jsonfnm7) Then
+238:      System.IO.File.Delete(WArea & "\" & jsonfnm7)
 239:  End If
-240:  If File.Exists(WArea & "\" & jsonfnm8) Then
-241:      File.Delete(WArea & "\" & jsonfnm8)
+240:  If System.IO.File.Exists(WArea & "\" & jsonfnm8) Then
+241:      System.IO.File.Delete(WArea & "\" & jsonfnm8)
 242:  End If
 243:  Dim ipcheck, cp1 As Integer
 244:  Dim ss9 As System.Text.StringBuilder = New System.Text.StringBuilder()
@@ -766,8 +766,8 @@ Partial Module clsConvert
 882:      End Using
 883:      ipcheck = ipcheck + 1
 884:  Loop
-885:  If File.Exists(WArea & "\" & fnm2) Then
-886:      File.Delete(WArea & "\" & fnm2)
+885:  If System.IO.File.Exists(WArea & "\" & fnm2) Then
+886:      System.IO.File.Delete(WArea & "\" & fnm2)
 887:  End If
 888:  My.Computer.FileSystem.WriteAllText(WArea & "\" & fnm2, sb2.ToString(), False)
 889:  Application.DoEvents()
@@ -1389,7 +1389,7 @@ Partial Module clsConvert
 1537: End If
 1538: zipf.Save(u2)
 1539: zipf.Dispose()
-1540: If File.Exists(u2) Then
+1540: If System.IO.File.Exists(u2) Then
 1541:     flg = 1
 1542: End If
 1543: If flg Then
@@ -1404,7 +1404,7 @@ Partial Module clsConvert
 ' description and number, and execution continues at the next statement. A failed lookup therefore
 ' never stops the export; the row is still written, using whatever values the fields already hold.
 Err1:
-1551:     If File.Exists(cpindex) Then
+1551:     If System.IO.File.Exists(cpindex) Then
 1552:         mpWriteToTextFile(cpindex, Err.Description & " " & Err.Number, 1)
 1553:     Else
 1554:         mpWriteToTextFile(cpindex, Err.Description & " " & Err.Number, 0)

@@ -104,10 +104,10 @@ Partial Module clsConvert
 
 
         'if file exists then delete it 
-        If File.Exists(WArea & "\" & dd_P & ".dbf") Then File.Delete(WArea & "\" & dd_P & ".dbf")
-        If File.Exists(WArea & "\" & dd_S & ".dbf") Then File.Delete(WArea & "\" & dd_S & ".dbf")
-        If File.Exists(WArea & "\" & dd_C & ".dbf") Then File.Delete(WArea & "\" & dd_C & ".dbf")
-        If File.Exists(WArea & "\" & dd_M & ".dbf") Then File.Delete(WArea & "\" & dd_M & ".dbf")
+        If System.IO.File.Exists(WArea & "\" & dd_P & ".dbf") Then System.IO.File.Delete(WArea & "\" & dd_P & ".dbf")
+        If System.IO.File.Exists(WArea & "\" & dd_S & ".dbf") Then System.IO.File.Delete(WArea & "\" & dd_S & ".dbf")
+        If System.IO.File.Exists(WArea & "\" & dd_C & ".dbf") Then System.IO.File.Delete(WArea & "\" & dd_C & ".dbf")
+        If System.IO.File.Exists(WArea & "\" & dd_M & ".dbf") Then System.IO.File.Delete(WArea & "\" & dd_M & ".dbf")
 
         Dim p_file1, s_file1, c_file1, m_file1, sas_file1 As String
         p_file1 = ""
@@ -127,11 +127,11 @@ Partial Module clsConvert
         sas_file1 = "Sas" & stCode & sDay & sMonth & sYear & ".txt"
         ' Earlier outputs for this code and end date are removed first. The S and Sas text files
         ' are appended to later, so each must begin from a fresh write in this run.
-        If File.Exists(WArea & "\" & p_file1) Then File.Delete(WArea & "\" & p_file1)
-        If File.Exists(WArea & "\" & s_file1) Then File.Delete(WArea & "\" & s_file1)
-        If File.Exists(WArea & "\" & c_file1) Then File.Delete(WArea & "\" & c_file1)
-        If File.Exists(WArea & "\" & m_file1) Then File.Delete(WArea & "\" & m_file1)
-        If File.Exists(WArea & "\" & sas_file1) Then File.Delete(WArea & "\" & sas_file1)
+        If System.IO.File.Exists(WArea & "\" & p_file1) Then System.IO.File.Delete(WArea & "\" & p_file1)
+        If System.IO.File.Exists(WArea & "\" & s_file1) Then System.IO.File.Delete(WArea & "\" & s_file1)
+        If System.IO.File.Exists(WArea & "\" & c_file1) Then System.IO.File.Delete(WArea & "\" & c_file1)
+        If System.IO.File.Exists(WArea & "\" & m_file1) Then System.IO.File.Delete(WArea & "\" & m_file1)
+        If System.IO.File.Exists(WArea & "\" & sas_file1) Then System.IO.File.Delete(WArea & "\" & sas_file1)
 
         Dim p_file_json, s_file_json, c_file_json, m_file_json, sas_file_json As String
         p_file_json = ""
@@ -144,11 +144,11 @@ Partial Module clsConvert
         c_file_json = "C" & stCode & sDay & sMonth & sYear & ".json"
         m_file_json = "M" & stCode & sDay & sMonth & sYear & ".json"
         sas_file_json = "Sas" & stCode & sDay & sMonth & sYear & ".json"
-        If File.Exists(WArea & "\" & p_file_json) Then File.Delete(WArea & "\" & p_file_json)
-        If File.Exists(WArea & "\" & s_file_json) Then File.Delete(WArea & "\" & s_file_json)
-        If File.Exists(WArea & "\" & c_file_json) Then File.Delete(WArea & "\" & c_file_json)
-        If File.Exists(WArea & "\" & m_file_json) Then File.Delete(WArea & "\" & m_file_json)
-        If File.Exists(WArea & "\" & sas_file_json) Then File.Delete(WArea & "\" & sas_file_json)
+        If System.IO.File.Exists(WArea & "\" & p_file_json) Then System.IO.File.Delete(WArea & "\" & p_file_json)
+        If System.IO.File.Exists(WArea & "\" & s_file_json) Then System.IO.File.Delete(WArea & "\" & s_file_json)
+        If System.IO.File.Exists(WArea & "\" & c_file_json) Then System.IO.File.Delete(WArea & "\" & c_file_json)
+        If System.IO.File.Exists(WArea & "\" & m_file_json) Then System.IO.File.Delete(WArea & "\" & m_file_json)
+        If System.IO.File.Exists(WArea & "\" & sas_file_json) Then System.IO.File.Delete(WArea & "\" & sas_file_json)
 
         Dim llctr As Integer = 0
         Dim PartysbDataHoleRow_json2 As New System.Text.StringBuilder
@@ -890,7 +890,7 @@ Partial Module clsConvert
         End While
         ' The S text file is overwritten here with the sale lines, so the append after the returns
         ' section builds only on this run's file.
-        If File.Exists(WArea & "\" & s_file1) Then File.Delete(WArea & "\" & s_file1)
+        If System.IO.File.Exists(WArea & "\" & s_file1) Then System.IO.File.Delete(WArea & "\" & s_file1)
         My.Computer.FileSystem.WriteAllText(WArea & "\" & s_file1, sbDataHoleRow.ToString, False)
         Application.DoEvents()
 
@@ -1660,7 +1660,7 @@ Partial Module clsConvert
 
         ' Success is judged only by the zip file existing after Save. myfile is read as true only
         ' when it has been set to 1 here.
-        If File.Exists(zfile) Then myfile = 1
+        If System.IO.File.Exists(zfile) Then myfile = 1
         If myfile Then
             MsgBox("!! Back Up Completed !!")
         Else
@@ -1676,7 +1676,7 @@ Partial Module clsConvert
 ' therefore never stops on a bad row. An assignment that raised is skipped, so its variable keeps
 ' the value it held for the previous row.
 readerror:
-        If File.Exists(FilePath) Then
+        If System.IO.File.Exists(FilePath) Then
             mpWriteToTextFile(FilePath, Err.Description & " " & Err.Number, 1)
         Else
             mpWriteToTextFile(FilePath, Err.Description & " " & Err.Number, 0)

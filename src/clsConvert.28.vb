@@ -125,10 +125,10 @@ Partial Module clsConvert
         ' Earlier output for the same code and period is removed, and each file restarts as a copy
         ' of its empty template, which must exist in WArea. The inserts name these copies by file
         ' name, so dbfcon has to open the WArea folder.
-        If File.Exists(WArea & "\" & stName1 & ".dbf") Then File.Delete(WArea & "\" & stName1 & ".dbf")
-        If File.Exists(WArea & "\" & stName2 & ".dbf") Then File.Delete(WArea & "\" & stName2 & ".dbf")
-        If File.Exists(WArea & "\" & stName3 & ".dbf") Then File.Delete(WArea & "\" & stName3 & ".dbf")
-        If File.Exists(WArea & "\" & stName4 & ".dbf") Then File.Delete(WArea & "\" & stName4 & ".dbf")
+        If System.IO.File.Exists(WArea & "\" & stName1 & ".dbf") Then System.IO.File.Delete(WArea & "\" & stName1 & ".dbf")
+        If System.IO.File.Exists(WArea & "\" & stName2 & ".dbf") Then System.IO.File.Delete(WArea & "\" & stName2 & ".dbf")
+        If System.IO.File.Exists(WArea & "\" & stName3 & ".dbf") Then System.IO.File.Delete(WArea & "\" & stName3 & ".dbf")
+        If System.IO.File.Exists(WArea & "\" & stName4 & ".dbf") Then System.IO.File.Delete(WArea & "\" & stName4 & ".dbf")
         FileCopy(WArea & "\p.dbf", WArea & "\" & stName1 & ".dbf")
         FileCopy(WArea & "\s.dbf", WArea & "\" & stName2 & ".dbf")
         FileCopy(WArea & "\c.dbf", WArea & "\" & stName3 & ".dbf")
@@ -434,7 +434,7 @@ Partial Module clsConvert
         zipFiles.Save(StArea1)
         zipFiles.Dispose()
         ' Success is judged only by the zip existing; row failures show up only in the log.
-        If File.Exists(StArea1) Then created = 1
+        If System.IO.File.Exists(StArea1) Then created = 1
         If created <> 0 Then
             MsgBox("File Created Sucessfully." & Chr(13) & Chr(10) & StArea1)
         Else
@@ -443,7 +443,7 @@ Partial Module clsConvert
         Wait.Close()
         Exit Sub
 Err1:
-        If File.Exists(StPath) Then
+        If System.IO.File.Exists(StPath) Then
             mpWriteToTextFile(StPath, Err.Description & " " & Err.Number, 1)
         Else
             mpWriteToTextFile(StPath, Err.Description & " " & Err.Number, 0)

@@ -98,17 +98,17 @@ Partial Module clsConvert
         Y = "m" & bstk & Format(cdt1, "MM") & Mid(LTrim(Format(cdt1, "yyyy")), 4, 1)
 
         ' Old output is deleted so each file starts as a fresh copy of its template (p, s, c, m).
-        If File.Exists(WArea & "\" & m1 & ".dbf") Then
-            File.Delete(WArea & "\" & m1 & ".dbf")
+        If System.IO.File.Exists(WArea & "\" & m1 & ".dbf") Then
+            System.IO.File.Delete(WArea & "\" & m1 & ".dbf")
         End If
-        If File.Exists(WArea & "\" & m2 & ".dbf") Then
-            File.Delete(WArea & "\" & m2 & ".dbf")
+        If System.IO.File.Exists(WArea & "\" & m2 & ".dbf") Then
+            System.IO.File.Delete(WArea & "\" & m2 & ".dbf")
         End If
-        If File.Exists(WArea & "\" & m & ".dbf") Then
-            File.Delete(WArea & "\" & m & ".dbf")
+        If System.IO.File.Exists(WArea & "\" & m & ".dbf") Then
+            System.IO.File.Delete(WArea & "\" & m & ".dbf")
         End If
-        If File.Exists(WArea & "\" & Y & ".dbf") Then
-            File.Delete(WArea & "\" & Y & ".dbf")
+        If System.IO.File.Exists(WArea & "\" & Y & ".dbf") Then
+            System.IO.File.Delete(WArea & "\" & Y & ".dbf")
         End If
         FileCopy(WArea & "\p.dbf", WArea & "\" & m1 & ".dbf")
         FileCopy(WArea & "\s.dbf", WArea & "\" & m2 & ".dbf")
@@ -428,7 +428,7 @@ Partial Module clsConvert
 
 
         ' Success is judged only by the zip existing after Save.
-        If File.Exists(fh) Then
+        If System.IO.File.Exists(fh) Then
             k1 = 1
         End If
 
@@ -442,7 +442,7 @@ Partial Module clsConvert
         Exit Sub
 ' Logs the error text and number, then continues at the statement after the one that failed.
 ErrHandler:    ' Error-handling routine.
-        If File.Exists(strFilenameString) Then
+        If System.IO.File.Exists(strFilenameString) Then
             mpWriteToTextFile(strFilenameString, Err.Description & " " & Err.Number.ToString, 1)
         Else
             mpWriteToTextFile(strFilenameString, Err.Description & " " & Err.Number.ToString, 0)

@@ -82,17 +82,17 @@ Partial Module clsConvert
 
         ' Each output starts as a fresh copy of its empty template, so running the same batch and
         ' month again replaces earlier rows instead of adding to them.
-        If File.Exists(WArea & "\" & str_productname & ".dbf") Then
-            File.Delete(WArea & "\" & str_productname & ".dbf")
+        If System.IO.File.Exists(WArea & "\" & str_productname & ".dbf") Then
+            System.IO.File.Delete(WArea & "\" & str_productname & ".dbf")
         End If
-        If File.Exists(WArea & "\" & str_SaleDetail & ".dbf") Then
-            File.Delete(WArea & "\" & str_SaleDetail & ".dbf")
+        If System.IO.File.Exists(WArea & "\" & str_SaleDetail & ".dbf") Then
+            System.IO.File.Delete(WArea & "\" & str_SaleDetail & ".dbf")
         End If
-        If File.Exists(WArea & "\" & str_Saleheader & ".dbf") Then
-            File.Delete(WArea & "\" & str_Saleheader & ".dbf")
+        If System.IO.File.Exists(WArea & "\" & str_Saleheader & ".dbf") Then
+            System.IO.File.Delete(WArea & "\" & str_Saleheader & ".dbf")
         End If
-        If File.Exists(WArea & "\" & tb_SrHeader & ".dbf") Then
-            File.Delete(WArea & "\" & tb_SrHeader & ".dbf")
+        If System.IO.File.Exists(WArea & "\" & tb_SrHeader & ".dbf") Then
+            System.IO.File.Delete(WArea & "\" & tb_SrHeader & ".dbf")
         End If
         FileCopy(WArea & "\p.dbf", WArea & "\" & str_productname & ".dbf")
         FileCopy(WArea & "\s.dbf", WArea & "\" & str_SaleDetail & ".dbf")
@@ -630,7 +630,7 @@ Partial Module clsConvert
 ErrFile1:
 
         ' The third argument is 0 when the log file does not exist yet and 1 when it does.
-        If File.Exists(mpErrFile) Then
+        If System.IO.File.Exists(mpErrFile) Then
             mpWriteToTextFile(mpErrFile, Err.Description & " " & Err.Number, 1)
         Else
             mpWriteToTextFile(mpErrFile, Err.Description & " " & Err.Number, 0)

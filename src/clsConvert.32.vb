@@ -11,7 +11,7 @@ Partial Module clsConvert
     Public Function mpWriteToTextFile(ByVal Filename As String, ByVal text1 As String, Optional ByVal append As Integer = 0) As String
 
         Dim rtn As String = ""
-        If (File.Exists(Filename) = False) Then
+        If (System.IO.File.Exists(Filename) = False) Then
         End If
         Dim sw As StreamWriter
         ' Only 1 appends; any other value, including the default 0, overwrites the file.

@@ -147,17 +147,17 @@ Partial Module clsConvert
 
         ' Any earlier file with the same stamp is removed first, so the zip never picks up output
         ' left from a previous run.
-        If File.Exists(WArea & "\" & sdt1) Then
-            File.Delete(WArea & "\" & sdt1)
+        If System.IO.File.Exists(WArea & "\" & sdt1) Then
+            System.IO.File.Delete(WArea & "\" & sdt1)
         End If
-        If File.Exists(WArea & "\" & sdt2) Then
-            File.Delete(WArea & "\" & sdt2)
+        If System.IO.File.Exists(WArea & "\" & sdt2) Then
+            System.IO.File.Delete(WArea & "\" & sdt2)
         End If
-        If File.Exists(WArea & "\" & cdt3) Then
-            File.Delete(WArea & "\" & cdt3)
+        If System.IO.File.Exists(WArea & "\" & cdt3) Then
+            System.IO.File.Delete(WArea & "\" & cdt3)
         End If
-        If File.Exists(WArea & "\" & pcdt1) Then
-            File.Delete(WArea & "\" & pcdt1)
+        If System.IO.File.Exists(WArea & "\" & pcdt1) Then
+            System.IO.File.Delete(WArea & "\" & pcdt1)
         End If
         SQLSTR = "select company.* from company"
         Rtbl.Open(SQLSTR, G_con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockPessimistic)
@@ -1320,7 +1320,7 @@ Partial Module clsConvert
             MsgBox("AIOCD Conversion And Upload Failed." & vbCrLf & "File Name: " & BUP & vbCrLf & vbCrLf & "Reason For Fail Upload: " & uploadst)
         End If
 
-        If File.Exists(BUP) Then
+        If System.IO.File.Exists(BUP) Then
             b = 1
         End If
         b = 1

@@ -148,10 +148,10 @@ Partial Module clsConvert
 
             ' Files left from an earlier run over the same range are removed before any section
             ' writes, so the zip does not take a previous run's output.
-            If File.Exists(WArea & "\" & TxtHeader1File) Then File.Delete(WArea & "\" & TxtHeader1File)
-            If File.Exists(WArea & "\" & TxtHeader2File) Then File.Delete(WArea & "\" & TxtHeader2File)
-            If File.Exists(WArea & "\" & TxtExtraHeaderFile) Then File.Delete(WArea & "\" & TxtExtraHeaderFile)
-            If File.Exists(WArea & "\" & TxtPinCode) Then File.Delete(WArea & "\" & TxtPinCode)
+            If System.IO.File.Exists(WArea & "\" & TxtHeader1File) Then System.IO.File.Delete(WArea & "\" & TxtHeader1File)
+            If System.IO.File.Exists(WArea & "\" & TxtHeader2File) Then System.IO.File.Delete(WArea & "\" & TxtHeader2File)
+            If System.IO.File.Exists(WArea & "\" & TxtExtraHeaderFile) Then System.IO.File.Delete(WArea & "\" & TxtExtraHeaderFile)
+            If System.IO.File.Exists(WArea & "\" & TxtPinCode) Then System.IO.File.Delete(WArea & "\" & TxtPinCode)
 
             ' The company name from the first company row is the text matched against the stockist
             ' list below.
@@ -1419,7 +1419,7 @@ Partial Module clsConvert
                 MsgBox("AIOCD Conversion And Upload Failed." & vbCrLf & "File Name: " & compressedFileName & vbCrLf & vbCrLf & "Reason For Fail Upload: " & Uploadstatus)
             End If
 
-            If (File.Exists(compressedFileName)) Then ff = 1
+            If (System.IO.File.Exists(compressedFileName)) Then ff = 1
             ff = 1
             If ff <> 0 Then
                 MsgBox("!! Back Up Completed !!")

@@ -114,17 +114,17 @@ Partial Module clsConvert
         PinCode = "PC" & FD1 & FD12 & FD22 & FD2 & ".txt"
         ' The same period always gives the same file names, so an earlier run's files are removed
         ' before anything is written.
-        If File.Exists(WArea & "\" & STKFILE_Top) Then
-            File.Delete(WArea & "\" & STKFILE_Top)
+        If System.IO.File.Exists(WArea & "\" & STKFILE_Top) Then
+            System.IO.File.Delete(WArea & "\" & STKFILE_Top)
         End If
-        If File.Exists(WArea & "\" & SALEFILE_Top) Then
-            File.Delete(WArea & "\" & SALEFILE_Top)
+        If System.IO.File.Exists(WArea & "\" & SALEFILE_Top) Then
+            System.IO.File.Delete(WArea & "\" & SALEFILE_Top)
         End If
-        If File.Exists(WArea & "\" & NPSALE_Top) Then
-            File.Delete(WArea & "\" & NPSALE_Top)
+        If System.IO.File.Exists(WArea & "\" & NPSALE_Top) Then
+            System.IO.File.Delete(WArea & "\" & NPSALE_Top)
         End If
-        If File.Exists(WArea & "\" & PinCode) Then
-            File.Delete(WArea & "\" & PinCode)
+        If System.IO.File.Exists(WArea & "\" & PinCode) Then
+            System.IO.File.Delete(WArea & "\" & PinCode)
         End If
 
         '***************CHECK DRUG ENABLED
@@ -1260,7 +1260,7 @@ Partial Module clsConvert
         ' directory rather than WArea.
         zip.Save(zipFName)
         zip.Dispose()
-        If File.Exists(zipFName) Then
+        If System.IO.File.Exists(zipFName) Then
             Res = 1
         End If
         Res = 1

@@ -1311,7 +1311,7 @@ Partial Module clsConvert
         ' from cdt2 instead.
         clmk = VB.Format(cdt1, "dd") & VB.Format(cdt2, "dd") & VB.Format(cdt1, "MM") & VB.Format(cdt1, "yy")
         strdbf = (cdt11s.Substring(cdt11s.Length - 4, 4)) & clmk
-        Dim fz As New ZipFile
+        Dim fz As New Ionic.Zip.ZipFile
         fz.AddFile((WArea & "\" & FileNoS))
         fz.AddFile((WArea & "\" & FileNoP))
         fz.AddFile((WArea & "\" & FileNoC))
@@ -1323,7 +1323,7 @@ Partial Module clsConvert
         ' WArea.
         fz.Save(strdbf)
         fz.Dispose()
-        If File.Exists(strdbf) = True Then
+        If System.IO.File.Exists(strdbf) = True Then
             conv = True
         End If
         conv = True

@@ -37,7 +37,7 @@ Public Class clsPmsErrorLog
             ' If requested, clear the file's content
             If isClearText Then
                 ' The file is emptied before the new entry is written.
-                File.WriteAllText(filePath, String.Empty)
+                System.IO.File.WriteAllText(filePath, String.Empty)
             End If
 
             ' Write to the error log
