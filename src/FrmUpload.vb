@@ -468,8 +468,8 @@ Public Class FrmUpload
             TextBox3.Text = dt.Rows(0)("PasswordEX").ToString
             TextBox5.Text = dt.Rows(0)("stockistscode").ToString
 
-            ' Codes 1 to 5 map to Daily through Half Yearly. Any other value leaves the options
-            ' untouched.
+            ' Codes 1 to 5 map to Daily through Half Yearly and 6 to 15 Days. Any other value leaves
+            ' the options untouched.
             If Val(dt.Rows(0)("AutoUploadFrequency").ToString) = 1 Then
                 optDaily.Checked = True
             ElseIf Val(dt.Rows(0)("AutoUploadFrequency").ToString) = 2 Then
@@ -480,6 +480,8 @@ Public Class FrmUpload
                 optQuarterly.Checked = True
             ElseIf Val(dt.Rows(0)("AutoUploadFrequency").ToString) = 5 Then
                 optHalfYearly.Checked = True
+            ElseIf Val(dt.Rows(0)("AutoUploadFrequency").ToString) = 6 Then
+                optFortnightly.Checked = True
             End If
 
             If Not IsDBNull(dt.Rows(0)("SaleUrl")) Then

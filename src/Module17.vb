@@ -95,7 +95,7 @@ Partial Module Module17
         clsConvert.OpenTableAIOCD_DtOleDbAll(fdate, ToDate, PrcType, "")
 
     End Sub
-    Public Sub pmsLoadIMS_AIOCD_dbf(ByVal REGNO As String, ByVal tp As String)
+    Public Sub pmsLoadIMS_AIOCD(ByVal REGNO As String, ByVal tp As String)
         Dim st As String = "Select * from parameter2 where ucase(fieldname1)='IMSAIOCDCHECK' AND FIELDVALUE1=1"
         Dim dtCheckScheduleN As New DataTable
         Dim daCheckScheduleN As New OleDbDataAdapter
@@ -121,16 +121,16 @@ Partial Module Module17
                 ' Only the exact text "FAILED" blocks the export. Any other response lets it
                 ' continue.
                 If ResponseSev = "FAILED" Then
-                    MsgBox("Authorisation To Access " & tp & " Utility Not Activated. Please PMS Contact Central Support Center.", MsgBoxStyle.Exclamation, tp & " Authorisation")
+                    If clsConvert.CallingSource = False Then MsgBox("Authorisation To Access " & tp & " Utility Not Activated. Please PMS Contact Central Support Center.", MsgBoxStyle.Exclamation, tp & " Authorisation")
                 Exit Sub
                 End If
             Catch ex As Exception
                 ' The offline case is recognised only by this exact exception message.
                 If ex.Message = "Unable to connect to the remote server" Then
-                    MsgBox("Failed To Check Your " & tp & " Utility Authorisation Due To Closed Internet Connection." & vbCrLf & "Please Check Your Internet Connection.", MsgBoxStyle.Exclamation, "Internet Connection")
+                    If clsConvert.CallingSource = False Then MsgBox("Failed To Check Your " & tp & " Utility Authorisation Due To Closed Internet Connection." & vbCrLf & "Please Check Your Internet Connection.", MsgBoxStyle.Exclamation, "Internet Connection")
                 Exit Sub
                 Else
-                    MsgBox(ex.Message.ToString)
+                    If clsConvert.CallingSource = False Then MsgBox(ex.Message.ToString)
                     Exit Sub
                 End If
             End Try
@@ -143,6 +143,12 @@ Partial Module Module17
             Dim ToDate As Date = Nothing
             Dim AiocdPrcType As Integer = 0
             clsConvert.OpenTableAIOCD_DtOleDbAll(fdate, ToDate, AiocdPrcType, "")
+        ElseIf tp = "AIOCDDBF" Then
+            clsConvert.OpenTableAIOCD_DtOleDbAll_Dbf()
+        ElseIf tp = "ARTERIA" Or tp = "ALKEM" Then
+            ' Json_FileGenerate_Upload takes the vendor from ExportDetail_AI and does not read its
+            ' argument.
+            Json_FileGenerate_Upload(0)
         End If
 
     End Sub

@@ -2,6 +2,9 @@ Partial Module clsConvert
 
 #Region "clsConvert"
 #Region "Reports"
+    Public Function ReturnOpeningStock(ByVal pno1 As Long, ByVal cdtt As Date) As Object
+        Return ReturnOpeningStock_Oledb(pno1, cdtt, G_con.ConnectionString)
+    End Function
     Public Function ReturnOpeningStock_Oledb(ByVal pno1 As Long, ByVal cdtt As Date, ByVal constring As String, Optional ByVal Gname As String = "", Optional ByVal BATCH_NO As String = "") As Object
         Dim cn As New ADODB.Connection
         If cn.State = ADODB.ObjectStateEnum.adStateOpen Then cn.Close()

@@ -394,7 +394,7 @@ Partial Module clsConvert
         j111 = 0
 
         Do Until j111 >= dtoleread.Rows.Count
-
+            tbl1.AddNew()
             Wait.ProgressBar1.Value = j111
 
             pcode = dtoleread.Rows.Item(j111).Item("pno1").ToString
@@ -563,7 +563,7 @@ Partial Module clsConvert
             dtoleread7 = mpReturnDatatable(string10, G_DtoleCon)
 
             If dtoleread7.Rows.Count > 0 Then
-                If IsDBNull(dtoleread7.Rows(0).Item("qt1").ToString()) = False Then
+                If IsDBNull(dtoleread7.Rows(0).Item("qt1")) = False Then
                     wcredit = dtoleread7.Rows(0).Item("qt1").ToString()
                 Else
                     wcredit = 0

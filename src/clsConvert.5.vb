@@ -638,7 +638,7 @@ AioCdRetryLoop:
                 aioCdExpDate = New DateTime(aioCdExpDateSource.Year, aioCdExpDateSource.Month, Date.DaysInMonth(aioCdExpDateSource.Year, aioCdExpDateSource.Month))
                 EXPDATE = Format(aioCdExpDate, "ddMMyyyy")
             End If
-            TAXPER = Mytable_CN.Rows(nm)("taxpercent")
+            TAXPER = Mytable_CN.Rows(nm)("taxpercent").ToString
             mpd = Mytable_CN.Rows(nm)("status").ToString
             ' Status F is written as TranType N; every other status is written as stored.
             If mpd.ToUpper = "F" Then
@@ -1766,6 +1766,8 @@ AioCdRetryLoop:
             tn17 = nm + 1
             tn18 = Mytable18.Rows(nm)("pcode").ToString
             tn19 = Mytable18.Rows(nm)("pname").ToString
+            Mytable5_.MoveFirst()
+            Mytable5_.Find("invno='" & tn20 & "'")
             tn21 = If(IsDBNull(Mytable5_.Fields("invdate").Value), "", Format(Mytable5_.Fields("invdate").Value, "ddMMyyyy"))
             tn22 = CStr(Mytable5_.Fields("gross").Value)
 

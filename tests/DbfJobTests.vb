@@ -1,0 +1,120 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Ionic.Zip
+Imports PmsPatch
+
+''' <summary>
+''' Job 5, Import > Insert Data (DBF File) behind the licence check (issue 12):
+''' clsConvert.OpenTableAIOCD_DtOleDbAll_Dbf on the sample folder.
+''' </summary>
+Public Class DbfJobTests
+
+    ''' <summary>
+    ''' November 2026, code 4567, Alpha Pharma and Beta Labs picked: SALE_DTL holds one row per
+    ''' sale line of the period with its product's figures, DIST_DTL the distributor's row, and
+    ''' the zip named from the code and the period holds both.
+    ''' </summary>
+    <Fact>
+    Public Sub InsertDataFillsSaleAndDistDtlAndZipsThem()
+        Dim messages = Run("4567", {"Alpha Pharma", "Beta Labs"}, Nothing)
+
+        Assert.Equal({"Insert  Data", "4567", "Import Completed", "!! Back Up Completed !!"}, messages)
+        Dim db = New DAO.DBEngine().Workspaces(0).OpenDatabase(Sample.Folder, False, False, "foxpro 2.5;")
+        Dim sales = Rows(db.OpenRecordset("SALE_DTL", DAO.RecordsetTypeEnum.dbOpenDynaset), "sale_Qty", "bon_qty", "Dis_perc", "Dis_Amt", "Spr_ptr", "Stax_perc", "sret_qty", "op_bal", "cl_bal", "acode", "from_date", "to_date")
+        ' The sale lines of November: S002 (products 1 and 2), S003 (3), S004 (4, on the 30th).
+        ' op_bal is the stock on 1 November, cl_bal the stock on 1 December (after the month).
+        Assert.Equal({"20|2|0|0|28|6|0|137|118|4567|01/11/2026|30/11/2026",
+                      "10|0|2|13.2|64.8|6|0|50|41|4567|01/11/2026|30/11/2026",
+                      "10|1|0|0|52|2.5|0|40|58|4567|01/11/2026|30/11/2026",
+                      "10|0|0|0|96|6|0|20|10|4567|01/11/2026|30/11/2026"}, sales)
+        Assert.Equal({"Sample Distributors|Pune|Maharashtra|01/11/2026|30/11/2026|4567"},
+                     Rows(db.OpenRecordset("DIST_DTL", DAO.RecordsetTypeEnum.dbOpenDynaset), "dist_name", "city_name", "stat_name", "from_date", "to_date", "acode"))
+        db.Close()
+        ' Code 4567, day 01, day 30, ".", month 11, year digit 6; saved in the current folder.
+        Using zip = ZipFile.Read(Path.Combine(Sample.Folder, "45670130.116.zip"))
+            Assert.Equal({"DIST_DTL.dbf", "SALE_DTL.dbf"}, zip.Entries.Select(Function(e) e.FileName).OrderBy(Function(n) n).ToArray())
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Runs the routine with its prompts answered: Yes, the period 1-30 November 2026, the code,
+    ''' the companies to tick (the preselected ones are noted in preselected), OK. Returns the
+    ''' texts of the message boxes.
+    ''' </summary>
+    Friend Shared Function Run(ByVal given As String, ByVal names() As String, ByVal preselected As List(Of String), Optional ByVal offered As List(Of String) = Nothing) As List(Of String)
+        Sample.Reset()
+        Sample.OpenCompany()
+        Environment.CurrentDirectory = Sample.Folder
+        Return Again(given, names, preselected, offered)
+    End Function
+
+    ''' <summary>As Run, on the folder as it is.</summary>
+    Friend Shared Function Again(ByVal given As String, ByVal names() As String, ByVal preselected As List(Of String), Optional ByVal offered As List(Of String) = Nothing) As List(Of String)
+        Dim messages As New List(Of String)
+        Using New Sample.Answerer(
+            Function(f) Box(f, messages, "Yes"),
+            Function(f) Period(f),
+            Function(f) Code(f, given, offered),
+            Function(f) Box(f, messages, "OK"),
+            Function(f) Pick(f, names, preselected),
+            Function(f) Box(f, messages, "OK"),
+            Function(f) Box(f, messages, "OK"))
+            clsConvert.OpenTableAIOCD_DtOleDbAll_Dbf()
+        End Using
+        Return messages
+    End Function
+
+    ''' <summary>A message box: its text is noted and the button clicked.</summary>
+    Private Shared Function Box(ByVal f As Form, ByVal messages As List(Of String), ByVal button As String) As String
+        Dim field = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+        If field Is Nothing Then Return Nothing
+        messages.Add(CStr(field.GetValue(f)))
+        Return button
+    End Function
+
+    Private Shared Function Period(ByVal f As Form) As String
+        Dim d = TryCast(f, Dialog)
+        If d Is Nothing Then Return Nothing
+        d.DTPicker1.Value = New Date(2026, 11, 1)
+        d.DTPicker2.Value = New Date(2026, 11, 30)
+        Return "OK"
+    End Function
+
+    ''' <summary>The InputBox: the code offered is noted, the code given typed in.</summary>
+    Private Shared Function Code(ByVal f As Form, ByVal given As String, ByVal offered As List(Of String)) As String
+        Dim box = Sample.AllControls(f).OfType(Of TextBox).FirstOrDefault()
+        If box Is Nothing OrElse TypeOf f Is Dialog Then Return Nothing
+        If offered IsNot Nothing Then offered.Add(box.Text)
+        box.Text = given
+        Return "OK"
+    End Function
+
+    Private Shared Function Pick(ByVal f As Form, ByVal names() As String, ByVal preselected As List(Of String)) As String
+        Dim c = TryCast(f, CustomParty)
+        If c Is Nothing Then Return Nothing
+        If preselected IsNot Nothing Then preselected.AddRange(c.List1.SelectedItems.Cast(Of String))
+        c.List1.ClearSelected()
+        For Each n In names
+            c.List1.SetSelected(c.List1.Items.IndexOf(n), True)
+        Next
+        Return "OK"
+    End Function
+
+    ''' <summary>The rows of a recordset, each as its fields' values joined by "|" (dates dd/MM/yyyy).</summary>
+    Friend Shared Function Rows(ByVal rs As DAO.Recordset, ParamArray fields() As String) As List(Of String)
+        Dim list As New List(Of String)
+        If rs.RecordCount > 0 Then rs.MoveFirst()
+        Do While Not rs.EOF
+            list.Add(String.Join("|", fields.Select(Function(n) Text(rs.Fields(n).Value))))
+            rs.MoveNext()
+        Loop
+        Return list
+    End Function
+
+    Private Shared Function Text(ByVal v As Object) As String
+        If TypeOf v Is Date Then Return CDate(v).ToString("dd/MM/yyyy")
+        If TypeOf v Is Double Then Return CDbl(v).ToString(Globalization.CultureInfo.InvariantCulture)
+        Return CStr(v)
+    End Function
+
+End Class

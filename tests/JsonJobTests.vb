@@ -1,0 +1,127 @@
+Imports System.Reflection
+Imports Mono.Data.Sqlite
+Imports System.Text.RegularExpressions
+Imports System.Threading
+Imports System.Windows.Forms
+Imports PmsPatch
+
+''' <summary>
+''' Job 4 (issue 11), behind the licence check: Import > New Patch for the ARTERIA vendor,
+''' Module17.Json_FileGenerate_Upload with its prompts answered.
+''' </summary>
+Public Class JsonJobTests
+
+    ''' <summary>
+    ''' Sales, purchases and stock of November 2026 for two of the three companies go into one
+    ''' JSON file per company and data set, and each file is posted to its URL.
+    ''' </summary>
+    <Fact>
+    Public Sub ArteriaExportWritesAndPostsThePeriodOfTheTickedCompanies()
+        Sample.Reset()
+        Sample.EnsureService()
+        Sample.OpenCompany()
+        ' The settings row of the company database: vendor 1 with its three data sets, at the stand-in service.
+        Dim companyDb = "Data Source=" & System.IO.Path.Combine(Sample.Folder, "pms01.mdb") & ";FailIfMissing=True"
+        Using con As New SqliteConnection(companyDb)
+            con.Open()
+            Using cmd As New SqliteCommand("update ExportDetail_AI set Vendor = 1, DataListOfVendor = '1,2,3', SaleUrl = @sale, PurchaseUrl = @purchase, StockUrl = @stock", con)
+                cmd.Parameters.AddWithValue("@sale", "http://127.0.0.1:8765/json/sale")
+                cmd.Parameters.AddWithValue("@purchase", "http://127.0.0.1:8765/json/purchase")
+                cmd.Parameters.AddWithValue("@stock", "http://127.0.0.1:8765/json/stock")
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+        Dim folder = System.IO.Path.Combine(Sample.Folder, "OPERATION", "PMSPATCH", "ARTERIA")
+        If Directory.Exists(folder) Then Directory.Delete(folder, True)
+        Dim postedBefore = Directory.GetFiles(Sample.Received, "json_*")
+
+        Dim messages As New List(Of String)
+        Dim context = SynchronizationContext.Current
+        ' As under Application.Run: what follows each Await comes back to this (the UI) thread.
+        SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+        Try
+            Using New Sample.Answerer(
+                Function(f) Box(f, messages, "Yes"),
+                Function(f) Period(f),
+                Function(f) Tick(f, "Alpha Pharma", "Beta Labs"),
+                Function(f) Box(f, messages, "OK"))
+                Module17.Json_FileGenerate_Upload(0)
+                Dim until = Date.Now.AddSeconds(90)
+                Do While messages.Count < 2 AndAlso Date.Now < until
+                    Application.DoEvents()
+                    Thread.Sleep(20)
+                Loop
+            End Using
+        Finally
+            SynchronizationContext.SetSynchronizationContext(context)
+        End Try
+
+        Assert.Equal({"Do You Want To Write Arteria File?", "Arteria Conversion And Upload Completed Successfully."}, messages)
+        Dim suffix = "_20261101_20261130.json"
+        Assert.Equal({"PurchaseInvoiceItem_102", "SaleInvoiceItem_101", "SaleInvoiceItem_102", "StockItem_101", "StockItem_102"},
+                     Directory.GetFiles(folder).Select(Function(f) System.IO.Path.GetFileName(f).Replace(suffix, "")).OrderBy(Function(n) n, StringComparer.Ordinal))
+        Dim json = Function(name As String) System.IO.File.ReadAllText(System.IO.Path.Combine(folder, name & suffix))
+        ' Alpha Pharma (101) sold on S002 (two lines) in the month, S001 and S005 fall outside it;
+        ' Beta Labs (102) on S003; Gamma Remedies (103, S004) was not ticked.
+        Assert.Equal({"S002", "S002"}, Values(json("SaleInvoiceItem_101"), "InvoiceNo"))
+        Assert.Equal({"S003"}, Values(json("SaleInvoiceItem_102"), "InvoiceNo"))
+        ' Only purchase 2 (3 Nov) is in the month.
+        Assert.Equal({"2"}, Values(json("PurchaseInvoiceItem_102"), "PurchaseNo"))
+        ' Closing stock at 30 Nov: opening + bought - sold up to then.
+        Assert.Equal({"113", "40"}, Values(json("StockItem_101"), "ClosingQuantity"))
+        Assert.Equal({"59"}, Values(json("StockItem_102"), "ClosingQuantity"))
+        ' The ticked codes are kept for the unattended runs.
+        Using con As New SqliteConnection(companyDb)
+            con.Open()
+            Using cmd As New SqliteCommand("select CompanyCodes from ExportDetail_AI", con)
+                Assert.Equal("101,102", CStr(cmd.ExecuteScalar()))
+            End Using
+        End Using
+
+        ' Each file reached the stand-in service at the URL of its data set.
+        Dim posted = Directory.GetFiles(Sample.Received, "json_*").Except(postedBefore).ToList()
+        For Each pair In {({"sale", "SaleInvoiceItem"}), ({"purchase", "PurchaseInvoiceItem"}), ({"stock", "StockItem"})}
+            Dim sent = Directory.GetFiles(folder, pair(1) & "_*").Select(Function(f) System.IO.File.ReadAllText(f)).OrderBy(Function(t) t).ToList()
+            Dim arrived = posted.Where(Function(f) System.IO.Path.GetFileName(f).StartsWith("json_" & pair(0) & "_")).Select(Function(f) System.IO.File.ReadAllText(f)).OrderBy(Function(t) t).ToList()
+            Assert.Equal(sent, arrived)
+        Next
+    End Sub
+
+    ''' <summary>The values of a field in the records of a JSON file, in order.</summary>
+    Private Shared Function Values(ByVal json As String, ByVal field As String) As List(Of String)
+        Return Regex.Matches(json, """" & field & """:""?([^"",}]*)").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToList()
+    End Function
+
+    ''' <summary>A message box: its text is noted and the button clicked.</summary>
+    Private Shared Function Box(ByVal f As Form, ByVal messages As List(Of String), ByVal button As String) As String
+        Dim field = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+        If field Is Nothing Then Return Nothing
+        messages.Add(CStr(field.GetValue(f)))
+        Return button
+    End Function
+
+    Private Shared Function Period(ByVal f As Form) As String
+        Dim d = TryCast(f, Dialog)
+        If d Is Nothing Then Return Nothing
+        d.DTPicker1.Value = New Date(2026, 11, 1)
+        d.DTPicker2.Value = New Date(2026, 11, 30)
+        Return "OK"
+    End Function
+
+    ''' <summary>The company picker: the named companies are ticked with Space in the grid, then Accept.</summary>
+    Private Shared Function Tick(ByVal f As Form, ParamArray names() As String) As String
+        Dim picker = TryCast(f, SK_FrmCusparty)
+        If picker Is Nothing Then Return Nothing
+        Dim grid = picker.MSHFlexGrid1
+        Dim onKeyDown = GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance)
+        For r = 1 To grid.Rows - 1
+            If names.Contains(grid.TextMatrix(r, 2)) Then
+                grid.Row = r
+                grid.Col = 2
+                onKeyDown.Invoke(grid, {New KeyEventArgs(Keys.Space)})
+            End If
+        Next
+        Return picker.cmdAccept.Text.Replace("&", "")
+    End Function
+
+End Class

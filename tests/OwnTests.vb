@@ -1,0 +1,123 @@
+Imports System.Data
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Mono.Data.Sqlite
+Imports PmsPatch
+
+''' <summary>
+''' The program's own parts the jobs rest on: Module1 (checkColumnNamePresent, LoadPatch) and the
+''' New Patch entry (RunIMS_AIOCD, pmsLoadIMS_AIOCD).
+''' </summary>
+Public Class OwnTests
+
+    ''' <summary>
+    ''' Jobs 2 and 6: an ExportDetail_AI of an older database gets the columns the program reads
+    ''' and writes (its row kept), ExportDetail_AI_WithCompanyDetail is made; a current one is left
+    ''' as it is.
+    ''' </summary>
+    <Fact>
+    Public Sub CheckColumnNamePresentBringsAnOlderExportDetailUpToDate()
+        Sample.Reset()
+        Dim db = Path.Combine(Sample.Folder, "pms01.mdb")
+        Execute(db, "drop table ExportDetail_AI; drop table ExportDetail_AI_WithCompanyDetail;" &
+                "create table ExportDetail_AI(DeveloperID TEXT, UserIDEX TEXT, PasswordEX TEXT, stockistscode TEXT);" &
+                "insert into ExportDetail_AI values('PMSDEV', 'STK001', 'secret', 'MH1234');")
+        Sample.OpenCompany()
+
+        ' As FrmUpload calls it, with the open company connection's string.
+        Module1.checkColumnNamePresent(clsConvert.G_DtoleCon.ConnectionString)
+
+        Dim settings = Query(db, "select * from ExportDetail_AI")
+        Assert.Equal({"DeveloperID", "UserIDEX", "PasswordEX", "stockistscode", "AutoUploadFrequency", "CompanyCodes", "LastUploadDateTime", "IMSHostName", "Vendor", "DataListOfVendor", "SaleUrl", "PurchaseUrl", "StockUrl", "ExportType"},
+                     settings.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName).ToArray())
+        Assert.Equal({"PMSDEV", "STK001", "secret", "MH1234"}, settings.Rows(0).ItemArray.Take(4).Select(Function(v) v.ToString()).ToArray())
+        Assert.Equal({"CompanyCode", "PinCodeData", "CompanyData", "StockData", "SalesData"},
+                     Query(db, "select * from ExportDetail_AI_WithCompanyDetail").Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName).ToArray())
+
+        Dim current = Schema(db)
+        Module1.checkColumnNamePresent(clsConvert.G_DtoleCon.ConnectionString)
+        Assert.Equal(current, Schema(db))
+    End Sub
+
+    ''' <summary>
+    ''' Job 3 from the menu (issue 9): Import > New Patch with no licence shows the registration
+    ''' message on the main window.
+    ''' </summary>
+    <Fact>
+    Public Sub NewPatchWithoutLicenceSaysTheRegistrationNumberIsNotFound()
+        Sample.Reset()
+        Sample.OpenCompany()
+        Dim main As New MDIForm1
+        main.Show()
+        Application.DoEvents()
+        Dim messages As New List(Of String)
+        Using New Sample.Answerer(Function(box) Answer(box, messages))
+            main.NewPatchToolStripMenuItem.PerformClick()
+        End Using
+        main.Hide()
+        Assert.Equal({"Registration No (License No) Not Found For Your Firm Sample Distributors." & vbCrLf & "Please Register Firm Then Use This Utility."}, messages)
+    End Sub
+
+    ''' <summary>
+    ''' Job 2 (issue 10): the command line "&lt;folder&gt;\pms01|PMS|&lt;password&gt;" runs the
+    ''' patch on the PmsArAi companion unattended; with no licence the program ends by itself,
+    ''' writes no export file, and its log shows it stopped at the registration check.
+    ''' </summary>
+    <Fact>
+    Public Sub CommandLineRunWithoutLicenceEndsByItselfWithoutExport()
+        ' The program lower-cases the path it is given and turns every "pms" in it into "PmsArAi",
+        ' so the folder's name is lower case without "pms". The companion it runs on is always an
+        ' .accdb (FrmUpload.updateArAIExportDetail), so the folder is an accdb one: CompFilesSh
+        ' picks the type by pms.accdb.
+        Dim folder = Path.Combine(Path.GetTempPath(), "ownunattendedrun")
+        If Directory.Exists(folder) Then Directory.Delete(folder, True)
+        Sample.Run("bash", """" & Path.Combine(Sample.Root, "data", "make-sample.sh") & """ """ & folder & """")
+        System.IO.File.Move(Path.Combine(folder, "pms.mdb"), Path.Combine(folder, "pms.accdb"))
+        Dim bin = Path.Combine(Sample.Root, "src/bin/Debug/net48")
+        For Each f In Directory.GetFiles(bin)
+            System.IO.File.Copy(f, Path.Combine(folder, Path.GetFileName(f)))
+        Next
+        Dim env As New Dictionary(Of String, String) From {{"MONO_IOMAP", "all"}, {"LANG", "en_GB.UTF-8"}}
+
+        Sample.Run("mono", """" & Path.Combine(folder, "PmsPatch.exe") & """ """ & folder & "\pms01|PMS|x""", env, 60000)
+
+        Assert.Empty(Directory.GetFiles(folder, "*.zip"))
+        Assert.Empty(Directory.GetFiles(folder, "S*.txt"))
+        Dim log = System.IO.File.ReadAllText(Path.Combine(folder, "OPERATION", "PMSPATCH", "PmsPatchLog.txt"))
+        Assert.Contains("RunIMS_AIOCD : Step-2", log)
+        Assert.DoesNotContain("OpenTableAIOCD_DtOleDbAll", log)
+        Directory.Delete(folder, True)
+    End Sub
+
+    ''' <summary>Notes the text of a message box (Mono draws it, no label holds it) and answers OK.</summary>
+    Private Shared Function Answer(ByVal box As Form, ByVal messages As List(Of String)) As String
+        Dim field = box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+        messages.Add(If(field Is Nothing, box.Text, CStr(field.GetValue(box))))
+        Return "OK"
+    End Function
+
+    Private Shared Function Schema(ByVal db As String) As String
+        Return String.Join(vbLf, Query(db, "select sql from sqlite_master order by name").Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString()))
+    End Function
+
+    Private Shared Sub Execute(ByVal db As String, ByVal sql As String)
+        Using con As New SqliteConnection("Data Source=" & db & ";FailIfMissing=True")
+            con.Open()
+            Using cmd As New SqliteCommand(sql, con)
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
+    Private Shared Function Query(ByVal db As String, ByVal sql As String) As DataTable
+        Dim table As New DataTable
+        Using con As New SqliteConnection("Data Source=" & db & ";FailIfMissing=True")
+            con.Open()
+            Using da As New SqliteDataAdapter(sql, con)
+                da.Fill(table)
+            End Using
+        End Using
+        Return table
+    End Function
+
+End Class
