@@ -52,15 +52,16 @@ Public Class AiocdJobTests
                      System.IO.File.ReadAllLines(Path.Combine(Sample.Folder, "C01301126.txt"))(0))
         Assert.Equal({"MH1234|201|City Chemists|12 Main Road|Shivaji Nagar||Pune|Maharashtra|Pune|411005|R Kulkarni|9800000001|020-2550001|city@example.com|DL-20B-1001|DL-21B-1001|||||AAAPC1001A|27AAAPC1001A1Z5",
                       "MH1234|203|Health Plus|9 Hill Lane|Kothrud||Pune|Maharashtra|Pune|411038|A Joshi|9800000003|||DL-20B-1003|||||||"}, customers.Skip(1).OrderBy(Function(l) l).ToArray())
-        ' Opening on 1 Nov: opening stock + October purchase (50 + 5 free) - S001 + C001.
+        ' Stock on 1 Nov: opening 100 + October purchase 50 + 5 free + return C001 2 - S001 20 = 137;
+        ' on 1 Dec: 137 - S002 (20 + 2 free) + C002 3 = 118. A2001's expiry return (status E) stays out of stock.
         Assert.Equal({"H1|1|MH1234|01112026|30112026",
-                      "T1|1|101|Alpha Pharma|1|Alphacet 500 Tab|10x10|8901000000011|25|28|35|132|20|2|3|0|12|30049099|0|0|0|0|113|0",
-                      "T1|2|101|Alpha Pharma|2|Alphamox 250 Cap|10x10|8901000000028|60|66|82|50|10|0|1|1|12|30041010|0|0|0|0|41|0",
+                      "T1|1|101|Alpha Pharma|1|Alphacet 500 Tab|10x10|8901000000011|25|28|35|137|20|2|3|0|12|30049099|0|0|0|0|118|0",
+                      "T1|2|101|Alpha Pharma|2|Alphamox 250 Cap|10x10|8901000000028|60|66|82|50|10|0|1|1|12|30041010|0|0|0|0|40|0",
                       "T1|3|103|Gamma Remedies|4|Gammadol Gel|1x30|8901000000042|90|96|120|20|10|0|0|0|12|30049099|0|0|0|0|10|0",
                       "F1|COMPLETED",
                       "H2|1|MH1234|01112026|30112026",
-                      "T2|1|Alphacet 500 Tab|10x10|8901000000011|A1001|31032028|113",
-                      "T2|2|Alphamox 250 Cap|10x10|8901000000028|A2001|31102027|41",
+                      "T2|1|Alphacet 500 Tab|10x10|8901000000011|A1001|31032028|118",
+                      "T2|2|Alphamox 250 Cap|10x10|8901000000028|A2001|31102027|40",
                       "T2|3|Gammadol Gel|1x30|8901000000042|G4001|31012028|10",
                       "F2|COMPLETED",
                       "H3|1|MH1234|01112026|30112026",

@@ -46,6 +46,8 @@ Friend Module Sample
         PmsPatch.InitPwd()
         PmsPatch.FILE = Company
         PmsPatch.CallingSource = unattended
+        ' MDIForm1's close releases the connection objects.
+        If PmsPatch.G_DtoleCon Is Nothing Then PmsPatch.G_DtoleCon = New Data.OleDb.OleDbConnection()
         PmsPatch.DbopenAdo()
         PmsPatch.OpenOleConnection()
     End Sub
@@ -66,6 +68,9 @@ Friend Module Sample
         Dim exe = Path.Combine(Root, "stubs", "Service", "bin", "Debug", "net48", "PmsStubService.exe")
         Dim info As New ProcessStartInfo("mono", """" & exe & """ """ & Received & """")
         info.UseShellExecute = False
+        ' Its output is not the runner's, so the runner's pipe closes when the tests end.
+        info.RedirectStandardOutput = True
+        info.RedirectStandardError = True
         serviceProcess = Process.Start(info)
         AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() If Not serviceProcess.HasExited Then serviceProcess.Kill()
         For i = 1 To 100
