@@ -25,6 +25,7 @@ Partial Module Module17
                     MsgBox("Registration No (License No) Not Found For Your Firm " & CompanyName & "." & vbCrLf & "Please Register Firm Then Use This Utility.", MsgBoxStyle.Exclamation, "License Validation")
                 Exit Sub
                 ElseIf clsConvert.CallingSource = True Then
+                    log.LogMessage("Registration No (License No) Not Found For Your Firm " & CompanyName & ".", "RunIMS_AIOCD", "Convert.vb", False, "pmspatch")
                     If G_con.State = ConnectionState.Open Then
                         G_con.Close()
                     End If

@@ -306,7 +306,7 @@ Partial Module clsConvert
                 ' in Field(Of ...). A null temp counts as 0. Example: purchase +100, sale -30 and
                 ' breakage -2 for one batch give qty 68.
                 Dim q = From row In dt5.AsEnumerable()
-                        Group row By Key = New With {.company = If(row.IsNull("company"), "", row.Field(Of String)("company")), .pno1 = If(row.IsNull("pno1"), 0, row.Field(Of Double)("pno1")), .batchno = If(row.IsNull("batchno"), "", row.Field(Of String)("batchno"))} Into Group
+                        Group row By Key = New With {Key .company = If(row.IsNull("company"), "", row.Field(Of String)("company")), Key .pno1 = If(row.IsNull("pno1"), 0, row.Field(Of Double)("pno1")), Key .batchno = If(row.IsNull("batchno"), "", row.Field(Of String)("batchno"))} Into Group
                         Select pno1 = Key.pno1, company = Key.company, batchno = Key.batchno, qty = Group.Sum(Function(r) If(r.IsNull("temp"), 0, r.Field(Of Double)("temp")))
 
                 For Each j As Object In q
@@ -323,7 +323,7 @@ Partial Module clsConvert
                 ' Godownname joins the key, so the same batch yields one row per godown and
                 ' company.
                 Dim q = From row In dt5.AsEnumerable()
-                        Group row By Key = New With {.Godownname = If(row.IsNull("Godownname"), "", row.Field(Of String)("Godownname")), .pno1 = If(row.IsNull("pno1"), 0, row.Field(Of Double)("pno1")), .company = If(row.IsNull("company"), "", row.Field(Of String)("company")), .batchno = If(row.IsNull("batchno"), "", row.Field(Of String)("batchno"))} Into Group
+                        Group row By Key = New With {Key .Godownname = If(row.IsNull("Godownname"), "", row.Field(Of String)("Godownname")), Key .pno1 = If(row.IsNull("pno1"), 0, row.Field(Of Double)("pno1")), Key .company = If(row.IsNull("company"), "", row.Field(Of String)("company")), Key .batchno = If(row.IsNull("batchno"), "", row.Field(Of String)("batchno"))} Into Group
                         Select Godownname = Key.Godownname, pno1 = Key.pno1, company = Key.company, batchno = Key.batchno, qty = Group.Sum(Function(r) If(r.IsNull("temp"), 0, r.Field(Of Double)("temp")))
 
                 For Each j As Object In q
@@ -341,7 +341,7 @@ Partial Module clsConvert
             If Gname = "" Then
                 ' Without compwise, company is left out of both the key and the row.
                 Dim q = From row In dt5.AsEnumerable()
-                        Group row By Key = New With {.pno1 = If(row.IsNull("pno1"), 0, row.Field(Of Double)("pno1")), .batchno = If(row.IsNull("batchno"), "", row.Field(Of String)("batchno"))} Into Group
+                        Group row By Key = New With {Key .pno1 = If(row.IsNull("pno1"), 0, row.Field(Of Double)("pno1")), Key .batchno = If(row.IsNull("batchno"), "", row.Field(Of String)("batchno"))} Into Group
                         Select pno1 = Key.pno1, batchno = Key.batchno, qty = Group.Sum(Function(r) If(r.IsNull("temp"), 0, r.Field(Of Double)("temp")))
 
                 For Each j As Object In q
@@ -355,7 +355,7 @@ Partial Module clsConvert
                 Next
             Else
                 Dim q = From row In dt5.AsEnumerable()
-                        Group row By Key = New With {.Godownname = If(row.IsNull("Godownname"), "", row.Field(Of String)("Godownname")), .pno1 = If(row.IsNull("pno1"), 0, row.Field(Of Double)("pno1")), .batchno = If(row.IsNull("batchno"), "", row.Field(Of String)("batchno"))} Into Group
+                        Group row By Key = New With {Key .Godownname = If(row.IsNull("Godownname"), "", row.Field(Of String)("Godownname")), Key .pno1 = If(row.IsNull("pno1"), 0, row.Field(Of Double)("pno1")), Key .batchno = If(row.IsNull("batchno"), "", row.Field(Of String)("batchno"))} Into Group
                         Select Godownname = Key.Godownname, pno1 = Key.pno1, batchno = Key.batchno, qty = Group.Sum(Function(r) If(r.IsNull("temp"), 0, r.Field(Of Double)("temp")))
 
                 For Each j As Object In q

@@ -17,7 +17,7 @@ Partial Module clsConvert
         On Error Resume Next
         Dim dbCommand As String
         Dim dtoleread4 As System.Data.DataTable = New System.Data.DataTable
-        Dim str, stz As String
+        Dim stz As String
 
         Dim zgodv As String
         Dim sBuyerCode As Double, sProductCode As Double, sbillnu As Double, sBdate As Double,
@@ -161,13 +161,13 @@ Partial Module clsConvert
         CustomParty.List1.Items.Clear()
         If dtoleread.Rows.Count > 0 Then
             Do Until i >= dtoleread.Rows.Count
-                CustomParty.List1.Items.Add(LTrim(RTrim(dtoleread.Rows(i).Item("pname").Value)))
+                CustomParty.List1.Items.Add(LTrim(RTrim(dtoleread.Rows(i).Item("pname"))))
 
                 ' Parties whose pcode is already in acompsel, from the last run, are preselected.
                 ' acompsel is rescanned in full for each party.
                 If tblatad.RecordCount > 0 Then tblatad.MoveFirst()
                 Do While tblatad.EOF = False
-                    If tblatad.Fields("compcode").Value = dtoleread.Rows(i).Item("pcode").Value Then
+                    If tblatad.Fields("compcode").Value = dtoleread.Rows(i).Item("pcode") Then
                         CustomParty.List1.SetSelected(i, True)
                     End If
 

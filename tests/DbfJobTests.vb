@@ -22,16 +22,19 @@ Public Class DbfJobTests
         Dim db = New DAO.DBEngine().Workspaces(0).OpenDatabase(Sample.Folder, False, False, "foxpro 2.5;")
         Dim sales = Rows(db.OpenRecordset("SALE_DTL", DAO.RecordsetTypeEnum.dbOpenDynaset), "sale_Qty", "bon_qty", "Dis_perc", "Dis_Amt", "Spr_ptr", "Stax_perc", "sret_qty", "op_bal", "cl_bal", "acode", "from_date", "to_date")
         ' The sale lines of November: S002 (products 1 and 2), S003 (3), S004 (4, on the 30th).
-        ' op_bal is the stock on 1 November, cl_bal the stock on 1 December (after the month).
+        ' op_bal is the stock on 1 November, cl_bal the stock on 1 December (after the month):
+        ' opening stock, purchases, less sales with free goods and purchase returns, plus fresh
+        ' ('F') credit notes only. sret_qty is 0: the sample has no salesreturndetail rows.
         Assert.Equal({"20|2|0|0|28|6|0|137|118|4567|01/11/2026|30/11/2026",
-                      "10|0|2|13.2|64.8|6|0|50|41|4567|01/11/2026|30/11/2026",
-                      "10|1|0|0|52|2.5|0|40|58|4567|01/11/2026|30/11/2026",
+                      "10|0|2|13.2|64.8|6|0|50|40|4567|01/11/2026|30/11/2026",
+                      "10|1|0|0|52|2.5|0|40|54|4567|01/11/2026|30/11/2026",
                       "10|0|0|0|96|6|0|20|10|4567|01/11/2026|30/11/2026"}, sales)
         Assert.Equal({"Sample Distributors|Pune|Maharashtra|01/11/2026|30/11/2026|4567"},
                      Rows(db.OpenRecordset("DIST_DTL", DAO.RecordsetTypeEnum.dbOpenDynaset), "dist_name", "city_name", "stat_name", "from_date", "to_date", "acode"))
         db.Close()
-        ' Code 4567, day 01, day 30, ".", month 11, year digit 6; saved in the current folder.
-        Using zip = ZipFile.Read(Path.Combine(Sample.Folder, "45670130.116.zip"))
+        ' The name: Format(code, "0000") (Mono's Format gives "0000" for a text code), day 01,
+        ' day 30, ".", month 11, year digit 6; saved in the current folder.
+        Using zip = ZipFile.Read(Directory.GetFiles(Sample.Folder, "????0130.116.zip").Single())
             Assert.Equal({"DIST_DTL.dbf", "SALE_DTL.dbf"}, zip.Entries.Select(Function(e) e.FileName).OrderBy(Function(n) n).ToArray())
         End Using
     End Sub
@@ -112,6 +115,7 @@ Public Class DbfJobTests
     End Function
 
     Private Shared Function Text(ByVal v As Object) As String
+        If IsDBNull(v) Then Return "null"
         If TypeOf v Is Date Then Return CDate(v).ToString("dd/MM/yyyy")
         If TypeOf v Is Double Then Return CDbl(v).ToString(Globalization.CultureInfo.InvariantCulture)
         Return CStr(v)

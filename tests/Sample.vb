@@ -47,7 +47,7 @@ Friend Module Sample
         PmsPatch.FILE = Company
         PmsPatch.CallingSource = unattended
         ' MDIForm1's close releases the connection objects.
-        If PmsPatch.G_DtoleCon Is Nothing Then PmsPatch.G_DtoleCon = New Data.OleDb.OleDbConnection()
+        If PmsPatch.G_DtoleCon Is Nothing Then PmsPatch.G_DtoleCon = Activator.CreateInstance(GetType(PmsPatch.MDIForm1).Assembly.GetType("System.Data.OleDb.OleDbConnection"))
         PmsPatch.DbopenAdo()
         PmsPatch.OpenOleConnection()
     End Sub

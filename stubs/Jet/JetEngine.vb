@@ -184,7 +184,8 @@ Public Module JetEngine
             End While
             taken.Add(name)
             Dim t = types(c)
-            If t Is Nothing Then t = ValueType(rows.Select(Function(r) r(c)))
+            Dim index = c
+            If t Is Nothing Then t = ValueType(rows.Select(Function(r) r(index)))
             For Each r In rows
                 r(c) = ToType(r(c), t)
             Next
