@@ -1,3 +1,3 @@
 Module UpgradeSupport
-    Friend DAODBEngine_definst As New DAO.DBEngine
+    Public DAODBEngine_definst As New DAO.DBEngine
 End Module

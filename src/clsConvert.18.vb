@@ -752,7 +752,7 @@ Partial Module clsConvert
 
         ' Every file in WArea matching *DTL.DBF is added, including any that this routine did not
         ' write.
-        Dim tbffiles As String() = System.IO.Directory.GetFiles(WArea, "*DTL.DBF")
+        Dim tbffiles As String() = System.IO.Directory.GetFiles(WArea, "*DTL.dbf")
 
         For Each filename As String In tbffiles
             zip1.AddFile(filename, "")

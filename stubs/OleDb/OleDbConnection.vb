@@ -26,7 +26,7 @@ Namespace Global.System.Data.OleDb
         End Property
 
         Public Sub Open()
-            If Db IsNot Nothing Then Throw New InvalidOperationException("The connection is already open.")
+            If Db IsNot Nothing Then Throw New InvalidOperationException("The connection was not closed. The connection's current state is open.")
             Db = PmsPatch.JetEngine.OpenDatabase(ConnectionString)
         End Sub
 
