@@ -30,6 +30,8 @@ Friend Class MDIForm1
 
         ' Closes every file opened through the VB FileOpen functions.
         FileClose()
+        ' The hidden company picker is the application's main form: closing it ends the program.
+        Application.OpenForms.OfType(Of CompFilesSh)().ToList().ForEach(Sub(f) f.Close())
     End Sub
 
     Public Sub mnusaleexportinvoice_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnusaleexportinvoice.Click

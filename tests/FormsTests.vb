@@ -4,7 +4,7 @@ Imports System.Windows.Forms
 Public Class FormsTests
 
     ''' <summary>
-    ''' Job: the picker CompFilesSh lists the companies of master; Open on one sets FILE, hides the
+    ''' Job: the picker CompFilesSh lists the companies of master; Enter in its grid sets FILE, hides the
     ''' picker and (through Form2) brings up MDIForm1 with that company in its caption.
     ''' </summary>
     <Fact>
@@ -16,7 +16,11 @@ Public Class FormsTests
             picker.Show()
             Assert.Equal("Sample Distributors", picker.MSHFlexGrid1.TextMatrix(1, 0))
             Assert.Equal(Sample.Company, picker.MSHFlexGrid1.TextMatrix(1, 2))
-            picker.Command2.PerformClick()
+            ' Enter comes to the grid as the message loop hands it over, and the grid hands it on
+            ' to the picker's open path.
+            Dim grid = picker.MSHFlexGrid1
+            grid.Focus()
+            Assert.True(grid.PreProcessMessage(Message.Create(grid.Handle, &H100, New IntPtr(Keys.Enter), IntPtr.Zero)))
             For i = 1 To 100
                 Application.DoEvents()
                 main = Application.OpenForms.OfType(Of PmsPatch.MDIForm1)().FirstOrDefault()

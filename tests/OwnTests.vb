@@ -67,12 +67,10 @@ Public Class OwnTests
     Public Sub CommandLineRunWithoutLicenceEndsByItselfWithoutExport()
         ' The program lower-cases the path it is given and turns every "pms" in it into "PmsArAi",
         ' so the folder's name is lower case without "pms". The companion it runs on is always an
-        ' .accdb (FrmUpload.updateArAIExportDetail), so the folder is an accdb one: CompFilesSh
-        ' picks the type by pms.accdb.
+        ' .accdb, so the folder is an accdb one.
         Dim folder = Path.Combine(Path.GetTempPath(), "ownunattendedrun")
         If Directory.Exists(folder) Then Directory.Delete(folder, True)
-        Sample.Run("bash", """" & Path.Combine(Sample.Root, "data", "make-sample.sh") & """ """ & folder & """")
-        System.IO.File.Move(Path.Combine(folder, "pms.mdb"), Path.Combine(folder, "pms.accdb"))
+        Sample.Run("bash", """" & Path.Combine(Sample.Root, "data", "make-sample.sh") & """ """ & folder & """ accdb")
         Dim bin = Path.Combine(Sample.Root, "src/bin/Debug/net48")
         For Each f In Directory.GetFiles(bin)
             System.IO.File.Copy(f, Path.Combine(folder, Path.GetFileName(f)))
@@ -84,7 +82,7 @@ Public Class OwnTests
         Assert.Empty(Directory.GetFiles(folder, "*.zip"))
         Assert.Empty(Directory.GetFiles(folder, "S*.txt"))
         Dim log = System.IO.File.ReadAllText(Path.Combine(folder, "OPERATION", "PMSPATCH", "PmsPatchLog.txt"))
-        Assert.Contains("RunIMS_AIOCD : Step-2", log)
+        Assert.Contains("Registration No (License No) Not Found For Your Firm Sample Distributors.", log)
         Assert.DoesNotContain("OpenTableAIOCD_DtOleDbAll", log)
         Directory.Delete(folder, True)
     End Sub
