@@ -148,14 +148,9 @@ Public Class AiocdJobTests
         Assert.Equal(zips.Count, System.Text.RegularExpressions.Regex.Matches(System.IO.File.ReadAllText(history), "AIOCD Conversion And Uploaded Completed Successfully.").Count)
     End Sub
 
-    ''' <summary>Answers the next message box with the button given and notes its text (Mono draws it, no label holds it).</summary>
+    ''' <summary>Answers the next message box with the button given and notes its text .</summary>
     Private Shared Function Say(ByVal button As String, ByVal messages As List(Of String)) As Func(Of Form, String)
-        Return Function(box)
-                   Dim field = box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-                   If field Is Nothing Then Return Nothing
-                   messages.Add(CStr(field.GetValue(box)))
-                   Return button
-               End Function
+        Return Function(box) Sample.Box(box, messages, button)
     End Function
 
     Private Shared Function PickNovember(ByVal form As Form) As String

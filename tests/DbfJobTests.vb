@@ -67,22 +67,6 @@ Public Class DbfJobTests
         Return messages
     End Function
 
-    ''' <summary>A message box: its text is noted and the button clicked.</summary>
-    Private Shared Function Box(ByVal f As Form, ByVal messages As List(Of String), ByVal button As String) As String
-        Dim field = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-        If field Is Nothing Then Return Nothing
-        messages.Add(CStr(field.GetValue(f)))
-        Return button
-    End Function
-
-    Private Shared Function Period(ByVal f As Form) As String
-        Dim d = TryCast(f, Dialog)
-        If d Is Nothing Then Return Nothing
-        d.DTPicker1.Value = New Date(2026, 11, 1)
-        d.DTPicker2.Value = New Date(2026, 11, 30)
-        Return "OK"
-    End Function
-
     ''' <summary>The InputBox: the code offered is noted, the code given typed in.</summary>
     Private Shared Function Code(ByVal f As Form, ByVal given As String, ByVal offered As List(Of String)) As String
         Dim box = Sample.AllControls(f).OfType(Of TextBox).FirstOrDefault()

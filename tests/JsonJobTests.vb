@@ -92,22 +92,6 @@ Public Class JsonJobTests
         Return Regex.Matches(json, """" & field & """:""?([^"",}]*)").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToList()
     End Function
 
-    ''' <summary>A message box: its text is noted and the button clicked.</summary>
-    Private Shared Function Box(ByVal f As Form, ByVal messages As List(Of String), ByVal button As String) As String
-        Dim field = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-        If field Is Nothing Then Return Nothing
-        messages.Add(CStr(field.GetValue(f)))
-        Return button
-    End Function
-
-    Private Shared Function Period(ByVal f As Form) As String
-        Dim d = TryCast(f, Dialog)
-        If d Is Nothing Then Return Nothing
-        d.DTPicker1.Value = New Date(2026, 11, 1)
-        d.DTPicker2.Value = New Date(2026, 11, 30)
-        Return "OK"
-    End Function
-
     ''' <summary>The company picker: the named companies are ticked with Space in the grid, then Accept.</summary>
     Private Shared Function Tick(ByVal f As Form, ParamArray names() As String) As String
         Dim picker = TryCast(f, SK_FrmCusparty)

@@ -51,7 +51,7 @@ Public Class OwnTests
         main.Show()
         Application.DoEvents()
         Dim messages As New List(Of String)
-        Using New Sample.Answerer(Function(box) Answer(box, messages))
+        Using New Sample.Answerer(Function(box) Sample.Box(box, messages))
             main.NewPatchToolStripMenuItem.PerformClick()
         End Using
         main.Hide()
@@ -87,13 +87,6 @@ Public Class OwnTests
         Directory.Delete(folder, True)
     End Sub
 
-    ''' <summary>Notes the text of a message box (Mono draws it, no label holds it) and answers OK.</summary>
-    Private Shared Function Answer(ByVal box As Form, ByVal messages As List(Of String)) As String
-        Dim field = box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-        messages.Add(If(field Is Nothing, box.Text, CStr(field.GetValue(box))))
-        Return "OK"
-    End Function
-
     Private Shared Function Schema(ByVal db As String) As String
         Return String.Join(vbLf, Query(db, "select sql from sqlite_master order by name").Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString()))
     End Function
@@ -106,16 +99,5 @@ Public Class OwnTests
             End Using
         End Using
     End Sub
-
-    Private Shared Function Query(ByVal db As String, ByVal sql As String) As DataTable
-        Dim table As New DataTable
-        Using con As New SqliteConnection("Data Source=" & db & ";FailIfMissing=True")
-            con.Open()
-            Using da As New SqliteDataAdapter(sql, con)
-                da.Fill(table)
-            End Using
-        End Using
-        Return table
-    End Function
 
 End Class

@@ -164,6 +164,37 @@ Friend Module Sample
         Return String.Join(" ", AllControls(form).OfType(Of Label).Select(Function(l) l.Text))
     End Function
 
+    ''' <summary>
+    ''' An answer for a message box: its text is noted and the button clicked. Nothing (wait) for
+    ''' a form that is no message box.
+    ''' </summary>
+    Friend Function Box(ByVal f As Form, ByVal messages As List(Of String), Optional ByVal button As String = "OK") As String
+        If f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) Is Nothing Then Return Nothing
+        messages.Add(FormText(f))
+        Return button
+    End Function
+
+    ''' <summary>An answer for the period dialog: November 2026, the sample month.</summary>
+    Friend Function Period(ByVal f As Form) As String
+        Dim d = TryCast(f, PmsPatch.Dialog)
+        If d Is Nothing Then Return Nothing
+        d.DTPicker1.Value = New Date(2026, 11, 1)
+        d.DTPicker2.Value = New Date(2026, 11, 30)
+        Return "OK"
+    End Function
+
+    ''' <summary>The rows a query gives on a sample database file, read directly with SQLite.</summary>
+    Friend Function Query(ByVal db As String, ByVal sql As String) As Data.DataTable
+        Dim table As New Data.DataTable
+        Using con As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & db & ";FailIfMissing=True")
+            con.Open()
+            Using da As New Mono.Data.Sqlite.SqliteDataAdapter(sql, con)
+                da.Fill(table)
+            End Using
+        End Using
+        Return table
+    End Function
+
     ''' <summary>A form's controls, nested ones included.</summary>
     Friend Function AllControls(ByVal parent As Control) As IEnumerable(Of Control)
         Dim list As New List(Of Control)

@@ -37,7 +37,7 @@ Public Class SettingsTests
         grid(0, 1).Value = True : grid(4, 1).Value = True : grid(6, 1).Value = True
         Dim code1 = CLng(grid(2, 0).Value), code2 = CLng(grid(2, 1).Value)
         form.Cb_AutoReport.Checked = True
-        Using New Sample.Answerer(Function(m) Answer(m, messages))
+        Using New Sample.Answerer(Function(m) Box(m, messages))
             Sample.Click(form, "Update Settings")
         End Using
         Assert.Empty(messages)
@@ -73,7 +73,7 @@ Public Class SettingsTests
 
         ' Saved again without Auto Report, the switch file goes.
         form.Cb_AutoReport.Checked = False
-        Using New Sample.Answerer(Function(m) Answer(m, messages))
+        Using New Sample.Answerer(Function(m) Box(m, messages))
             Sample.Click(form, "Update Settings")
         End Using
         Assert.Empty(messages)
@@ -95,7 +95,7 @@ Public Class SettingsTests
         form.TextBox5.Text = "STK9"
         form.optWeekly.Checked = True
         form.Cb_AutoReport.Checked = False
-        Using New Sample.Answerer(Function(m) Answer(m, messages), Function(m) Answer(m, messages), Function(m) Answer(m, messages))
+        Using New Sample.Answerer(Function(m) Box(m, messages), Function(m) Box(m, messages), Function(m) Box(m, messages))
             Sample.Click(form, "Update Settings")
             form.TextBox1.Text = "DEV9"
             form.optQuarterly.Checked = True
@@ -140,13 +140,6 @@ Public Class SettingsTests
         Return form
     End Function
 
-    ''' <summary>Notes the text of a message box (Mono draws it, no label holds it) and answers OK.</summary>
-    Private Shared Function Answer(ByVal box As Form, ByVal messages As List(Of String)) As String
-        Dim field = box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-        messages.Add(If(field Is Nothing, box.Text, CStr(field.GetValue(box))))
-        Return "OK"
-    End Function
-
     Private Shared Function Snapshot() As String
         Dim parts As New List(Of String)
         For Each t In {"ExportDetail_AI", "parameter2", "ExportDetail_AI_WithCompanyDetail"}
@@ -158,17 +151,6 @@ Public Class SettingsTests
             parts.Add("ArAi:" & String.Join("|", r.ItemArray))
         Next
         Return String.Join(vbLf, parts)
-    End Function
-
-    Private Shared Function Query(ByVal db As String, ByVal sql As String) As DataTable
-        Dim table As New DataTable
-        Using con As New SqliteConnection("Data Source=" & db & ";FailIfMissing=True")
-            con.Open()
-            Using da As New SqliteDataAdapter(sql, con)
-                da.Fill(table)
-            End Using
-        End Using
-        Return table
     End Function
 
 End Class

@@ -56,7 +56,7 @@ Public Class UploadTests
             Sample.Click(form, "...")
         End Using
         Assert.Equal(zip, form.TextBox4.Text)
-        Using New Sample.Answerer(Function(m) Answer(m, messages))
+        Using New Sample.Answerer(Function(m) Box(m, messages))
             Sample.Click(form, "Upload File")
         End Using
         Dim arrived = Stored().Except(before).ToList()
@@ -65,7 +65,7 @@ Public Class UploadTests
 
         ' With a wrong password the service's fault text shows and nothing is stored.
         form.TextBox3.Text = "wrong"
-        Using New Sample.Answerer(Function(m) Answer(m, messages))
+        Using New Sample.Answerer(Function(m) Box(m, messages))
             Sample.Click(form, "Upload File")
         End Using
         Assert.Equal({"File Uploaded Successfully.!", "Invalid Developer ID, User ID or Password."}, messages)
@@ -96,13 +96,6 @@ Public Class UploadTests
         Dim box = CType(GetType(FileDialog).GetField("fileNameComboBox", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dialog), ComboBox)
         box.Text = file
         Return "Open"
-    End Function
-
-    ''' <summary>Notes the text of a message box (Mono draws it, no label holds it) and answers OK.</summary>
-    Private Shared Function Answer(ByVal box As Form, ByVal messages As List(Of String)) As String
-        Dim field = box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-        messages.Add(If(field Is Nothing, box.Text, CStr(field.GetValue(box))))
-        Return "OK"
     End Function
 
 End Class
