@@ -40,7 +40,7 @@ Friend NotInheritable Class AioCdFormatGuard
             End If
 
             Dim salesStockLineCount As Integer = 0
-            ' Each check below is guarded by System.IO.File.Exists, so a file skipped as optional is also
+            ' Each check below is guarded by File.Exists, so a file skipped as optional is also
             ' skipped here.
             If System.IO.File.Exists(salesStockPath) Then
                 Dim salesStockLines() As String = System.IO.File.ReadAllLines(salesStockPath, Encoding.UTF8)
@@ -252,7 +252,7 @@ Friend NotInheritable Class AioCdFormatGuard
     End Function
 
     ''' <summary>
-    ''' A missing file passes when it is not required and is not counted. System.IO.File.Exists is False for a
+    ''' A missing file passes when it is not required and is not counted. File.Exists is False for a
     ''' null or empty path, so those end up here too.
     ''' </summary>
     Private Shared Function NormalizeIfSelected(ByVal filePath As String, _

@@ -389,7 +389,7 @@ Public Class FrmUpload
                 Next
             End Using
         Else
-            ' System.IO.File.Delete raises no error when the file is absent, and the folder was created
+            ' File.Delete raises no error when the file is absent, and the folder was created
             ' above.
             System.IO.File.Delete(settingsFile)
         End If
