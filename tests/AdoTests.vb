@@ -1,4 +1,3 @@
-Imports Mono.Data.Sqlite
 Imports PmsPatch
 
 ''' <summary>
@@ -32,20 +31,10 @@ Public Class AdoTests
     Public Sub DbopenAdoAddsABlankParameterRowWhenThereIsNone()
         Sample.Reset()
         Dim db = Path.Combine(Sample.Folder, "pms01.mdb")
-        Using con As New SqliteConnection("Data Source=" & db & ";FailIfMissing=True")
-            con.Open()
-            Using cmd As New SqliteCommand("delete from parameter", con)
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
+        Sample.Execute(db, "delete from parameter")
         Sample.OpenCompany()
 
-        Using con As New SqliteConnection("Data Source=" & db & ";FailIfMissing=True")
-            con.Open()
-            Using cmd As New SqliteCommand("select count(*) from parameter where fieldname is null", con)
-                Assert.Equal(1L, cmd.ExecuteScalar())
-            End Using
-        End Using
+        Assert.Equal(1L, Sample.Query(db, "select count(*) from parameter where fieldname is null").Rows(0)(0))
         Assert.Equal(1, Mytable328_.RecordCount)
     End Sub
 

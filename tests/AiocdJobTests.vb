@@ -1,7 +1,6 @@
 Imports System.Data
 Imports System.Reflection
 Imports System.Windows.Forms
-Imports Mono.Data.Sqlite
 Imports PmsPatch
 
 ''' <summary>
@@ -203,12 +202,7 @@ Public Class AiocdJobTests
     End Function
 
     Private Shared Function LastUpload(ByVal db As String) As Date
-        Using con As New SqliteConnection("Data Source=" & Path.Combine(Sample.Folder, db) & ";FailIfMissing=True")
-            con.Open()
-            Using cmd As New SqliteCommand("select LastUploadDateTime from ExportDetail_AI", con)
-                Return Convert.ToDateTime(cmd.ExecuteScalar())
-            End Using
-        End Using
+        Return Convert.ToDateTime(Sample.Query(Path.Combine(Sample.Folder, db), "select LastUploadDateTime from ExportDetail_AI").Rows(0)(0))
     End Function
 
 End Class

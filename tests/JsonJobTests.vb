@@ -1,5 +1,4 @@
 Imports System.Reflection
-Imports Mono.Data.Sqlite
 Imports System.Text.RegularExpressions
 Imports System.Threading
 Imports System.Windows.Forms
@@ -21,16 +20,9 @@ Public Class JsonJobTests
         Sample.EnsureService()
         Sample.OpenCompany()
         ' The settings row of the company database: vendor 1 with its three data sets, at the stand-in service.
-        Dim companyDb = "Data Source=" & System.IO.Path.Combine(Sample.Folder, "pms01.mdb") & ";FailIfMissing=True"
-        Using con As New SqliteConnection(companyDb)
-            con.Open()
-            Using cmd As New SqliteCommand("update ExportDetail_AI set Vendor = 1, DataListOfVendor = '1,2,3', SaleUrl = @sale, PurchaseUrl = @purchase, StockUrl = @stock", con)
-                cmd.Parameters.AddWithValue("@sale", "http://127.0.0.1:8765/json/sale")
-                cmd.Parameters.AddWithValue("@purchase", "http://127.0.0.1:8765/json/purchase")
-                cmd.Parameters.AddWithValue("@stock", "http://127.0.0.1:8765/json/stock")
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
+        Dim companyDb = System.IO.Path.Combine(Sample.Folder, "pms01.mdb")
+        Sample.Execute(companyDb, "update ExportDetail_AI set Vendor = 1, DataListOfVendor = '1,2,3', SaleUrl = @p0, PurchaseUrl = @p1, StockUrl = @p2",
+                       "http://127.0.0.1:8765/json/sale", "http://127.0.0.1:8765/json/purchase", "http://127.0.0.1:8765/json/stock")
         Dim folder = System.IO.Path.Combine(Sample.Folder, "OPERATION", "PMSPATCH", "ARTERIA")
         If Directory.Exists(folder) Then Directory.Delete(folder, True)
         Dim postedBefore = Directory.GetFiles(Sample.Received, "json_*")
@@ -71,12 +63,7 @@ Public Class JsonJobTests
         Assert.Equal({"113", "40"}, Values(json("StockItem_101"), "ClosingQuantity"))
         Assert.Equal({"59"}, Values(json("StockItem_102"), "ClosingQuantity"))
         ' The ticked codes are kept for the unattended runs.
-        Using con As New SqliteConnection(companyDb)
-            con.Open()
-            Using cmd As New SqliteCommand("select CompanyCodes from ExportDetail_AI", con)
-                Assert.Equal("101,102", CStr(cmd.ExecuteScalar()))
-            End Using
-        End Using
+        Assert.Equal("101,102", CStr(Sample.Query(companyDb, "select CompanyCodes from ExportDetail_AI").Rows(0)(0)))
 
         ' Each file reached the stand-in service at the URL of its data set.
         Dim posted = Directory.GetFiles(Sample.Received, "json_*").Except(postedBefore).ToList()

@@ -1,7 +1,6 @@
 Imports System.Data
 Imports System.Reflection
 Imports System.Windows.Forms
-Imports Mono.Data.Sqlite
 Imports PmsPatch
 
 ''' <summary>
@@ -91,13 +90,5 @@ Public Class OwnTests
         Return String.Join(vbLf, Query(db, "select sql from sqlite_master order by name").Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString()))
     End Function
 
-    Private Shared Sub Execute(ByVal db As String, ByVal sql As String)
-        Using con As New SqliteConnection("Data Source=" & db & ";FailIfMissing=True")
-            con.Open()
-            Using cmd As New SqliteCommand(sql, con)
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
-    End Sub
 
 End Class

@@ -186,13 +186,26 @@ Friend Module Sample
     ''' <summary>The rows a query gives on a sample database file, read directly with SQLite.</summary>
     Friend Function Query(ByVal db As String, ByVal sql As String) As Data.DataTable
         Dim table As New Data.DataTable
-        Using con As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & db & ";FailIfMissing=True")
-            con.Open()
-            Using da As New Mono.Data.Sqlite.SqliteDataAdapter(sql, con)
-                da.Fill(table)
-            End Using
+        Using con = Open(db), da As New Mono.Data.Sqlite.SqliteDataAdapter(sql, con)
+            da.Fill(table)
         End Using
         Return table
+    End Function
+
+    ''' <summary>Runs statements on a sample database file directly with SQLite; the values bind to @p0, @p1, ...</summary>
+    Friend Sub Execute(ByVal db As String, ByVal sql As String, ParamArray values() As Object)
+        Using con = Open(db), cmd As New Mono.Data.Sqlite.SqliteCommand(sql, con)
+            For i = 0 To values.Length - 1
+                cmd.Parameters.AddWithValue("@p" & i, values(i))
+            Next
+            cmd.ExecuteNonQuery()
+        End Using
+    End Sub
+
+    Private Function Open(ByVal db As String) As Mono.Data.Sqlite.SqliteConnection
+        Dim con As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & db & ";FailIfMissing=True")
+        con.Open()
+        Return con
     End Function
 
     ''' <summary>A form's controls, nested ones included.</summary>

@@ -1,7 +1,6 @@
 Imports System.Data
 Imports System.Reflection
 Imports System.Windows.Forms
-Imports Mono.Data.Sqlite
 Imports PmsPatch
 
 ''' <summary>

@@ -1,6 +1,5 @@
 Imports System.Reflection
 Imports System.Windows.Forms
-Imports Mono.Data.Sqlite
 Imports PmsPatch
 
 ''' <summary>
@@ -25,13 +24,7 @@ Public Class UploadTests
     <Fact>
     Public Sub UploadFileWithAWrongPasswordReturnsTheFaultText()
         Sample.Reset()
-        Using con As New SqliteConnection("Data Source=" & Path.Combine(Sample.Folder, "pms01.mdb") & ";FailIfMissing=True")
-            con.Open()
-            Using cmd As New SqliteCommand("update ExportDetail_AI set PasswordEX = @p", con)
-                cmd.Parameters.AddWithValue("@p", "wrong")
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
+        Sample.Execute(Path.Combine(Sample.Folder, "pms01.mdb"), "update ExportDetail_AI set PasswordEX = @p0", "wrong")
         Sample.OpenCompany()
         Sample.EnsureService()
         Dim before = Stored()

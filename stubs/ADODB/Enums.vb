@@ -4,7 +4,6 @@ Namespace Global.ADODB
 
     Public Enum CursorTypeEnum
         adOpenUnspecified = -1
-        adOpenForwardOnly = 0
         adOpenKeyset = 1
         adOpenDynamic = 2
         adOpenStatic = 3
@@ -12,9 +11,7 @@ Namespace Global.ADODB
 
     Public Enum LockTypeEnum
         adLockUnspecified = -1
-        adLockReadOnly = 1
         adLockPessimistic = 2
-        adLockOptimistic = 3
     End Enum
 
     Public Enum ObjectStateEnum
@@ -27,7 +24,6 @@ Namespace Global.ADODB
     End Enum
 
     Public Enum SearchDirectionEnum
-        adSearchBackward = -1
         adSearchForward = 1
     End Enum
 

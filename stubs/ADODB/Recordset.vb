@@ -106,25 +106,17 @@ Namespace Global.ADODB
             End Get
         End Property
 
-        Public ReadOnly Property BOF As Boolean
-            Get
-                Loaded()
-                Return Not justDeleted AndAlso (pos < 0 OrElse rows.Count = 0)
-            End Get
-        End Property
-
         Public ReadOnly Property RecordCount As Integer
             Get
                 Return Loaded().rows.Count
             End Get
         End Property
 
-        ''' <summary>1-based position of the current record; -2 at BOF, -3 at EOF (ADO's adPosBOF/adPosEOF).</summary>
+        ''' <summary>1-based position of the current record; -3 at EOF (ADO's adPosEOF).</summary>
         Public ReadOnly Property AbsolutePosition As Integer
             Get
                 Loaded()
                 If pos >= rows.Count Then Return -3
-                If pos < 0 Then Return -2
                 Return pos + 1
             End Get
         End Property
@@ -190,7 +182,7 @@ Namespace Global.ADODB
 
         Private Function Current() As DataRow
             Loaded()
-            If justDeleted OrElse pos < 0 OrElse pos >= rows.Count Then Throw New InvalidOperationException(NoCurrent)
+            If justDeleted OrElse pos >= rows.Count Then Throw New InvalidOperationException(NoCurrent)
             Return rows(pos)
         End Function
 
@@ -201,7 +193,6 @@ Namespace Global.ADODB
         ''' <summary>Sets a field of the current record; Update (or moving on) writes it.</summary>
         Friend Sub SetValue(ByVal c As DataColumn, ByVal value As Object)
             Dim row = Current()
-            If value IsNot Nothing AndAlso value IsNot DBNull.Value AndAlso c.DataType Is GetType(Date) AndAlso TypeOf value Is String Then value = CDate(value)
             row(c) = PmsPatch.JetEngine.ToType(value, c.DataType)
             If Not changed.Contains(c) Then changed.Add(c)
         End Sub
@@ -288,24 +279,18 @@ Namespace Global.ADODB
         End Property
 
         ''' <summary>
-        ''' Moves to the next record (from the current one, after SkipRecords) meeting the
-        ''' criteria ("col op value"); to EOF (or BOF searching backward) when there is none.
+        ''' Moves forward to the next record (from the current one, after SkipRecords) meeting the
+        ''' criteria ("col op value"); to EOF when there is none.
         ''' </summary>
         Public Sub Find(ByVal Criteria As String, Optional ByVal SkipRecords As Integer = 0, Optional ByVal SearchDirection As SearchDirectionEnum = SearchDirectionEnum.adSearchForward)
             Loaded()
             SaveChanges()
             Dim matches As New HashSet(Of DataRow)(data.Select(Criteria))
-            Dim step1 = If(SearchDirection = SearchDirectionEnum.adSearchBackward, -1, 1)
-            Dim i = pos + SkipRecords * step1
             justDeleted = False
-            While i >= 0 AndAlso i < rows.Count
-                If matches.Contains(rows(i)) Then
-                    pos = i
-                    Exit Sub
-                End If
-                i += step1
+            pos += SkipRecords
+            While pos < rows.Count AndAlso Not matches.Contains(rows(pos))
+                pos += 1
             End While
-            pos = If(step1 > 0, rows.Count, -1)
         End Sub
 
     End Class

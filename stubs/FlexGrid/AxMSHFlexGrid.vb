@@ -277,9 +277,7 @@ Namespace Global.AxMSHierarchicalFlexGridLib
             End Get
             Set(ByVal value As Image)
                 For Each cell In FillCells()
-                    Dim p = TryCast(cell.Tag, CellPic)
-                    If p Is Nothing Then p = New CellPic : cell.Tag = p
-                    p.Image = value
+                    PicOf(cell).Image = value
                     InvalidateCell(cell)
                 Next
             End Set
@@ -293,9 +291,7 @@ Namespace Global.AxMSHierarchicalFlexGridLib
             End Get
             Set(ByVal value As Short)
                 For Each cell In FillCells()
-                    Dim p = TryCast(cell.Tag, CellPic)
-                    If p Is Nothing Then p = New CellPic : cell.Tag = p
-                    p.Alignment = value
+                    PicOf(cell).Alignment = value
                     InvalidateCell(cell)
                 Next
             End Set
@@ -476,6 +472,12 @@ Namespace Global.AxMSHierarchicalFlexGridLib
                 list.Add(MyBase.Rows(curRow).Cells(curCol))
             End If
             Return list
+        End Function
+
+        ''' <summary>The picture settings a cell keeps in its Tag, made on first use.</summary>
+        Private Shared Function PicOf(ByVal cell As DataGridViewCell) As CellPic
+            If TypeOf cell.Tag IsNot CellPic Then cell.Tag = New CellPic
+            Return CType(cell.Tag, CellPic)
         End Function
 
         Private Shared Function ToAlignment(ByVal value As Short) As DataGridViewContentAlignment

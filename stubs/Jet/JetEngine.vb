@@ -168,7 +168,7 @@ Public Module JetEngine
             While reader.Read()
                 Dim values(reader.FieldCount - 1) As Object
                 For c = 0 To reader.FieldCount - 1
-                    values(c) = RawValue(reader, c, types(c))
+                    values(c) = reader.GetValue(c)
                 Next
                 rows.Add(values)
             End While
@@ -202,16 +202,6 @@ Public Module JetEngine
         table.EndLoadData()
         table.AcceptChanges()
         Return rows.Count
-    End Function
-
-    Private Function RawValue(ByVal reader As SqliteDataReader, ByVal c As Integer, ByVal t As Type) As Object
-        If reader.IsDBNull(c) Then Return DBNull.Value
-        If t Is GetType(Date) Then
-            Dim text = reader.GetValue(c)
-            If TypeOf text Is Date Then Return text
-            Return CDate(text)
-        End If
-        Return reader.GetValue(c)
     End Function
 
     Private Function ValueType(ByVal values As IEnumerable(Of Object)) As Type

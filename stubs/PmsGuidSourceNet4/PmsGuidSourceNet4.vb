@@ -5,15 +5,12 @@ Namespace Global.PmsGuidSourceNet4
 
     ''' <summary>The licence held for a company database: none.</summary>
     Public Class main
-        Private licenceNo As String = ""
-
         ''' <summary>Looks for the licence of the database open on the connection; finds none.</summary>
         Public Sub main(ByVal connection As Object)
-            licenceNo = ""
         End Sub
 
         Public Function getLicenceNo() As String
-            Return licenceNo
+            Return ""
         End Function
     End Class
 

@@ -128,22 +128,12 @@ Namespace Global.importExportpms.Models
                 Dim sold = Query(conn, "select sd.pno1, sd.batchno, sd.quantity + sd.freequantity as qty, sale.invdate as tdate" &
                                        " from (sale inner join saledetail as sd on sale.invno = sd.invno) inner join product on sd.pno1 = product.pno1 where", codes)
                 For Each b As DataRow In batches.Rows
-                    Dim inPeriodIn As Double = 0, inPeriodOut As Double = 0, closing As Double = 0
+                    Dim closing As Double = 0
                     For Each m As DataRow In opening.Rows
                         If SameBatch(m, b) Then closing += Val(m("qty").ToString())
                     Next
-                    For Each m As DataRow In bought.Rows
-                        If Not SameBatch(m, b) OrElse IsDBNull(m("tdate")) Then Continue For
-                        Dim d = Convert.ToDateTime(m("tdate")).Date
-                        If d <= toDate Then closing += Val(m("qty").ToString())
-                        If d >= fromDate AndAlso d <= toDate Then inPeriodIn += Val(m("qty").ToString())
-                    Next
-                    For Each m As DataRow In sold.Rows
-                        If Not SameBatch(m, b) OrElse IsDBNull(m("tdate")) Then Continue For
-                        Dim d = Convert.ToDateTime(m("tdate")).Date
-                        If d <= toDate Then closing -= Val(m("qty").ToString())
-                        If d >= fromDate AndAlso d <= toDate Then inPeriodOut += Val(m("qty").ToString())
-                    Next
+                    Dim inPeriodIn = Moved(bought, b, fromDate, toDate, 1, closing)
+                    Dim inPeriodOut = Moved(sold, b, fromDate, toDate, -1, closing)
                     If inPeriodIn = 0 AndAlso inPeriodOut = 0 AndAlso closing = 0 Then Continue For
                     list.Add(New Dictionary(Of String, Object) From {
                         {"CompanyCode", b("company")}, {"ProductCode", b("pno1")}, {"ProductName", b("pname")},
@@ -153,6 +143,21 @@ Namespace Global.importExportpms.Models
                 Next
             End Using
             Return list
+        End Function
+
+        ''' <summary>
+        ''' Adds a batch's movements (qty, tdate) up to toDate to closing, with the sign given, and
+        ''' returns the quantity moved inside the period.
+        ''' </summary>
+        Private Shared Function Moved(ByVal moves As DataTable, ByVal b As DataRow, ByVal fromDate As Date, ByVal toDate As Date, ByVal sign As Integer, ByRef closing As Double) As Double
+            Dim inPeriod As Double = 0
+            For Each m As DataRow In moves.Rows
+                If Not SameBatch(m, b) OrElse IsDBNull(m("tdate")) Then Continue For
+                Dim d = Convert.ToDateTime(m("tdate")).Date
+                If d <= toDate Then closing += sign * Val(m("qty").ToString())
+                If d >= fromDate AndAlso d <= toDate Then inPeriod += Val(m("qty").ToString())
+            Next
+            Return inPeriod
         End Function
 
         Private Shared Function SameBatch(ByVal a As DataRow, ByVal b As DataRow) As Boolean
