@@ -32,9 +32,9 @@ Public Class DbfJobTests
         Assert.Equal({"Sample Distributors|Pune|Maharashtra|01/11/2026|30/11/2026|4567"},
                      Rows(db.OpenRecordset("DIST_DTL", DAO.RecordsetTypeEnum.dbOpenDynaset), "dist_name", "city_name", "stat_name", "from_date", "to_date", "acode"))
         db.Close()
-        ' The name: Format(code, "0000") (Mono's Format gives "0000" for a text code), day 01,
-        ' day 30, ".", month 11, year digit 6; saved in the current folder.
-        Using zip = ZipFile.Read(Directory.GetFiles(Sample.Folder, "????0130.116.zip").Single())
+        ' The name: Format(code, "0000"), day 01, day 30, ".", month 11, year digit 6; saved in
+        ' the current folder.
+        Using zip = ZipFile.Read(Path.Combine(Sample.Folder, "45670130.116.zip"))
             Assert.Equal({"DIST_DTL.dbf", "SALE_DTL.dbf"}, zip.Entries.Select(Function(e) e.FileName).OrderBy(Function(n) n).ToArray())
         End Using
     End Sub

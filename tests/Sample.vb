@@ -61,18 +61,21 @@ Friend Module Sample
         End Get
     End Property
 
-    ''' <summary>Starts the stand-in web service once for the whole run.</summary>
+    ''' <summary>Starts the stand-in web service once for the whole run, with the sample's account.</summary>
     Friend Sub EnsureService()
         If serviceProcess IsNot Nothing AndAlso Not serviceProcess.HasExited Then Exit Sub
         Directory.CreateDirectory(Received)
         Dim exe = Path.Combine(Root, "stubs", "Service", "bin", "Debug", "net48", "PmsStubService.exe")
-        Dim info As New ProcessStartInfo("mono", """" & exe & """ """ & Received & """")
+        Dim info As New ProcessStartInfo("mono", """" & exe & """ """ & Received & """ 8765 PMSDEV:STK001:secret")
         info.UseShellExecute = False
         ' Its output is not the runner's, so the runner's pipe closes when the tests end.
         info.RedirectStandardOutput = True
         info.RedirectStandardError = True
         serviceProcess = Process.Start(info)
-        AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() If Not serviceProcess.HasExited Then serviceProcess.Kill()
+        ' Ended with the tests: the runner unloads their domain (ProcessExit alone is not raised there).
+        Dim stopService As EventHandler = Sub() If Not serviceProcess.HasExited Then serviceProcess.Kill()
+        AddHandler AppDomain.CurrentDomain.ProcessExit, stopService
+        AddHandler AppDomain.CurrentDomain.DomainUnload, stopService
         For i = 1 To 100
             Try
                 Using c As New Sockets.TcpClient("127.0.0.1", 8765)

@@ -15,7 +15,6 @@ cd "$out"
 set +e
 xvfb-run -a mono xunit.console.exe PmsPatch.Tests.dll -parallel none -noshadow "$@" 2>&1 | tee xunit.log
 rc=${PIPESTATUS[0]}
-pkill -f PmsStubService.exe || true
 # The closing line in the plain form: N passed, N failed.
 grep -o 'Total: [0-9]*, Errors: [0-9]*, Failed: [0-9]*, Skipped: [0-9]*' xunit.log | tail -1 |
     awk -F'[:,] *' '{print "tests: " $2-$4-$6-$8 " passed, " $4+$6 " failed, " $8 " skipped"}'

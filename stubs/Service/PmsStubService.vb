@@ -4,12 +4,13 @@
 ' It is a stand-in, not the real servers: an HttpListener on http://127.0.0.1:<port>/ that
 ' answers SOAP 1.1 the way the generated proxies send it.
 '   FileUploadDDP      saves the uploaded bytes in the store folder as
-'                      FileUploadDDP_<DeveloperID>_<UserID>_<time>.dat; unknown credentials
-'                      get a SOAP fault. The known pair: PMSDEV / STK001, password secret.
+'                      FileUploadDDP_<DeveloperID>_<UserID>_<time>.dat for the accounts it was
+'                      started with; any other credentials get a SOAP fault.
 '   asWSCheckServices  always answers FAILED (no licence is granted here).
 '   POST /json/<name>  the body is saved as json_<name>_<time>.json and a short text answered.
 ' Anything else gets a SOAP fault.
-' Run: mono PmsStubService.exe <storeFolder> [port]   (port 8765 by default)
+' Run: mono PmsStubService.exe <storeFolder> [port [developer:user:password ...]]
+'      (port 8765 by default; each account accepted by FileUploadDDP is one argument)
 Imports System.IO
 Imports System.Net
 Imports System.Text
@@ -18,18 +19,20 @@ Imports System.Xml.Linq
 Module PmsStubService
 
     Private store As String
+    Private ReadOnly accounts As New HashSet(Of String)
     Private ReadOnly Soap As XNamespace = "http://schemas.xmlsoap.org/soap/envelope/"
     Private ReadOnly Caldatra As XNamespace = "http://caldatra.com/"
     Private ReadOnly Tempuri As XNamespace = "http://tempuri.org/"
 
     Sub Main(ByVal args() As String)
         If args.Length < 1 Then
-            Console.Error.WriteLine("usage: PmsStubService.exe <storeFolder> [port]")
+            Console.Error.WriteLine("usage: PmsStubService.exe <storeFolder> [port [developer:user:password ...]]")
             Environment.Exit(2)
         End If
         store = Path.GetFullPath(args(0))
         Directory.CreateDirectory(store)
         Dim port = If(args.Length > 1, CInt(args(1)), 8765)
+        accounts.UnionWith(args.Skip(2))
         Dim listener As New HttpListener()
         listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
         listener.Start()
@@ -76,7 +79,7 @@ Module PmsStubService
         ElseIf call_.Name = Caldatra + "FileUploadDDP" AndAlso urlPath.Equals("/FileUploads.asmx", StringComparison.OrdinalIgnoreCase) Then
             Dim dev = Value(call_, Caldatra + "DeveloperID")
             Dim user = Value(call_, Caldatra + "UserID")
-            If dev <> "PMSDEV" OrElse user <> "STK001" OrElse Value(call_, Caldatra + "Password") <> "secret" Then
+            If Not accounts.Contains(dev & ":" & user & ":" & Value(call_, Caldatra + "Password")) Then
                 Fault(context, "soap:Server", "Invalid Developer ID, User ID or Password.")
                 Exit Sub
             End If

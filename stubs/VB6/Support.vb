@@ -14,9 +14,9 @@ Namespace Global.Microsoft.VisualBasic.Compatibility.VB6
             End If
         End Sub
 
-        ''' <summary>VB6's Format: the expression formatted by the format expression.</summary>
+        ''' <summary>VB6's Format: the expression formatted by the format expression (the program's Format stand-in).</summary>
         Public Function Format(ByVal Expression As Object, Optional ByVal Style As String = "") As String
-            Return Microsoft.VisualBasic.Strings.Format(Expression, Style)
+            Return Global.PmsPatch.VisualBasicStrings.Format(Expression, Style)
         End Function
 
     End Module
