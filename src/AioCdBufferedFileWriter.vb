@@ -1,5 +1,6 @@
 Imports System.Collections.Generic
 Imports System.IO
+Imports System.Runtime.ExceptionServices
 Imports System.Text
 
 Module AioCdBufferedFileWriter
@@ -34,14 +35,20 @@ Module AioCdBufferedFileWriter
 
     Friend Sub CloseAll()
         SyncLock writerLock
+            Dim firstError As Exception = Nothing
             For Each writer In writers.Values
                 Try
-                    writer.Flush()
-                Finally
-                    writer.Dispose()
+                    Try
+                        writer.Flush()
+                    Finally
+                        writer.Dispose()
+                    End Try
+                Catch ex As Exception
+                    If firstError Is Nothing Then firstError = ex
                 End Try
             Next
             writers.Clear()
+            If firstError IsNot Nothing Then ExceptionDispatchInfo.Capture(firstError).Throw()
         End SyncLock
     End Sub
 
