@@ -156,7 +156,7 @@ Module AutoUploadDiagnostics
                 " | DetailStage=" & CleanText(stage) &
                 " | " & CleanText(message) & Environment.NewLine
 
-            ErrorLogRotator.AppendAllText(GetTraceFilePath(), line)
+            ErrorLogRotator.AppendExistingText(GetHumanTraceFilePath(), line)
         Catch
         End Try
     End Sub
