@@ -229,6 +229,7 @@ Friend Class CompFilesSh
 
         mtable = New OleDb.OleDbDataAdapter(Cmd1, MyConnection)
         mtable.Fill(dt)
+        MyConnection.Close()
 
 
         If dt.Rows.Count > 0 Then
@@ -277,7 +278,7 @@ Err_Handler:
         Str2 = Microsoft.VisualBasic.Right(st1.ToString, 8)
         T = ""
         For Each sf In st1.GetFrames
-            T = sf.GetMethod.Name & vbCrLf
+            T = T & sf.GetMethod.Name & vbCrLf
         Next
         ' Lock errors are logged, then after a 2 second wait the failing statement is retried.
         ' This repeats for as long as the lock lasts. Other errors are logged and loading
