@@ -3,9 +3,8 @@ Imports Microsoft.VisualBasic.Compatibility
 
 Partial Module Module17
     Public Sub OpenTableAIOCD_old()
-        ' With errors resumed, a failing query, Seek or field write does not stop the run, and the
-        ' Err1 handler below is not reached.
-        On Error Resume Next
+        ' A failing query, Seek or field write goes to the Err1 handler below.
+        On Error GoTo Err1
         Dim ContStock, retqty, salerate, bonqty, dcp, stx, stxp, stx1, stx2, cldate, batch, dtc, dcr, op, cl, party1, pname, shell1, r As Object
         Dim shell11, idx, pno, taxp, debitop, freeqty, delsql, mastname, partyrs, mytable60, shellcmd As Object
         Dim acode As Object
@@ -57,6 +56,7 @@ Partial Module Module17
 
         ' The dialog is modal, so the selections in List1 are complete when the loop below reads
         ' them.
+        partyrs.Close()
         VB6.ShowForm(CustomParty, 1)
 
         ' The company filters below read dinteger from temp, so temp is emptied before the
@@ -72,11 +72,13 @@ Partial Module Module17
 
             If CustomParty.List1.GetSelected(idx) Then
 
-                Mytable334.AddNew()
                 Mytable3.Seek("=", CustomParty.List1.Items.Item(idx))
-                Mytable334.Fields("dinteger").Value = Mytable3.Fields("pcode").Value 'VB 2005
-                Mytable334.Update()
-                shell11 = shell11 + 1
+                If Not Mytable3.NoMatch Then
+                    Mytable334.AddNew()
+                    Mytable334.Fields("dinteger").Value = Mytable3.Fields("pcode").Value 'VB 2005
+                    Mytable334.Update()
+                    shell11 = shell11 + 1
+                End If
             End If
             idx = idx + 1
         End While
@@ -104,8 +106,8 @@ Partial Module Module17
         mytable11.Fields("dist_name").Value = mytable60.Fields("name").Value 'VB 2005
         mytable11.Fields("city_name").Value = mytable60.Fields("city").Value 'VB 2005
         mytable11.Fields("stat_name").Value = mytable60.Fields("STATE").Value 'VB 2005
-        mytable11.Fields("from_date").Value = Format(cdt1, "DD/MM/YYYY") 'VB 2005
-        mytable11.Fields("to_date").Value = Format(cdt2, "DD/MM/YYYY") 'VB 2005
+        mytable11.Fields("from_date").Value = Format(cdt1, "dd/MM/yyyy") 'VB 2005
+        mytable11.Fields("to_date").Value = Format(cdt2, "dd/MM/yyyy") 'VB 2005
         mytable11.Fields("acode").Value = acode
         mytable11.Update()
         ' The Mid slices assume the date's text form is DD/MM/YYYY. Jet date literals are read
@@ -134,59 +136,75 @@ Partial Module Module17
             ' Example: pack1 10 and pack2 15 give "10x15".
             mytable1.Fields("pack_size").Value = LTrim(Str(products.Fields("pack1").Value)) + "x" + LTrim(Str(products.Fields("pack2").Value)) 'VB 2005
             ' trans_date uses a two-digit year, while from_date and to_date use four digits.
-            mytable1.Fields("trans_date").Value = Format(cdt2, "DD/MM/YY") 'VB 2005
+            mytable1.Fields("trans_date").Value = Format(cdt2, "dd/MM/yy") 'VB 2005
             r = db.OpenRecordset("select sum(quantity) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "# and #" + Mid(cdt2, 4, 2) + "-" + Mid(cdt2, 1, 2) + "-" + Mid(cdt2, 7, 4) + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
             ' SUM over no matching rows gives Null, so a product with no sales in the range gets
             ' 0.
-            If IsDBNull(r.qt1) <> True Then ContStock = r.qt1 Else ContStock = 0
+            If IsDBNull(r.Fields("qt1").Value) <> True Then ContStock = r.Fields("qt1").Value Else ContStock = 0
+            r.Close()
             mytable1.Fields("sale_Qty").Value = ContStock
             r = db.OpenRecordset("select sum(freequantity) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "# and #" + Mid(cdt2, 4, 2) + "-" + Mid(cdt2, 1, 2) + "-" + Mid(cdt2, 7, 4) + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
-            If IsDBNull(r.qt1) <> True Then retqty = r.qt1 Else retqty = 0
+            If IsDBNull(r.Fields("qt1").Value) <> True Then retqty = r.Fields("qt1").Value Else retqty = 0
+            r.Close()
             mytable1.Fields("bon_qty").Value = retqty
             ' The highest discount percent, discount amount and rate in the period are reported,
             ' not totals.
             r = db.OpenRecordset("select max(discountper) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "# and #" + Mid(cdt2, 4, 2) + "-" + Mid(cdt2, 1, 2) + "-" + Mid(cdt2, 7, 4) + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
-            If IsDBNull(r.qt1) <> True Then bonqty = r.qt1 Else bonqty = 0
+            If IsDBNull(r.Fields("qt1").Value) <> True Then bonqty = r.Fields("qt1").Value Else bonqty = 0
+            r.Close()
             mytable1.Fields("Dis_perc").Value = bonqty
             r = db.OpenRecordset("select max(discount) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "# and #" + Mid(cdt2, 4, 2) + "-" + Mid(cdt2, 1, 2) + "-" + Mid(cdt2, 7, 4) + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
-            If IsDBNull(r.qt1) <> True Then salerate = r.qt1 Else salerate = 0
+            If IsDBNull(r.Fields("qt1").Value) <> True Then salerate = r.Fields("qt1").Value Else salerate = 0
+            r.Close()
             mytable1.Fields("Dis_Amt").Value = salerate
             r = db.OpenRecordset("select max(rate) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "# and #" + Mid(cdt2, 4, 2) + "-" + Mid(cdt2, 1, 2) + "-" + Mid(cdt2, 7, 4) + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
-            If IsDBNull(r.qt1) <> True Then dcp = r.qt1 Else dcp = 0
+            If IsDBNull(r.Fields("qt1").Value) <> True Then dcp = r.Fields("qt1").Value Else dcp = 0
+            r.Close()
             mytable1.Fields("Spr_ptr").Value = dcp
             r = db.OpenRecordset("select distinct taxper from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "# and #" + Mid(cdt2, 4, 2) + "-" + Mid(cdt2, 1, 2) + "-" + Mid(cdt2, 7, 4) + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
             ' Only the first distinct tax code found for the product is used to look up the
             ' percentage.
             taxp = r.Fields("taxper").Value
+            r.Close()
             Mytable70.Seek("=", taxp)
-            mytable1.Fields("Stax_perc").Value = Mytable70.Fields("percent").Value 'VB 2005
+            If Not Mytable70.NoMatch Then mytable1.Fields("Stax_perc").Value = Mytable70.Fields("percent").Value 'VB 2005
 
 
             r = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".creditdetail where creditno in (select credit.creditno from " & FILE & ".credit where creditdate between #" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "# and #" + Mid(cdt2, 4, 2) + "-" + Mid(cdt2, 1, 2) + "-" + Mid(cdt2, 7, 4) + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
-            If IsDBNull(r.qt1) <> True Then stx = r.qt1 Else stx = 0
+            If IsDBNull(r.Fields("qt1").Value) <> True Then stx = r.Fields("qt1").Value Else stx = 0
+            r.Close()
             r = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".salesreturndetail where creditno in (select sale.invno from " & FILE & ".sale where invdate between #" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "# and #" + Mid(cdt2, 4, 2) + "-" + Mid(cdt2, 1, 2) + "-" + Mid(cdt2, 7, 4) + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
             ' Sales returns are added to the credit-note returns only when the sum is not Null, so
             ' stx keeps the credit total alone otherwise.
-            If IsDBNull(r.qt1) <> True Then stx = stx + r.qt1
+            If IsDBNull(r.Fields("qt1").Value) <> True Then stx = stx + r.Fields("qt1").Value
+            r.Close()
             mytable1.Fields("sret_qty").Value = stx
             r = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".debitdetail where creditno in (select debit.creditno from " & FILE & ".debit where creditdate between #" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "# and #" + Mid(cdt2, 4, 2) + "-" + Mid(cdt2, 1, 2) + "-" + Mid(cdt2, 7, 4) + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
-            If IsDBNull(r.qt1) <> True Then stx1 = r.qt1 Else stx1 = 0
+            If IsDBNull(r.Fields("qt1").Value) <> True Then stx1 = r.Fields("qt1").Value Else stx1 = 0
+            r.Close()
             r = db.OpenRecordset("select sum(qtybilled+qtyfree) as qt1 from " & FILE & ".purchasedetail where sno in (select purchase.sno from " & FILE & ".purchase where sdate between #" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "# and #" + Mid(cdt2, 4, 2) + "-" + Mid(cdt2, 1, 2) + "-" + Mid(cdt2, 7, 4) + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
-            If IsDBNull(r.qt1) <> True Then stx2 = r.qt1 Else stx2 = 0
+            If IsDBNull(r.Fields("qt1").Value) <> True Then stx2 = r.Fields("qt1").Value Else stx2 = 0
+            r.Close()
             ' The queries from here to freeqty cover only dates before cdt1 and feed the opening
             ' balance.
             r = db.OpenRecordset("select sum(qtybilled+qtyfree) as qt1 from " & FILE & ".purchasedetail where sno in (select purchase.sno from " & FILE & ".purchase where sdate <#" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "#) And pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
-            If IsDBNull(r.qt1) <> True Then stxp = r.qt1 Else stxp = 0
+            If IsDBNull(r.Fields("qt1").Value) <> True Then stxp = r.Fields("qt1").Value Else stxp = 0
+            r.Close()
             r = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".debitdetail where creditno in (select debit.creditno from " & FILE & ".debit where creditdate <#" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
-            If IsDBNull(r.qt1) <> True Then debitop = r.qt1 Else debitop = 0
+            If IsDBNull(r.Fields("qt1").Value) <> True Then debitop = r.Fields("qt1").Value Else debitop = 0
+            r.Close()
             r = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".creditdetail where creditno in (select credit.creditno from " & FILE & ".credit where creditdate <#" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
-            If IsDBNull(r.qt1) <> True Then dtc = r.qt1 Else dtc = 0
+            If IsDBNull(r.Fields("qt1").Value) <> True Then dtc = r.Fields("qt1").Value Else dtc = 0
+            r.Close()
             r = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".salesreturndetail where creditno in (select sale.invno from " & FILE & ".sale where invdate < #" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
-            If IsDBNull(r.qt1) <> True Then dtc = dtc + r.qt1
+            If IsDBNull(r.Fields("qt1").Value) <> True Then dtc = dtc + r.Fields("qt1").Value
+            r.Close()
             r = db.OpenRecordset("select sum(quantity) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate < #" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
-            If IsDBNull(r.qt1) <> True Then cldate = r.qt1 Else cldate = 0
+            If IsDBNull(r.Fields("qt1").Value) <> True Then cldate = r.Fields("qt1").Value Else cldate = 0
+            r.Close()
             r = db.OpenRecordset("select sum(freequantity) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate < #" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
-            If IsDBNull(r.qt1) <> True Then freeqty = r.qt1 Else freeqty = 0
+            If IsDBNull(r.Fields("qt1").Value) <> True Then freeqty = r.Fields("qt1").Value Else freeqty = 0
+            r.Close()
             op = 0
             cl = 0
             ' Worked example: 100 bought, 5 returned, 10 debited, 60 sold and 5 given free before
@@ -199,13 +217,16 @@ Partial Module Module17
             mytable1.Fields("op_bal").Value = op
             mytable1.Fields("cl_bal").Value = cl
             mytable1.Fields("acode").Value = acode
-            mytable1.Fields("from_date").Value = Format(cdt1, "DD/MM/YYYY") 'VB 2005
-            mytable1.Fields("to_date").Value = Format(cdt2, "DD/MM/YYYY") 'VB 2005
+            mytable1.Fields("from_date").Value = Format(cdt1, "dd/MM/yyyy") 'VB 2005
+            mytable1.Fields("to_date").Value = Format(cdt2, "dd/MM/yyyy") 'VB 2005
             mytable1.Update()
             products.MoveNext()
         End While
 
 
+        products.Close()
+        opdate.Close()
+        dcr.Close()
         party3.Close()
 
         MsgBox("Import Completed", MsgBoxStyle.Information)
