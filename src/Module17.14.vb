@@ -20,7 +20,7 @@ Partial Module Module17
 
         ' These are untyped, so a variable can change kind during the run; rs is both the
         ' per-product batch counter and part of the progress text.
-        Dim msg, n, j, Q, x, ds, rs, ms, ks, mnos, pnos, bhnos, dc, mfr, p1, p2, pr, nitem, cbhno, ind, mnos1, gno, p20
+        Dim msg, n, j, Q, x, ds, rs, ms, ks, mnos, pnos, bhnos, dc, mfr, p1, p2, pr, nitem, cbhno, ind, mnos1, gno, p20, firstpno
 
 13:     msg = MsgBox("Convert Data ? ", MsgBoxStyle.Information + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2)
 
@@ -62,6 +62,7 @@ Partial Module Module17
 62:         A = mytemp.Fields("sn").Value + 1
 
         End If
+        firstpno = A
 
 66:     Dim cocode
 
@@ -82,15 +83,17 @@ Partial Module Module17
 
 79:         gd.MoveFirst()
 
+        pnos = 11
+
 81:         If Mytable3.RecordCount > 0 Then
 
 84:             Dim gsz
 
 86:             gsz = db.OpenRecordset("select max(party.pcode) as ptot from " & FILE & ".party", DAO.RecordsetTypeEnum.dbOpenDynaset)
 
-88:             If Not IsDBNull(gsz.ptot) Then
+88:             If Not IsDBNull(gsz.Fields("ptot").Value) Then
 
-90:                 pnos = gsz.ptot
+90:                 pnos = gsz.Fields("ptot").Value
 
             Else
 
@@ -160,13 +163,13 @@ Partial Module Module17
 
 198:                                             grp = db.OpenRecordset("select max(group.gno) as gno from " & FILE & ".group", DAO.RecordsetTypeEnum.dbOpenDynaset)
 
-200:                                             If IsDBNull(grp.gno) Then
+200:                                             If IsDBNull(grp.Fields("gno").Value) Then
 
 202:                                                 gno = 1
 
                                             Else
 
-206:                                                 gno = grp.gno + 1
+206:                                                 gno = grp.Fields("gno").Value + 1
 
                                             End If
 
@@ -263,8 +266,8 @@ Partial Module Module17
 324:     Wait.ProgressBar1.Maximum = 100
 325:     Wait.Command1.Text = "PROCESSING ! PLEASE WAIT .........."
 
-        ' Phase two uses gs1 and gd1. gs1 holds current products whose name matches a source
-        ' product that has at least one batch row; the source tables are reached through an IN
+        ' Phase two uses gs1 and gd1. gs1 holds the products added above whose name matches a
+        ' source product that has at least one batch row; the source tables are reached through an IN
         ' clause with a quoted dBASE IV connect string, which replaces A's earlier role as the
         ' product counter. Batches are joined by product name, not code, so every source code
         ' sharing that name puts its batches under one pno1; single quotes in the name are doubled
@@ -276,7 +279,7 @@ Partial Module Module17
 
 327:     A = Chr(34) + Dirname + Chr(34) + " " + Chr(34) + "dBASE IV;" + Chr(34)
 
-329:     gs1 = db.OpenRecordset("select product.* from " & FILE & ".product where pname in (select " + Product + ".pdname  from " + Product + " IN " + A + " where pdcode in (select " + Batch + ".bhpdcode from " + Batch + " in " + A + "))")
+329:     gs1 = db.OpenRecordset("select product.* from " & FILE & ".product where product.pno1 >= " & firstpno & " and pname in (select " + Product + ".pdname  from " + Product + " IN " + A + " where pdcode in (select " + Batch + ".bhpdcode from " + Batch + " in " + A + "))")
 
 331:     gs1.MoveFirst()
 
@@ -340,6 +343,8 @@ Partial Module Module17
 
         End If
 
+        gd1.Close()
+
 494:         If n = 1 Then
 
 496:             gs1.Edit()
@@ -368,9 +373,9 @@ Partial Module Module17
 
 530:         gsz = db.OpenRecordset("select max(party.pcode) as ptot from " & FILE & ".party", DAO.RecordsetTypeEnum.dbOpenDynaset)
 
-532:         If Not IsDBNull(gsz.ptot) Then
+532:         If Not IsDBNull(gsz.Fields("ptot").Value) Then
 
-534:             pnos = gsz.ptot
+534:             pnos = gsz.Fields("ptot").Value
 
         Else
 
@@ -423,9 +428,15 @@ Partial Module Module17
 
         End If
 
+        gd2.Close()
+
 597:         MsgBox("Party Completed")
 
     End If
+
+    gs.Close()
+    gd.Close()
+    dbase.Close()
 
 601:     Mytable7.Index = "group1"
 
