@@ -28,6 +28,8 @@ Partial Module Module17
 		Dim dpx As Object
 		Dim bno As Object
 		Dim bname As String
+		Dim lastb As String
+		Dim firstpno As Object
 		Dim db As DAO.Database
 		Dim rs1 As DAO.Recordset
 		Dim rs2 As DAO.Recordset
@@ -44,7 +46,10 @@ Partial Module Module17
 		If MSG9 = MsgBoxResult.No Then Exit Sub
 		mytable7.Index = "group2"
 		ACT = InputBox("Enter Directory Name", "", "")
-		If ACT = "" Then Exit Sub
+		If ACT = "" Then
+			mytable7.Index = "group1"
+			Exit Sub
+		End If
 		' A folder opened with the dBASE IV connect string acts as a database whose tables are the
 		' .dbf files in it.
 		db = DAODBEngine_definst.Workspaces(0).OpenDatabase(ACT, False, False, "dbase IV;")
@@ -52,11 +57,11 @@ Partial Module Module17
 		stock99 = "stock99"
 		head = "head"
 		cumpany = "company"
-		rs1 = db.OpenRecordset("select item.* from item order by mfgby", DAO.RecordsetTypeEnum.dbOpenDynaset)
-		MsgBox(rs1.RecordCount)
 		' Blank manufacturers are all renamed GENERAL, so they share a single party.
 		firm = "update item set mfgby = 'GENERAL' WHERE len(ltrim(rtrim(mfgby))) = 0 "
 		db.Execute(firm)
+		rs1 = db.OpenRecordset("select item.* from item order by mfgby", DAO.RecordsetTypeEnum.dbOpenDynaset)
+		MsgBox(rs1.RecordCount)
 		' New product numbers continue from the current maximum pno1, or start at 1 when product
 		' is empty.
 		mytemp = Module1.db.OpenRecordset("select max(product.pno1) as sn from " & FILE & ".product ", DAO.RecordsetTypeEnum.dbOpenDynaset)
@@ -65,6 +70,7 @@ Partial Module Module17
         Else
             PCODE = mytemp.Fields("sn").Value + 1
         End If
+        firstpno = PCODE
         CCNT = 1
 
         ' Party codes are incremented before use, so with an empty party table the first new code
@@ -75,6 +81,7 @@ Partial Module Module17
         Else
             accity = 11
         End If
+        If rs1.RecordCount > 0 Then rs1.MoveLast()
         If rs1.RecordCount > 0 Then rs1.MoveFirst()
         Wait.Show()
         Wait.ProgressBar1.Minimum = 0
@@ -151,7 +158,7 @@ Partial Module Module17
 
         PCODE = Chr(34) & ACT & Chr(34) & " " & Chr(34) & "dBASE IV;" & Chr(34)
         rs2 = Nothing
-        rs2 = Module1.db.OpenRecordset("select product.* from " & FILE & ".product", DAO.RecordsetTypeEnum.dbOpenDynaset)
+        rs2 = Module1.db.OpenRecordset("select product.* from " & FILE & ".product where product.pno1 >= " & firstpno, DAO.RecordsetTypeEnum.dbOpenDynaset)
         rs2.MoveFirst()
         Do While rs2.EOF = False
             Wait.ProgressBar1.Value = rs2.PercentPosition
@@ -165,6 +172,7 @@ Partial Module Module17
             If rs3.RecordCount > 0 Then rs3.MoveFirst()
             bcnt = 0
             bname = ""
+            lastb = ""
             Do While rs3.EOF = False
                 ' Balance is receipts minus issues. For example, op 10 + rp 0 + rcv 5 - (ip 3 + tr
                 ' 2) = 10.
@@ -177,11 +185,12 @@ Partial Module Module17
                     ' Two consecutive rows with the same batch number are told apart by a trailing
                     ' dot. For example, B1 followed by B1 becomes "B1" and "B1.". This depends on
                     ' the query ordering by batchno.
-                    If bname = rs3.Fields("batchno").Value Then
+                    If lastb = rs3.Fields("batchno").Value Then
                         bname = bname & "."
                     Else
                         bname = rs3.Fields("batchno").Value
                     End If
+                    lastb = rs3.Fields("batchno").Value
                     ' Rows with a blank batch number are skipped and do not advance bcnt.
                     If Len(LTrim(RTrim(bname))) = 0 Then GoTo DAO1
                     MYTABLE2.Fields("expdate").Value = rs3.Fields("exp_date").Value
@@ -287,7 +296,7 @@ DAO2:
         End If
         vdate = InputBox("Enter Customer Code", "", "")
         If vdate <> "" Then
-            rs4 = db.OpenRecordset("select " & head & ".* from " & head & " where actype = '" & Replace(LTrim(RTrim(CStr(vdate))), "'", "''") & " 'order by acname", DAO.RecordsetTypeEnum.dbOpenDynaset)
+            rs4 = db.OpenRecordset("select " & head & ".* from " & head & " where actype = '" & Replace(LTrim(RTrim(CStr(vdate))), "'", "''") & "' order by acname", DAO.RecordsetTypeEnum.dbOpenDynaset)
             If rs4.RecordCount > 0 Then
                 rs4.MoveFirst()
                 Do While rs4.EOF = False
@@ -320,6 +329,7 @@ DAO2:
             End If
             MsgBox("Party Completed")
         End If
+        db.Close()
         ' This restores the index that was switched to group2 at the start.
         mytable7.Index = "group1"
         Exit Sub
