@@ -39,6 +39,7 @@ Partial Module Module17
         Dim mst3_new2 As DAO.Recordset, mst35 As DAO.Recordset, mst2_new As DAO.Recordset, mst2_new1 As DAO.Recordset, mst2_new2 As DAO.Recordset
         Dim mst34 As DAO.Recordset, mst21 As DAO.Recordset, mst111 As DAO.Recordset, mst201 As DAO.Recordset
         Dim olddb As DAO.Database, rst As DAO.Recordset, rno1 As Object, notused As Object
+        Dim firstpno As Object, lastbatch As String
 
 
         ch = MsgBox("  Convert Data From  " & vbCr & " Old Application ? ", MsgBoxStyle.YesNo Or MsgBoxStyle.Information Or MsgBoxStyle.DefaultButton2)
@@ -49,7 +50,7 @@ Partial Module Module17
 
 
         temp_name = InputBox("Enter Directory Name", "")
-        If temp_name = "" Then Exit Sub
+        If temp_name = "" Then GoTo Lbl1
 
         ' The chosen directory is opened as a FoxPro 2.5 database, so each table file in it is
         ' read as a table of the same name.
@@ -61,11 +62,11 @@ Partial Module Module17
 
         ' Rows are sorted by comp so that all products of one manufacturer come together; the name
         ' check in the loop depends on this order.
-        mst9a = olddb.OpenRecordset("select prodmast.* from prodmast order by comp")
-        MsgBox(mst9a.RecordCount)
         ' Blank manufacturer names in the source are changed to GENERAL.
         yr2_sql = "update prodmast set comp = 'GENERAL' WHERE len(ltrim(rtrim(comp))) = 0 "
         olddb.Execute(yr2_sql)
+        mst9a = olddb.OpenRecordset("select prodmast.* from prodmast order by comp")
+        MsgBox(mst9a.RecordCount)
 
         '  product
 
@@ -77,18 +78,20 @@ Partial Module Module17
         Else
             rno1 = mytemp.Fields("sn").Value + 1
         End If
+        firstpno = rno1
 
         'company
         cnt = 1
         ptotsundry = db.OpenRecordset("select max(party.pcode) as ptot from " & FILE & ".party")
         ' Party codes continue after the highest existing pcode; with no parties the first new
         ' code is 12.
-        If IsDBNull(ptotsundry.ptot) = False Then
-            ptot = ptotsundry.ptot
+        If IsDBNull(ptotsundry.Fields("ptot").Value) = False Then
+            ptot = ptotsundry.Fields("ptot").Value
         Else
             ptot = 11
         End If
 
+        If mst9a.RecordCount > 0 Then mst9a.MoveLast()
         If mst9a.RecordCount > 0 Then mst9a.MoveFirst()
         Wait.Show()
         With Wait.ProgressBar1
@@ -168,7 +171,7 @@ Partial Module Module17
 
         rno1 = Chr(34) + temp_name + Chr(34) + " " + Chr(34) + "dBASE IV;" + Chr(34)
         rst = Nothing
-        rst = db.OpenRecordset("select product.* from " & FILE & ".product")
+        rst = db.OpenRecordset("select product.* from " & FILE & ".product where product.pno1 >= " & firstpno)
         rst.MoveFirst()
         While rst.EOF <> True
             With Wait.ProgressBar1
@@ -189,6 +192,7 @@ Partial Module Module17
             ' 0, 1, 2 and so on.
             notused = 0
             batch = ""
+            lastbatch = ""
             Do While rec2.EOF <> True
                 iqty = rec2.Fields("bal_qty").Value
                 ' On this pass only batches with a positive balance are imported.
@@ -198,11 +202,12 @@ Partial Module Module17
                     Mytable2.Fields("pno2").Value = notused
                     ' A batch number repeated right after itself gets a trailing dot so the two
                     ' stay apart. For example, "B1", "B1" becomes "B1", "B1.".
-                    If batch = rec2.Fields("batch").Value Then
+                    If lastbatch = rec2.Fields("batch").Value Then
                         batch = batch & "."
                     Else
                         batch = rec2.Fields("batch").Value
                     End If
+                    lastbatch = rec2.Fields("batch").Value
                     If Len(LTrim(RTrim(batch))) = 0 Then
                         GoTo lbl0
                     Else
@@ -309,8 +314,8 @@ lbl0:
             ' The customer codes continue after the manufacturer accounts added above; with no
             ' parties the first customer code is 12.
             ptotsundry = db.OpenRecordset("select max(party.pcode) as ptot from " & FILE & ".party")
-            If IsDBNull(ptotsundry.ptot) = False Then
-                stcv = ptotsundry.ptot
+            If IsDBNull(ptotsundry.Fields("ptot").Value) = False Then
+                stcv = ptotsundry.Fields("ptot").Value
             Else
                 stcv = 11
             End If
@@ -348,6 +353,7 @@ lbl0:
 
 Lbl1:
         Mytable7.Index = "group1"
+        If Not olddb Is Nothing Then olddb.Close()
         Exit Sub
 lbl:
         MsgBox(Err.Description)
