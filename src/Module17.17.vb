@@ -7,7 +7,7 @@ Partial Module Module17
         On Error Resume Next
         Dim bas As DAO.Database
         Dim ms, rsmast, grp, rsitem, item As DAO.Recordset
-        Dim ms1, sn, sn1, sn2, sn3, name As Object
+        Dim ms1, sn, sn1, sn2, sn3, name, firstpno As Object
         Dim place, a2, a3, big, d2, item1, package1, rsname As Object
         Dim rsimast, rsstock, rsfamas, rspgroup As Object
         Dim ans, Opening, esale, pq, mq, sq As Object
@@ -36,8 +36,9 @@ Partial Module Module17
         Else
             sn1 = mytemp.Fields("sn").Value + 1
         End If
+        firstpno = sn1
         sn = 1
-        ms = db.OpenRecordset("Select max(group.gno) As sn from " & FILE & ".gno ", DAO.RecordsetTypeEnum.dbOpenDynaset)
+        ms = db.OpenRecordset("Select max(group.gno) As sn from " & FILE & ".group ", DAO.RecordsetTypeEnum.dbOpenDynaset)
         If IsDBNull(ms.Fields("sn").Value) Then
             sn3 = 1
         Else
@@ -55,12 +56,13 @@ Partial Module Module17
         Wait.Command1.Text = "PROCESSING ! PLEASE WAIT .........."
         If grp.RecordCount > 0 Then
             grp.MoveFirst()
+            sn2 = 11
             If Mytable3.RecordCount > 0 Then
                 ' Supplier codes carry on after the highest party code, and start at 12 when no
                 ' code is found.
                 ms1 = db.OpenRecordset("Select max(party.pcode) As ptot from " & FILE & ".party", DAO.RecordsetTypeEnum.dbOpenDynaset)
-                If Not IsDBNull(ms1.ptot) Then
-                    sn2 = ms1.ptot
+                If Not IsDBNull(ms1.Fields("ptot").Value) Then
+                    sn2 = ms1.Fields("ptot").Value
                 Else
                     sn2 = 11
                 End If
@@ -117,6 +119,7 @@ Partial Module Module17
                     sn = sn + 1
                     rsitem.MoveNext()
                 Loop
+                rsitem.Close()
                 grp.MoveNext()
             Loop
         End If
@@ -133,9 +136,9 @@ Partial Module Module17
         ' query below can read imast and stock from the folder inside the current database.
         sn1 = Chr(34) + rsname + Chr(34) + " " + Chr(34) + "dBASE IV;" + Chr(34)
         Dim itemno As New VB.Compatibility.VB6.FixedLengthString(5)
-        ' This selects only products whose name matches a source item that has at least one stock
-        ' row.
-        item = db.OpenRecordset("select product.* from " & FILE & ".product where pname in (select " + rsimast + ".iname  from " + rsimast + " IN " + sn1 + " where item in (select " + rsstock + ".item from " + rsstock + " in " + sn1 + "))")
+        ' This selects only the products added above whose name matches a source item that has at
+        ' least one stock row.
+        item = db.OpenRecordset("select product.* from " & FILE & ".product where product.pno1 >= " & firstpno & " and pname in (select " + rsimast + ".iname  from " + rsimast + " IN " + sn1 + " where item in (select " + rsstock + ".item from " + rsstock + " in " + sn1 + "))")
         item.MoveFirst()
         Do While item.EOF = 0
             Wait.ProgressBar1.Value = item.PercentPosition
@@ -195,6 +198,7 @@ Partial Module Module17
                     place = place + 1
                 Loop
             End If
+            item1.Close()
             ' A product is flagged as having opening stock only when at least one batch was
             ' written for it.
             If Opening = 1 Then
@@ -213,8 +217,8 @@ Partial Module Module17
         sn2 = 11
         If Mytable3.RecordCount > 0 Then
             ms1 = db.OpenRecordset("select max(party.pcode) as ptot from " & FILE & ".party", DAO.RecordsetTypeEnum.dbOpenDynaset)
-            If Not IsDBNull(ms1.ptot) Then
-                sn2 = ms1.ptot
+            If Not IsDBNull(ms1.Fields("ptot").Value) Then
+                sn2 = ms1.Fields("ptot").Value
             Else
                 sn2 = 11
             End If
@@ -222,7 +226,7 @@ Partial Module Module17
         Dim rsfamas1 As DAO.Recordset
         Dim pcode As New VB.Compatibility.VB6.FixedLengthString(5)
         pcode.Value = InputBox("Enter Customer No.", "")
-        If pcode.Value <> "" Then
+        If Trim(pcode.Value) <> "" Then
             ' Both sides are trimmed, so padding in d_sub_no or in the entered number does not
             ' stop a match.
             rsfamas1 = bas.OpenRecordset("select " + rsfamas + ".* from " + rsfamas + " where ltrim(rtrim(d_sub_no)) = '" + Replace(LTrim(RTrim(pcode.Value)), "'", "''") + "'", DAO.RecordsetTypeEnum.dbOpenDynaset)
@@ -257,6 +261,7 @@ Partial Module Module17
         End If
 
         Mytable7.Index = "group1"
+        bas.Close()
 
         Exit Sub
 Err_Handler:
