@@ -2,7 +2,7 @@ Partial Module Module17
 
 
     Public Sub ImportCustomer()
-        On Error Resume Next
+        On Error GoTo Err_
         Dim pprice, auto, sr, reply, dirName As Object
         Dim productname, batchtable, petable, petable1 As Object
         Dim dbs As DAO.Database, fs As String, rs As DAO.Recordset
@@ -26,8 +26,8 @@ Partial Module Module17
         ' imported party code 41.
         If Mytable3.RecordCount > 0 Then
             pprice = db.OpenRecordset("select max(party.pcode) as ptot from " & FILE & ".party", DAO.RecordsetTypeEnum.dbOpenDynaset)
-            If Not IsDBNull(pprice.ptot) Then
-                auto = pprice.ptot
+            If Not IsDBNull(pprice.Fields("ptot").Value) Then
+                auto = pprice.Fields("ptot").Value
             Else
                 auto = 11
             End If
@@ -40,6 +40,8 @@ Partial Module Module17
             rs = dbs.OpenRecordset("select " & petable & ".* from " & petable & " where cuscisno = " & LTrim(RTrim(Str(sr))) & " order by cuname", DAO.RecordsetTypeEnum.dbOpenDynaset)
             If rs.RecordCount > 0 Then
                 rs.MoveFirst()
+                ' A failing field in one customer row is skipped; the other rows are still imported.
+                On Error Resume Next
                 Do While Not rs.EOF
                     Mytable3.AddNew()
                     auto = auto + 1
@@ -65,15 +67,20 @@ Partial Module Module17
                     Mytable3.Update()
                     rs.MoveNext()
                 Loop
+                On Error GoTo Err_
             End If
             MsgBox("Party Completed")
         End If
+Done_:
+        On Error Resume Next
+        If Not rs Is Nothing Then rs.Close()
+        If Not dbs Is Nothing Then dbs.Close()
         Mytable7.Index = "group1"
         Exit Sub
 
 Err_:
         MsgBox(Err.Description)
-        Resume Next
+        Resume Done_
     End Sub
 
 
