@@ -8,6 +8,7 @@ Imports System.Reflection
 Imports PmsGuidSourceNet4v2
 Imports System.ComponentModel
 Imports System.IO
+Imports System.Globalization
 
 Partial Module Module17
     Sub OpenTableRanchi_Galnovel()
@@ -16,7 +17,7 @@ Partial Module Module17
         On Error Resume Next
         Dim cpk, mr, sb, sn, snew, grpno, cmpcode, pno As Object, ptno
         Dim m, j As Object
-        Dim Dir, c, bs, ln, pack1, pack2, nam, flg, sn1
+        Dim Dir, c, bs, ln, pack1, pack2, nam, flg, sn1, firstpno
         m = MsgBox("Convert Data ? ", vbInformation + vbYesNo + vbDefaultButton2)
         If m = vbNo Then Exit Sub
         ' The group Seek further down looks up against this index; group1 is set again once
@@ -42,6 +43,7 @@ Partial Module Module17
         Else
             snew = mytemp.Fields("sn").Value + 1
         End If
+        firstpno = snew
         j = 1
         Wait.Show()
         Wait.ProgressBar1.Minimum = 0
@@ -51,12 +53,13 @@ Partial Module Module17
             Rs1.MoveFirst()
             '*****************Parties Coding**************
             'Add To Parties.....................................
+            ptno = 11
             If Mytable3.RecordCount > 0 Then
                 sn = db.OpenRecordset("select max(party.pcode) as ptot from " + FILE + ".party", RecordsetTypeEnum.dbOpenDynaset)
                 ' Party codes continue from the highest pcode; when there is none, numbering
                 ' starts at 11, so the first new code is 12.
-                If IsDBNull(sn.ptot) = False Then
-                    ptno = sn.ptot
+                If IsDBNull(sn.Fields("ptot").Value) = False Then
+                    ptno = sn.Fields("ptot").Value
                 Else
                     ptno = 11
                 End If
@@ -94,10 +97,10 @@ Partial Module Module17
                         ' finds none; its gno is one past the highest existing gno.
                         If Mytable7.NoMatch = True Then
                             grpno = db.OpenRecordset("select max(group.gno) as gno from " + FILE + ".group", RecordsetTypeEnum.dbOpenDynaset)
-                            If IsDBNull(grpno.gno) = True Then
+                            If IsDBNull(grpno.Fields("gno").Value) = True Then
                                 sb = 1
                             Else
-                                sb = grpno.gno + 1
+                                sb = grpno.Fields("gno").Value + 1
                             End If
                             Mytable7.AddNew()
                             Mytable7.Fields("gno").Value = sb
@@ -153,8 +156,10 @@ Partial Module Module17
         ' snew now holds the IN source, the quoted folder plus the dBASE IV connect string, so
         ' queries on the main database can read the old tables.
         snew = Chr(34) + Dir + Chr(34) + " " + Chr(34) + "dBASE IV;" + Chr(34)
-        ' Only products whose name matches an hdp entry that has rows in batch_fl are selected.
-        Rs1 = db.OpenRecordset("select product.* from " + FILE & ".product where pname in (select " + TPRIMARY + ".des  from " + TPRIMARY + " IN " + snew + " where ac_cd in (select " + TSINGLE + ".hd_cd from " + TSINGLE + " in " + snew + "))")
+        ' Only the products added above whose name matches an hdp entry that has rows in batch_fl
+        ' are selected.
+        Rs1.Close()
+        Rs1 = db.OpenRecordset("select product.* from " + FILE & ".product where product.pno1 >= " & firstpno & " and pname in (select " + TPRIMARY + ".des  from " + TPRIMARY + " IN " + snew + " where ac_cd in (select " + TSINGLE + ".hd_cd from " + TSINGLE + " in " + snew + "))")
         Rs1.MoveFirst()
         While Rs1.EOF = False
             Wait.ProgressBar1.Value = CInt(Rs1.PercentPosition)
@@ -178,8 +183,8 @@ Partial Module Module17
                         Mytable2.Fields("pno1").Value = Rs1.Fields("pno1").Value
                         Mytable2.Fields("pno2").Value = sn1
                         Mytable2.Fields("batchno").Value = mr.Fields("bno").Value
-                        If IsDBNull(LTrim(RTrim(mr.Fields("exp").Value))) = False Then
-                            Mytable2.Fields("expdate").Value = CDate(Format$(LTrim(RTrim(mr.Fields("exp").Value)), "MM/YY"))
+                        If IsDBNull(mr.Fields("exp").Value) = False Then
+                            Mytable2.Fields("expdate").Value = DateTime.ParseExact(LTrim(RTrim(mr.Fields("exp").Value)), "MM/yy", CultureInfo.InvariantCulture)
                         End If
                         ' Here quantity is paid plus free; the opening record keeps them apart.
                         Mytable2.Fields("quantity").Value = Mytable2.Fields("quantity").Value + mr.Fields("qty").Value + mr.Fields("free").Value
@@ -191,8 +196,8 @@ Partial Module Module17
                         Mytable319.AddNew()
                         Mytable319.Fields("pno1").Value = Rs1.Fields("pno1").Value
                         Mytable319.Fields("batchno").Value = mr.Fields("bno").Value
-                        If IsDBNull(LTrim(RTrim(mr.Fields("exp").Value))) = False Then
-                            Mytable319.Fields("expdate").Value = CDate(Format$(LTrim(RTrim(mr.Fields("exp").Value)), "MM/YY"))
+                        If IsDBNull(mr.Fields("exp").Value) = False Then
+                            Mytable319.Fields("expdate").Value = DateTime.ParseExact(LTrim(RTrim(mr.Fields("exp").Value)), "MM/yy", CultureInfo.InvariantCulture)
                         End If
                         Mytable319.Fields("quantity").Value = Mytable319.Fields("quantity").Value + mr.Fields("qty").Value
                         Mytable319.Fields("quantityfree").Value = Mytable319.Fields("quantityfree").Value + mr.Fields("free").Value
@@ -209,6 +214,7 @@ Partial Module Module17
                     mr.MoveNext()
                 End While
             End If
+            mr.Close()
             ' The product is flagged as having opening stock only if at least one batch was
             ' written.
             If flg = 1 Then
@@ -228,8 +234,8 @@ Partial Module Module17
             ' This maximum now includes the company accounts added above, so party codes follow on
             ' from them.
             sn = db.OpenRecordset("select max(party.pcode) as ptot from " + FILE + ".party", RecordsetTypeEnum.dbOpenDynaset)
-            If IsDBNull(sn.ptot) = False Then
-                ptno = sn.ptot
+            If IsDBNull(sn.Fields("ptot").Value) = False Then
+                ptno = sn.Fields("ptot").Value
             Else
                 ptno = 11
             End If
@@ -256,6 +262,9 @@ Partial Module Module17
                 Rs2.MoveNext()
             End While
         End If
+        Rs2.Close()
+        Rs.Close()
+        dbo.Close()
         MsgBox("Party Completed")
         Mytable7.Index = "group1"
         Exit Sub
