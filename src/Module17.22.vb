@@ -34,7 +34,7 @@ Retry:
             DeveloperID = IIf(IsDBNull(dtParty.Rows(0)("DeveloperID")) = True, "", dtParty.Rows(0)("DeveloperID"))
             ' 1 selects the Arteria exporter and 2 the Alkem exporter. Any other value writes no
             ' files but still updates the date stamps.
-            exportVendor = IIf(IsDBNull(dtParty.Rows(0)("Vendor")) = True, 0, CInt(dtParty.Rows(0)("Vendor")))
+            exportVendor = If(IsDBNull(dtParty.Rows(0)("Vendor")) = True, 0, CInt(dtParty.Rows(0)("Vendor")))
             DataListOfVendor = IIf(IsDBNull(dtParty.Rows(0)("DataListOfVendor")) = True, "", dtParty.Rows(0)("DataListOfVendor"))
             SaleUrl = IIf(IsDBNull(dtParty.Rows(0)("SaleUrl")) = True, "", dtParty.Rows(0)("SaleUrl"))
             PurchaseUrl = IIf(IsDBNull(dtParty.Rows(0)("PurchaseUrl")) = True, "", dtParty.Rows(0)("PurchaseUrl"))
@@ -257,6 +257,7 @@ Retry:
                                 .Parameters.AddWithValue("@CompanyCodes", listofparty)
                                 .Parameters.AddWithValue("@UserIDEX", USerIDEX)
                                 Dim rowsUpdated As Integer = .ExecuteNonQuery()
+                                G_DtoleConaa.Close()
                             End With
                         End Using
                     End If
@@ -312,10 +313,12 @@ Retry:
                         If Not Directory.Exists(path) Then
                             Directory.CreateDirectory(path)
                         End If
+                        Dim arteriaFailed As Boolean = False
                         For Each lroopName In splitagain
                             ' Each Arteria data set has its own Try, so a failed set is logged and
-                            ' the next set still runs. The Alkem calls have no such guard; their
-                            ' exceptions reach the outer handler and skip the date updates.
+                            ' the next set still runs; after the loop a failed set skips the date
+                            ' updates. The Alkem calls have no such guard; their exceptions reach
+                            ' the outer handler and skip the date updates.
                             Try
                                 Select Case lroopName
                                     Case "1"
@@ -334,9 +337,11 @@ Retry:
                                 End Select
                             Catch ex As Exception
                                 log.LogMessage("Step-Arteria Data List:" & lroopName & " Exception:" & ex.Message, "Json_FileGenerate_Upload", "Convert.vb", False, "pmspatch")
+                                arteriaFailed = True
                             End Try
 
                         Next
+                        If arteriaFailed Then Throw New Exception("Arteria data list export incomplete")
 
                     ElseIf exportVendor = 2 Then
                         Dim objAlkem As New importExportpms.Models.Alkem(clsConvert.G_DtoleCon.ConnectionString)
@@ -380,6 +385,7 @@ Retry:
                             .ExecuteNonQuery()
                         End With
                     End Using
+                    G_DtoleConaa.Close()
                 End If
                 ' Scheduled runs store the day after cdt2, so the stamp moves forward on each
                 ' pass. For example, a cdt2 of 17-Mar-2024 is saved as 18-Mar-2024.
