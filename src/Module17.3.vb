@@ -3,6 +3,7 @@ Partial Module Module17
         ' The default button is No, so pressing Enter cancels the export.
         Dim msgg As MsgBoxResult = MsgBox("Insert  Data", MsgBoxStyle.YesNo + MsgBoxStyle.Information + MsgBoxStyle.DefaultButton2)
         If msgg = MsgBoxResult.No Then Exit Sub
+        On Error GoTo Aa
         Dim Mytable31, Mytable30, Mytable20, Mytable11, Mytable1, Mytable2 As New ADODB.Recordset
         Dim win1 As String
         ' Each bound is widened by one day, and BETWEEN is inclusive, so the day before yearfrom
@@ -247,6 +248,8 @@ Partial Module Module17
                 comm_11 = New OleDb.OleDbCommand(comm_11Text, dbfcon)
                 comm_11.Parameters.AddWithValue("@STK_CODE", PharmaTrack)
                 comm_11.Parameters.AddWithValue("@comp_CODE", LTrim(Str(Mytable30.Fields("company").Value)))
+                Mytable3_.MoveFirst()
+                Mytable3_.Find("pcode=" & Val(Mytable30.Fields("company").Value))
                 comm_11.Parameters.AddWithValue("@comp_NAME", Mytable3_.Fields("pname").Value)
                 comm_11.Parameters.AddWithValue("@prod_code", LTrim(Str(Mytable30.Fields("pno1").Value)))
                 comm_11.Parameters.AddWithValue("@prod_name", Mytable30.Fields("pname").Value)
@@ -278,7 +281,7 @@ Partial Module Module17
             Wait.ProgressBar1.Value = Mytable20.AbsolutePosition
             Using comm_1_
                 comm_1_Text = "insert into " & [aS] & ".dbf" & _
-                    "(STK_CODE,cust_CODE,prod_CODE,prod_code,tran_date,Inv_Num,Batch_Num,Batch_Num,exp_date,Qty,Free_units,Discounts,Sale_price,Sale_Tax,Tran_type) values(?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)"
+                    "(STK_CODE,cust_CODE,prod_CODE,tran_date,Inv_Num,Batch_Num,exp_date,Qty,Free_units,Discounts,Sale_price,Sale_Tax,Tran_type) values(?,?,?,?,?,?,?,?,?,?,?,?,?)"
                 comm_1_ = New OleDb.OleDbCommand(comm_1_Text, dbfcon)
                 comm_1_.Parameters.AddWithValue("@STK_CODE", PharmaTrack)
 
@@ -319,7 +322,7 @@ Partial Module Module17
             Wait.ProgressBar1.Value = Mytable11.AbsolutePosition
             Using comm_1_
                 comm_1_Text = "insert into " & [aS] & ".dbf" & _
-                    "(STK_CODE,cust_CODE,prod_CODE,prod_code,tran_date,Inv_Num,Batch_Num,Batch_Num,exp_date,Qty,Free_units,Discounts,Sale_price,Sale_Tax,Tran_type) values(?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)"
+                    "(STK_CODE,cust_CODE,prod_CODE,tran_date,Inv_Num,Batch_Num,exp_date,Qty,Free_units,Discounts,Sale_price,Sale_Tax,Tran_type) values(?,?,?,?,?,?,?,?,?,?,?,?,?)"
                 comm_1_ = New OleDb.OleDbCommand(comm_1_Text, dbfcon)
                 comm_1_.Parameters.AddWithValue("@STK_CODE", PharmaTrack)
 
@@ -364,7 +367,7 @@ Partial Module Module17
             Wait.ProgressBar1.Value = Mytable20.AbsolutePosition
 
             Using comd11
-                comm_11Text = "insert into " & aM & ".dbf" & "(STK_CODE,Inv_No,inv_date,prod_code,prod_CODE,prod_name,pack_size,comp_name,comp_code,BatchNum,expdate,pts,ptr,mrp,mrp_incvat,ptr_incvat,vat_value) values(?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)"
+                comm_11Text = "insert into " & aM & ".dbf" & "(STK_CODE,Inv_No,inv_date,prod_CODE,prod_name,pack_size,comp_name,comp_code,BatchNum,expdate,pts,ptr,mrp,mrp_incvat,ptr_incvat,vat_value) values(?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)"
                 comd11 = New OleDb.OleDbCommand(comm_11Text, dbfcon)
                 comd11.Parameters.AddWithValue("@STK_CODE", PharmaTrack)
                 comd11.Parameters.AddWithValue("@Inv_No", Mytable20.Fields("invno").Value)
@@ -407,6 +410,7 @@ Partial Module Module17
                 End If
 
                 comd11.Parameters.AddWithValue("@vat_value", Mytable70_.Fields("percent").Value)
+                comd11.ExecuteNonQuery()
 
             End Using
             Mytable20.MoveNext()
@@ -459,7 +463,8 @@ Partial Module Module17
         Exit Sub
 Aa:
         MsgBox(Err.Description)
-        Resume Next
+        Wait.Close()
+        Exit Sub
     End Sub
 
 End Module
