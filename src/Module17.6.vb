@@ -35,7 +35,7 @@ Partial Module Module17
         ' dated on those two outer days are also picked up.
         cdt1 = Mytable1000.Fields("yearfrom").Value
         cdt1 = cdt1.AddDays(-1)
-        cdt2 = Mytable1000.Fields("yearto").Value + 1
+        cdt2 = Mytable1000.Fields("yearto").Value
         cdt2 = cdt2.AddDays(1)
         Dialog.ShowDialog()
         ' The export runs only while the widened end date is no later than this fixed cutoff date.
@@ -458,14 +458,17 @@ Partial Module Module17
 
             ' The ? matches exactly one leading character. It picks up the four prefixed files,
             ' such as pAB12038.dbf, but not the templates p.dbf to m.dbf.
-            StkAex1 = WArea & "\pkzip " & g4g44 & "  " & WArea & "\" & "?" & LTrim(StkCode) & LTrim(Format(Month(cdt1), "00")) & Mid(LTrim(Str(Year(cdt1))), 4, 1) & ".dbf"
+            StkAex1 = Chr(34) & g4g44 & Chr(34) & "  " & Chr(34) & WArea & "\" & "?" & LTrim(StkCode) & LTrim(Format(Month(cdt1), "00")) & Mid(LTrim(Str(Year(cdt1))), 4, 1) & ".dbf" & Chr(34)
 
-            Dim RetValx1 As Integer
-            RetValx1 = Shell(StkAex1, AppWinStyle.MaximizedFocus)
+            Dim RetValx1 As Integer = -1
+            Dim ZipStart As New System.Diagnostics.ProcessStartInfo(WArea & "\pkzip", StkAex1)
+            ZipStart.UseShellExecute = False
+            Dim ZipProc As System.Diagnostics.Process = System.Diagnostics.Process.Start(ZipStart)
+            ZipProc.WaitForExit()
+            RetValx1 = ZipProc.ExitCode
 
-            ' Shell returns a process id and does not wait. A nonzero value only shows that pkzip
-            ' was started, not that the archive was written.
-            If RetValx1 <> 0 Then
+            ' pkzip is waited for, and only an exit code of zero counts as a written archive.
+            If RetValx1 = 0 Then
                 MsgBox("!! Back Up Completed !!")
             Else
                 MsgBox("!! Back Up Not Completed !!")
@@ -477,6 +480,8 @@ Partial Module Module17
             Exit Sub
 40:         MsgBox(Err.Description)
             Resume Next
+        Else
+            db2.Close()
         End If
 
     End Sub
