@@ -6,14 +6,14 @@ Imports Microsoft.VisualBasic.ControlChars
 
 Partial Module Module17
     Public Sub OpenTableIMSEDC()
-        On Error Resume Next
+        On Error GoTo Alpha
         Dim reply
         reply = MsgBox("Insert  Data", MsgBoxStyle.Information + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2)
         If reply = vbNo Then Exit Sub
         ' The window is widened by one day on each side, so an OA value of 41000 for yearfrom
         ' becomes 40999 here.
         cdt1 = System.DateTime.FromOADate(Mytable1000.Fields("yearfrom").Value - 1)
-        cdt2 = Mytable1000.Fields("yearto").Value + 1
+        cdt2 = System.DateTime.FromOADate(Mytable1000.Fields("yearto").Value + 1)
         ShowForm(Dialog, 1)
         Dim stkinput
         ' The last saved stockist code is offered as the default input.
@@ -109,7 +109,9 @@ Partial Module Module17
             rs.Fields("STK_CODE").Value = stscode
             rs.Fields("comp_CODE").Value = LTrim(Str(rs2.Fields("company").Value))
             Mytable3.Seek("=", rs2.Fields("company").Value)
-            rs.Fields("comp_NAME").Value = Mid(LTrim(Mytable3.Fields("pname").Value), 1, 50)
+            If Not Mytable3.NoMatch Then
+                rs.Fields("comp_NAME").Value = Mid(LTrim(Mytable3.Fields("pname").Value), 1, 50)
+            End If
             rs.Fields("prod_code").Value = LTrim(Str(rs2.Fields("pno1").Value))
             rs.Fields("prod_name").Value = Mid(LTrim(rs2.Fields("pname").Value), 1, 50)
             ' Pack sizes 10 and 15 are written as "10x15".
@@ -124,6 +126,7 @@ Partial Module Module17
             Else
                 rs.Fields("price").Value = rs2.Fields("mrp").Value
             End If
+            rs8.Close()
             rs.Update()
             rs2.MoveNext()
         Loop
@@ -157,6 +160,8 @@ Partial Module Module17
         Loop
         ' The FoxPro tables are closed before zipping so the zip tool can read them.
         cdb.Close()
+        rs2.Close()
+        rs3.Close()
         Dim tgt, TargetPath
         tgt = InputBox("Enter Target ")
         If tgt = "" Then TargetPath = WArea Else TargetPath = tgt
@@ -166,11 +171,15 @@ Partial Module Module17
         cfname = "c" & stscode & LTrim(Format(Month(cdt1), "00")) & Mid(LTrim(Str(Year(cdt1))), 4, 1)
         ' The ? wildcard matches both the D and T tables, so one archive named after dfname
         ' receives both.
-        sfname = WArea & "\pkzip " & dfname & "  " & WArea & "\" & "?" & LTrim(stscode) & LTrim(Format(Month(cdt1), "00")) & Mid(LTrim(Str(Year(cdt1))), 4, 1) & ".dbf"
-        X = Shell(sfname, AppWinStyle.MaximizedFocus)
-        ' Shell returns a process id once the zip tool starts. It does not wait for the tool to
-        ' finish.
-        If X <> 0 Then
+        sfname = Chr(34) & dfname & Chr(34) & "  " & Chr(34) & WArea & "\" & "?" & LTrim(stscode) & LTrim(Format(Month(cdt1), "00")) & Mid(LTrim(Str(Year(cdt1))), 4, 1) & ".dbf" & Chr(34)
+        Dim zipInfo As New System.Diagnostics.ProcessStartInfo(WArea & "\pkzip", sfname)
+        zipInfo.UseShellExecute = False
+        Dim zipProc As System.Diagnostics.Process = System.Diagnostics.Process.Start(zipInfo)
+        zipProc.WaitForExit()
+        X = zipProc.ExitCode
+        ' The zip tool is run to completion, and its exit code of zero means the archive was
+        ' written.
+        If X = 0 Then
             MsgBox("!! Back Up Completed !!")
         Else
             MsgBox("!! Back Up Not Completed !!")
@@ -180,6 +189,7 @@ Partial Module Module17
         Exit Sub
 Alpha:
         MsgBox(Err.Description)
-        Resume Next
+        Wait.Close()
+        Exit Sub
     End Sub
 End Module
