@@ -119,6 +119,8 @@ Partial Module Module17
             CustomParty.List3.Visible = False
             CustomParty.List4.Visible = False
         Else
+            RsImport.Close()
+            DB.Close()
             Exit Sub
         End If
         CustomParty.ShowDialog()
@@ -137,7 +139,7 @@ Partial Module Module17
             If (CustomParty.List1.GetSelected(i)) Then
                 Mytable334_.AddNew()
                 Mytable3_.MoveFirst()
-                Mytable3_.Find("pname='" & CustomParty.List1.Items.Item(i) & "'")
+                Mytable3_.Find("pname='" & Replace(CStr(CustomParty.List1.Items.Item(i)), "'", "''") & "'")
                 Mytable334_.Fields("dinteger").Value = Mytable3_.Fields("pcode").Value
                 Mytable334_.Update()
                 RsImport.AddNew()
@@ -416,14 +418,14 @@ Partial Module Module17
             If Mck1.RecordCount > 0 Then
                 Mck1.MoveFirst()
                 If IsDBNull(Mck1.Fields("qt1").Value) = False Then
-                    m9 = Mck1.Fields("qt1").Value
+                    m10 = Mck1.Fields("qt1").Value
                 Else
-                    m9 = 0
+                    m10 = 0
                 End If
             Else
-                m9 = 0
+                m10 = 0
             End If
-            RsImport.Fields("sret_qty").Value = m9
+            RsImport.Fields("sret_qty").Value = m9 + m10
             If Mck1.State = 1 Then Mck1.Close()
             Mck1 = New ADODB.Recordset
             MyTable = "Select sum(quantity+quantityfree) As qt1 from debitdetail where creditno In (Select debit.creditno from debit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(R))
