@@ -59,7 +59,7 @@ Partial Module Module17
 
             pmsLoadIMS_AIOCD(REGNO, ss)
         Catch ex As Exception
-            ' When not started by another program, any error here ends the sub with no message.
+            ' When not started by another program, any error here is shown to the user.
             If clsConvert.CallingSource = True Then
                 If clsConvert.G_DtoleCon.State = ConnectionState.Open Then
                     clsConvert.G_DtoleCon.Close()
@@ -68,6 +68,8 @@ Partial Module Module17
                     G_con.Close()
                 End If
                 End
+            Else
+                MsgBox(ex.Message.ToString, MsgBoxStyle.Exclamation, "Export")
             End If
         End Try
     End Sub
