@@ -226,9 +226,8 @@ Partial Module ModuleGlobalMain
             str1 = enc.encryption(D_pwdNW)
             D_pwdNW = str1
         Else
-            ' The match is case-sensitive: only "ACCDB" exactly selects the ACCDB pair. The
-            ' builders pass their databasetype1 argument through unchanged.
-            If currDbFileType = "ACCDB" Then
+            ' "ACCDB" in any letter case selects the ACCDB pair, as in the builders.
+            If currDbFileType.ToUpper = "ACCDB" Then
                 ' D_pwd alternates between this type's old password and the new one. Starting from
                 ' InitPwd (D_pwd = new), the first call gives old, the second new, the third old
                 ' again. Any other starting value moves to old first.
@@ -266,7 +265,7 @@ nextl:
             mpCon.Open()
         Catch ex As Exception
             '"Not a valid file name."
-            If ex.ToString.ToUpper.Contains("Not a valid file name.".ToUpper) Then
+            If ex.ToString.ToUpper.Contains("Not a valid file name.".ToUpper) AndAlso filepath <> file Then
                 ' Variant without the full-path check or the password retry. A file-name error
                 ' retries with file taken as given instead of WArea\file.
                 filepath = file
@@ -329,7 +328,7 @@ nextl:
             mpCon.Open()
         Catch ex As Exception
             '"Not a valid file name."
-            If ex.ToString.ToUpper.Contains("Not a valid file name.".ToUpper) Then
+            If ex.ToString.ToUpper.Contains("Not a valid file name.".ToUpper) AndAlso filepath <> file Then
                 ' Errors are recognized by the provider's message text, so only that exact wording
                 ' triggers a retry. Other errors fall through to the Open below.
                 filepath = file
@@ -341,8 +340,9 @@ nextl:
             ' Wrong password: VerPass flips D_pwd to the other known password for this file type,
             ' and the whole string is rebuilt. D_pwd keeps the value that worked, so later calls
             ' start with it.
-            If ex.ToString.ToUpper.Contains("Not a valid password.".ToUpper) Then
+            If ex.ToString.ToUpper.Contains("Not a valid password.".ToUpper) AndAlso ct < 2 Then
                 'now connection string is correct and it needs password
+                ct = ct + 1
                 Call VerPass(0, databasetype1)
                 GoTo nextl
             End If
@@ -384,6 +384,7 @@ nextl:
                     ct = ct + 1
                     GoTo nextl
                 End If
+                Throw
 
             End If
 
@@ -398,7 +399,7 @@ nextl:
 
     ''' <summary>
     ''' Same path and password handling as mpReturnDynamicConstr, but file-name retries are capped
-    ''' at 100 through ct1. Password retries are not counted.
+    ''' at 100 through ct1. Password retries are capped at two through ct.
     ''' </summary>
     Public Function mpReturnDynamicConstrOledb(file As String, databasetype1 As String) As String
         Dim mpConstr As String = ""
@@ -442,8 +443,10 @@ nextl:
                     ct1 = ct1 + 1
                     GoTo nextl
                 End If
+                Throw
 
-            ElseIf ex.ToString.ToUpper.Contains("Not a valid password.".ToUpper) Then
+            ElseIf ex.ToString.ToUpper.Contains("Not a valid password.".ToUpper) AndAlso ct < 2 Then
+                ct = ct + 1
                 Call VerPass(0, databasetype1)
                 GoTo nextl
             End If
