@@ -44,10 +44,11 @@ Partial Module ModuleGlobalMain
     ''' closed, so callers should check State rather than assume every recordset is open.
     ''' </summary>
     Public Sub DbopenAdo()
-        On Error Resume Next
         ' Building the string test-opens the file and may switch D_pwd between the known
-        ' passwords, so this must finish before G_con is opened.
+        ' passwords, so this must finish before G_con is opened. A file that cannot be opened is
+        ' reported to the caller.
         ADOStrcnn = mpReturnDynamicConstr(FILE, DatabaseType)
+        On Error Resume Next
         ' Closed before being replaced so the previous file's connection is released rather than
         ' left open behind the new object.
         If (G_con.State = ADODB.ObjectStateEnum.adStateOpen) Then
@@ -56,7 +57,10 @@ Partial Module ModuleGlobalMain
         ' A new Connection object is created on every call, so recordsets opened after this point
         ' use the new file and password.
         G_con = New ADODB.Connection
+        ' A connection that cannot be opened is reported to the caller instead of being skipped.
+        On Error GoTo 0
         Call G_con.Open(ADOStrcnn)
+        On Error Resume Next
 
         ' Keyset cursors give a real RecordCount, which the parameter check at the end relies on.
         ' Pessimistic locking locks a row at the source as soon as it is edited, until Update or
