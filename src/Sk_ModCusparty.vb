@@ -47,7 +47,9 @@ Module Sk_ModCusparty
 
             .Label2.Visible = False
             .Text1.Visible = False
+            .Text1.Text = ""
             .Check1.Visible = False
+            .Check1.Checked = False
 
             ' The default layout is a 2x2 block: grids 1 and 2 on top at 193 high, grids 3 and 4
             ' below at 117 high.
@@ -216,8 +218,8 @@ Module Sk_ModCusparty
                     If P_SelType1 > 0 And P_SelType3 > 0 Then
                         .MSHFlexGrid1.Size = New Size(533, 193)
                         .MSHFlexGrid1.Location = New Point(5, 26)
-                        .MSHFlexGrid2.Size = New Size(533, 117)
-                        .MSHFlexGrid2.Location = New Point(5, 222)
+                        .MSHFlexGrid3.Size = New Size(533, 117)
+                        .MSHFlexGrid3.Location = New Point(5, 222)
                     End If
                 End If
             End If
@@ -377,7 +379,7 @@ Err_Sk_LoadCusparty:
         StackList = Right(dErrr.ToString, 9)
         Framename = ""
         For Each Frame As System.Diagnostics.StackFrame In dErrr.GetFrames
-            Framename = Frame.GetMethod.Name & vbNewLine
+            Framename = Framename & Frame.GetMethod.Name & vbNewLine
         Next
         If Err.Description.Contains("currently locked") Or Err.Description.Contains("Could not update") Then
             My.Computer.FileSystem.WriteAllText(Application.StartupPath & "\operation\errorlog\ModCuspartySaveErr.txt", "  LN: -" & StackList & Err.Number.ToString & " -Run Time Ex:" & "(" & Err.Description & ") Fun:" & Framename & vbNewLine, True)
@@ -1066,7 +1068,7 @@ Err_Sk_LoadCusparty:
                                 ToRowNo = LineNoC
                             End If
                         Next
-                        If Val(FromRowNo) > 0 And Val(ToRowNo) > 0 Then
+                        If Val(ToRowNo) > 0 And Val(ToRowNo) < P_Tgt.Rows - 1 Then
                             P_Tgt.FillStyle = 1
                             P_Tgt.Row = ToRowNo + 1
                             P_Tgt.Col = 0
@@ -1170,7 +1172,7 @@ Err_Sk_LoadCusparty:
         Dim ColVal As Integer, ColFlag As Integer, ColVal1 As Integer, ColField As String
         Dim LineNo As Integer
         Dim SqlResultC As String
-        Dim MyValue As String, MyValueC As String, PrevValue As String
+        Dim MyValue As String, MyValueC As String, PrevValue As String, PrevValueQ As String
         Dim Rs As ADODB.Recordset
 
         'Check Not Keyfield Condition Met
@@ -1205,14 +1207,17 @@ Err_Sk_LoadCusparty:
                         ' keeps "7#9" for the type check.
                         If PrevValue = "" Then
                             PrevValue = ColField & " = (" & MyValue & ")"
+                            PrevValueQ = ColField & " = ('" & Replace(MyValue, "'", "''") & "')"
                         Else
                             PrevValue = PrevValue & " OR " & ColField & " = (" & MyValue & ")"
+                            PrevValueQ = PrevValueQ & " OR " & ColField & " = ('" & Replace(MyValue, "'", "''") & "')"
                         End If
                     End If
                 Next
-                ' If any value is not numeric, every parenthesis gets quotes, so the filter
-                ' becomes "Code = ('A1') OR Code = ('7')".
+                ' If any value is not numeric, the quoted form is used for every value, so the
+                ' filter becomes "Code = ('A1') OR Code = ('7')".
                 SqlResultC = AS_Check_PCTextDataType_220411(PrevValue, MyValueC)
+                If SqlResultC <> PrevValue Then SqlResultC = PrevValueQ
                 ' Captions, widths and alignments are copied before the new recordset is bound and
                 ' written back after it, so the target grid keeps its look.
                 Dim HeaderCol(Array3), WidthCol(Array3), AlignCol(Array3), AlignColFix(Array3)
