@@ -3,10 +3,9 @@ Partial Module clsConvert
     Private Function mpReturnFormatedString(ByVal strToFormat As String, ByVal totlength As Integer) As String
         Dim stRet As String = ""
         Dim StrLength As String = strToFormat.Length
-        ' Negative when the text is longer than totlength, and PadRight then throws
-        ' ArgumentOutOfRangeException.
+        ' Negative when the text is longer than totlength.
         Dim intDiff As Integer = totlength - StrLength
-        stRet = strToFormat.PadRight(intDiff)
+        stRet = strToFormat.PadRight(totlength)
         Return stRet
     End Function
 
