@@ -17,7 +17,7 @@ Partial Module clsConvert
         ' or lookup that errors therefore yields fewer or no rows instead of an exception, and the
         ' caller still receives dtOpq.
         On Error Resume Next
-        Dim dtfrm, cdt As DateTime
+        Dim dtfrm, cdt As String
         Dim strSqlProdStck As String, com As String = Nothing, get_com As String = Nothing, cm As String = Nothing, cgm As String = Nothing
         Dim sql6, sql13, sql15, sql2, sql3, sql4, sql10, sql1 As String
         Dim sql9, sql14, sql11, sql12, sql17, sql18, sql19, sql16, sql21, sql22 As String
@@ -45,7 +45,7 @@ Partial Module clsConvert
         ' BETWEEN includes both ends, so moving back one day keeps transactions dated cdtt out of
         ' the balance. For example, a cdtt of 15/04 sums movements from yearfrom through 14/04
         ' inclusive.
-        cdt = cdtt.AddDays(-1)
+        cdt = cdtt.AddDays(-1).ToString("dd\/MM\/yyyy")
         dt = New DataTable
         strSqlProdStck = "Select yearfrom, yearto,prefix From company"
         Dim da12 As New OleDbDataAdapter()
@@ -53,7 +53,7 @@ Partial Module clsConvert
         da12.Fill(dt)
         ' Only the first row of the company table is read. Its yearfrom becomes the lower date
         ' bound for every movement query.
-        dtfrm = CDate(dt.Rows(0)("yearfrom"))
+        dtfrm = CDate(dt.Rows(0)("yearfrom")).ToString("dd\/MM\/yyyy")
         ' cm ends with a comma so it can sit in front of the existing GROUP BY list. com adds
         ' party.pname as the company column, which keeps the grouping valid when that column is
         ' selected.
@@ -268,19 +268,19 @@ Partial Module clsConvert
 
             ' Processing output is counted as inward stock. This arm exists only in the union when
             ' dr is True.
-            sql4 = "select processingoutdetail.outpno1qty as pno1,processingoutdetail.batchno" & com & ", sum(processingoutdetail.outpno1qty) as qty from (((processingoutdetail LEFT join PROCESSING on processingoutdetail.processingname = PROCESSING.processingname)" & _
+            sql4 = "select processingoutdetail.outpno1 as pno1,processingoutdetail.batchno" & com & ", sum(processingoutdetail.outpno1qty) as qty from (((processingoutdetail LEFT join PROCESSING on processingoutdetail.processingname = PROCESSING.processingname)" & _
                  "RIGHT JOIN PRODUCT ON PRODUCT.PNO1= PROCESSINGOUTDETAIL.outpno1)LEFT JOIN STOCK ON STOCK.PNO1=processingoutdetail.outpno1 AND STOCK.batchno=processingoutdetail.batchno)" & _
                   "left join party On product.company=party.pcode" & _
                    " where Processing.dateofprocessing between #" & Mid(CStr(dtfrm), 4, 2) & "-" & Mid(CStr(dtfrm), 1, 2) & "-" & _
-                   Mid(CStr(dtfrm), 7, 4) & "# and #" & Mid(CStr(cdt), 4, 2) & "-" & Mid(CStr(cdt), 1, 2) & "-" & Mid(CStr(cdt), 7, 4) & "# group by " & cm & "processingoutdetail.outpno1qty ,processingoutdetail.batchno "
+                   Mid(CStr(dtfrm), 7, 4) & "# and #" & Mid(CStr(cdt), 4, 2) & "-" & Mid(CStr(cdt), 1, 2) & "-" & Mid(CStr(cdt), 7, 4) & "# group by " & cm & "processingoutdetail.outpno1 ,processingoutdetail.batchno "
 
             ' Processing input is consumed, so it is negated. This arm also exists only in the
             ' union when dr is True.
-            sql3 = "select processingindetail.inpno1qty as pno1,processingindetail.batchno" & com & ", sum(processingindetail.inpno1qty)*(-1) as qty from (((processingINdetail LEFT join PROCESSING on processingINdetail.processingname = PROCESSING.processingname)" & _
+            sql3 = "select processingindetail.inpno1 as pno1,processingindetail.batchno" & com & ", sum(processingindetail.inpno1qty)*(-1) as qty from (((processingINdetail LEFT join PROCESSING on processingINdetail.processingname = PROCESSING.processingname)" & _
                 "RIGHT JOIN PRODUCT ON PRODUCT.PNO1= processingindetail.INpno1)LEFT JOIN STOCK ON STOCK.PNO1=processingindetail.INpno1 And STOCK.batchno=processingindetail.batchno)" & _
                 "left join party On product.company=party.pcode" & _
                    " where Processing.dateofprocessing between #" & Mid(CStr(dtfrm), 4, 2) & "-" & Mid(CStr(dtfrm), 1, 2) & "-" & _
-                   Mid(CStr(dtfrm), 7, 4) & "# and #" & Mid(CStr(cdt), 4, 2) & "-" & Mid(CStr(cdt), 1, 2) & "-" & Mid(CStr(cdt), 7, 4) & "# group by " & cm & "processingindetail.inpno1qty ,processingindetail.batchno "
+                   Mid(CStr(dtfrm), 7, 4) & "# and #" & Mid(CStr(cdt), 4, 2) & "-" & Mid(CStr(cdt), 1, 2) & "-" & Mid(CStr(cdt), 7, 4) & "# group by " & cm & "processingindetail.inpno1 ,processingindetail.batchno "
         Else
 
 
@@ -436,17 +436,17 @@ Partial Module clsConvert
                     Mid(CStr(dtfrm), 1, 2) & "-" & Mid(CStr(dtfrm), 7, 4) & "# and #" & Mid(CStr(cdt), 4, 2) & "-" & Mid(CStr(cdt), 1, 2) & "-" & _
                  Mid(CStr(cdt), 7, 4) & "# and convert=false and packreturndetail.status='F' group by " & cm & "packreturndetail.Godownname,packreturndetail.pno1,packreturndetail.batchno "
 
-            sql4 = "select processingoutdetail.Godownname,processingoutdetail.outpno1qty as pno1,processingoutdetail.batchno" & com & ", sum(processingoutdetail.outpno1qty) as qty from (((processingoutdetail LEFT join PROCESSING on processingoutdetail.processingname = PROCESSING.processingname)" & _
+            sql4 = "select processingoutdetail.Godownname,processingoutdetail.outpno1 as pno1,processingoutdetail.batchno" & com & ", sum(processingoutdetail.outpno1qty) as qty from (((processingoutdetail LEFT join PROCESSING on processingoutdetail.processingname = PROCESSING.processingname)" & _
                 "RIGHT JOIN PRODUCT ON PRODUCT.PNO1= PROCESSINGOUTDETAIL.outpno1)LEFT JOIN STOCK ON STOCK.PNO1=PROCESSINGOUTDETAIL.outpno1 And STOCK.batchno=processingoutdetail.batchno)" & _
                "left join party On product.company=party.pcode" & _
                      " where  Processing.dateofprocessing between #" & Mid(CStr(dtfrm), 4, 2) & "-" & Mid(CStr(dtfrm), 1, 2) & "-" & Mid(CStr(dtfrm), 7, 4) & "# and #" & Mid(CStr(cdt), 4, 2) & "-" & Mid(CStr(cdt), 1, 2) & "-" & _
-                     Mid(CStr(cdt), 7, 4) & "# group by " & cm & "processingoutdetail.Godownname,processingoutdetail.outpno1qty ,processingoutdetail.batchno "
+                     Mid(CStr(cdt), 7, 4) & "# group by " & cm & "processingoutdetail.Godownname,processingoutdetail.outpno1 ,processingoutdetail.batchno "
 
-            sql3 = "select processingindetail.Godownname,processingindetail.inpno1qty as pno1,processingindetail.batchno" & com & ", sum(processingindetail.inpno1qty)*(-1) as qty from (((processingINdetail LEFT join PROCESSING on processingINdetail.processingname = PROCESSING.processingname)" & _
+            sql3 = "select processingindetail.Godownname,processingindetail.inpno1 as pno1,processingindetail.batchno" & com & ", sum(processingindetail.inpno1qty)*(-1) as qty from (((processingINdetail LEFT join PROCESSING on processingINdetail.processingname = PROCESSING.processingname)" & _
                 "RIGHT JOIN PRODUCT ON PRODUCT.PNO1= PROCESSINGINDETAIL.INpno1)LEFT JOIN STOCK ON STOCK.PNO1=PROCESSINGINDETAIL.INpno1 and STOCK.batchno=processingindetail.batchno)" & _
                   "left join party On product.company=party.pcode" & _
                      " where  Processing.dateofprocessing between #" & Mid(CStr(dtfrm), 4, 2) & "-" & Mid(CStr(dtfrm), 1, 2) & "-" & Mid(CStr(dtfrm), 7, 4) & "# and #" & Mid(CStr(cdt), 4, 2) & "-" & _
-                     Mid(CStr(cdt), 1, 2) & "-" & Mid(CStr(cdt), 7, 4) & "# group by " & cm & "processingindetail.Godownname,processingindetail.inpno1qty ,processingindetail.batchno "
+                     Mid(CStr(cdt), 1, 2) & "-" & Mid(CStr(cdt), 7, 4) & "# group by " & cm & "processingindetail.Godownname,processingindetail.inpno1 ,processingindetail.batchno "
         End If
         ' Both unions share the same opening, purchase, sale, return and adjustment arms in the
         ' same order. The first one also adds the processing output (sql4) and processing input
@@ -506,7 +506,7 @@ Partial Module clsConvert
             Else
                 ' In this branch the filter below checks batchno and company but not Godownname.
                 Dim stockGrouped = From row In dtTbl.AsEnumerable()
-                             Group row By Godownname = (If(row.IsNull("Godownname"), "", row.Field(Of String)("Godownname"))), pno1 = (IIf(row.IsNull("pno1"), 0, row.Field(Of Double)("pno1"))),
+                             Group row By Godownname = (If(row.IsNull("Godownname"), "", row.Field(Of String)("Godownname"))), pno1 = (If(row.IsNull("pno1"), 0D, row.Field(Of Double)("pno1"))),
                  company = (If(row.IsNull("company"), "", row.Field(Of String)("company"))),
                  batchno = (If(row.IsNull("batchno"), "", row.Field(Of String)("batchno")))
                              Into Group
@@ -524,7 +524,7 @@ Partial Module clsConvert
         Else
             If Gname = "" Then
                 Dim stockGrouped = From row In dtTbl.AsEnumerable()
-                                   Group row By pno1 = (IIf(row.IsNull("pno1"), 0, row.Field(Of Double)("pno1"))),
+                                   Group row By pno1 = (If(row.IsNull("pno1"), 0D, row.Field(Of Double)("pno1"))),
                        batchno = (If(row.IsNull("batchno"), "", row.Field(Of String)("batchno")))
                                    Into Group
                                    Select pno1, batchno, qty = (Group.Sum(Function(r) If(r.IsNull("qty"), 0D, r.Field(Of Double)("qty"))))
@@ -540,7 +540,7 @@ Partial Module clsConvert
                 Next
             Else
                 Dim stockGrouped = From row In dtTbl.AsEnumerable()
-                            Group row By Godownname = (If(row.IsNull("Godownname"), "", row.Field(Of String)("Godownname"))), pno1 = (IIf(row.IsNull("pno1"), 0, row.Field(Of Double)("pno1"))),
+                            Group row By Godownname = (If(row.IsNull("Godownname"), "", row.Field(Of String)("Godownname"))), pno1 = (If(row.IsNull("pno1"), 0D, row.Field(Of Double)("pno1"))),
                 batchno = (If(row.IsNull("batchno"), "", row.Field(Of String)("batchno")))
                             Into Group
                             Select Godownname, pno1, batchno, qty = (Group.Sum(Function(r) If(r.IsNull("qty"), 0D, r.Field(Of Double)("qty"))))
