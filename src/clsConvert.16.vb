@@ -24,7 +24,7 @@ Partial Module clsConvert
         ' check mytemp200.State to know whether the query ran.
         On Error Resume Next
         Dim st As String
-        Dim ds As Date
+        Dim ds As String
         Dim comps As String
         Dim comps1, comps2 As String
         Dim compb2 As String
@@ -38,7 +38,7 @@ Partial Module clsConvert
         Dim strdtProcessinginsql, strdtProcessingonsql As String
 
         Dim prve As String
-        Dim t As Date
+        Dim t As String
         Dim mytemp1 As New ADODB.Recordset
         ' The schema scan decides whether the two processing queries join the union. Naming a
         ' table that does not exist would make the whole UNION ALL statement fail.
@@ -59,7 +59,7 @@ Partial Module clsConvert
 
         ' The range ends the day before cdtt, so movements dated on cdtt itself are left out. For
         ' example, cdtt of 10 April gives t of 9 April.
-        t = cdtt.AddDays(-1)
+        t = cdtt.AddDays(-1).ToString("dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture)
         Dim mytemp As New ADODB.Recordset
 
         ' Only the first row of company is read. Its yearfrom becomes the start of every date
@@ -68,7 +68,7 @@ Partial Module clsConvert
         mytemp = Nothing
         mytemp = New ADODB.Recordset
         mytemp.Open(prve, mycon, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockUnspecified)
-        ds = mytemp.Fields("yearfrom").Value
+        ds = CDate(mytemp.Fields("yearfrom").Value).ToString("dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
         ' When compwise is False these four strings stay Nothing, and the & operator joins Nothing
         ' as an empty string. The queries then carry no company column and no extra group-by term.
@@ -91,10 +91,10 @@ Partial Module clsConvert
             ' act as a match. If STOCK holds several rows for one product and batch, the movement
             ' is summed once for each of them.
             strdtopening = "select prodstockopening.pno1" & comps & ",sum(prodstockopening.quantity+prodstockopening.quantityfree)as temp  from  ((prodstockopening left join product on product.pno1=prodstockopening.pno1)LEFT JOIN STOCK ON STOCK.PNO1=prodUCT.PNO1)left join party On product.company=party.pcode WHERE  STOCK.batchno=prodstockopening.batchno GROUP BY " & comps1 & "prodstockopening.pno1"
-            ' The date text is built with Mid from the Date converted to a string in the current
-            ' culture. Positions 1-2, 4-5 and 7-10 are read as day, month and year, then written
-            ' month-first between # marks. For example, 01/04/2019 becomes #04-01-2019#. This
-            ' gives the intended date only when the system short date is dd/MM/yyyy. The same
+            ' The date text is built with Mid from ds and t, which hold the dates as dd-MM-yyyy
+            ' text. Positions 1-2, 4-5 and 7-10 are read as day, month and year, then written
+            ' month-first between # marks. For example, 01-04-2019 becomes #04-01-2019#. This
+            ' does not depend on the system short date format. The same
             ' pattern repeats in every query below.
             strdtpurchase = "select purchasedetail.pno1" & comps & ", sum(purchasedetail.qtybilled+purchasedetail.qtyfree+qtyrepl) as temp from (((purchasedetail left join purchase on purchase.sno=purchasedetail.sno)RIGHT JOIN PRODUCT ON PRODUCT.PNO1=PURCHASEDETAIL.PNO1)LEFT JOIN STOCK ON STOCK.PNO1=prodUCT.PNO1)left join party On product.company=party.pcode WHERE  STOCK.batchno=purchasedetail.batchno and purchase.sdate between #" & Mid(ds, 4, 2) & "-" & Mid(ds, 1, 2) & "-" & Mid(ds, 7, 4) & "# and #" & Mid(t, 4, 2) & "-" & Mid(t, 1, 2) & "-" & Mid(t, 7, 4) & "# group by " & comps1 & "purchasedetail.pno1 "
 
@@ -158,14 +158,14 @@ Partial Module clsConvert
 
             ' These two queries are used only when the PROCESSING table exists. Output lines add
             ' stock and input lines remove it, both dated by the processing's dateofprocessing.
-            strdtProcessingonsql = "select processingoutdetail.outpno1qty as pno1" & comps & ", sum(processingoutdetail.outpno1qty) as temp from (((processingoutdetail LEFT join PROCESSING on processingoutdetail.processingname = PROCESSING.processingname)RIGHT JOIN PRODUCT ON PRODUCT.PNO1= PROCESSINGOUTDETAIL.outpno1)LEFT JOIN STOCK ON STOCK.PNO1=prodUCT.PNO1)left join party On product.company=party.pcode where STOCK.batchno=processingoutdetail.batchno and Processing.dateofprocessing between #" & Mid(ds, 4, 2) & "-" & Mid(ds, 1, 2) & "-" & Mid(ds, 7, 4) & "# and #" & Mid(t, 4, 2) & "-" & Mid(t, 1, 2) & "-" & Mid(t, 7, 4) & "# group by " & comps1 & "processingoutdetail.outpno1qty  "
-            strdtProcessinginsql = "select processingindetail.inpno1qty as pno1" & comps & ", sum(processingindetail.inpno1qty)*(-1) as temp from (((processingINdetail LEFT join PROCESSING on processingINdetail.processingname = PROCESSING.processingname)RIGHT JOIN PRODUCT ON PRODUCT.PNO1= PROCESSINGINDETAIL.INpno1)LEFT JOIN STOCK ON STOCK.PNO1=prodUCT.PNO1)left join party On product.company=party.pcode where STOCK.batchno=processingindetail.batchno and Processing.dateofprocessing between #" & Mid(ds, 4, 2) & "-" & Mid(ds, 1, 2) & "-" & Mid(ds, 7, 4) & "# and #" & Mid(t, 4, 2) & "-" & Mid(t, 1, 2) & "-" & Mid(t, 7, 4) & "# group by " & comps1 & "processingindetail.inpno1qty  "
+            strdtProcessingonsql = "select processingoutdetail.outpno1 as pno1" & comps & ", sum(processingoutdetail.outpno1qty) as temp from (((processingoutdetail LEFT join PROCESSING on processingoutdetail.processingname = PROCESSING.processingname)RIGHT JOIN PRODUCT ON PRODUCT.PNO1= PROCESSINGOUTDETAIL.outpno1)LEFT JOIN STOCK ON STOCK.PNO1=prodUCT.PNO1)left join party On product.company=party.pcode where STOCK.batchno=processingoutdetail.batchno and Processing.dateofprocessing between #" & Mid(ds, 4, 2) & "-" & Mid(ds, 1, 2) & "-" & Mid(ds, 7, 4) & "# and #" & Mid(t, 4, 2) & "-" & Mid(t, 1, 2) & "-" & Mid(t, 7, 4) & "# group by " & comps1 & "processingoutdetail.outpno1  "
+            strdtProcessinginsql = "select processingindetail.inpno1 as pno1" & comps & ", sum(processingindetail.inpno1qty)*(-1) as temp from (((processingINdetail LEFT join PROCESSING on processingINdetail.processingname = PROCESSING.processingname)RIGHT JOIN PRODUCT ON PRODUCT.PNO1= PROCESSINGINDETAIL.INpno1)LEFT JOIN STOCK ON STOCK.PNO1=prodUCT.PNO1)left join party On product.company=party.pcode where STOCK.batchno=processingindetail.batchno and Processing.dateofprocessing between #" & Mid(ds, 4, 2) & "-" & Mid(ds, 1, 2) & "-" & Mid(ds, 7, 4) & "# and #" & Mid(t, 4, 2) & "-" & Mid(t, 1, 2) & "-" & Mid(t, 7, 4) & "# group by " & comps1 & "processingindetail.inpno1  "
 
 
         Else
             ' The godown branch builds the same set of queries with Godownname as the leading
             ' column and group key. Stock is then split by godown as stored on each detail row.
-            strdtopening = "select prodstockopening.Godownname,prodstockopening.pno1" & comps & ",sum(prodstockopening.quantity+prodstockopening.quantityfree)as temp  from  ((prodstockopening left join product on product.pno1=prodstockopening.pno1)LEFT JOIN STOCK ON STOCK.PNO1=prodUCT.PNO1)left join party On product.company=party.pcode WHERE STOCK.batchno=prodstockopening.batchno and STOCK.batchno=prodstockopening.batchno GROUP BY prodstockopening.Godownname,prodstockopening.pno1 "
+            strdtopening = "select prodstockopening.Godownname,prodstockopening.pno1" & comps & ",sum(prodstockopening.quantity+prodstockopening.quantityfree)as temp  from  ((prodstockopening left join product on product.pno1=prodstockopening.pno1)LEFT JOIN STOCK ON STOCK.PNO1=prodUCT.PNO1)left join party On product.company=party.pcode WHERE STOCK.batchno=prodstockopening.batchno and STOCK.batchno=prodstockopening.batchno GROUP BY " & comps1 & "prodstockopening.Godownname,prodstockopening.pno1 "
             strdtpurchase = "select purchasedetail.Godownname,purchasedetail.pno1" & comps & ", sum(purchasedetail.qtybilled+purchasedetail.qtyfree+qtyrepl) as temp from (((purchasedetail left join purchase on purchasedetail.sno = purchase.sno)RIGHT JOIN PRODUCT ON PRODUCT.PNO1=purchasedetail.PNO1)LEFT JOIN STOCK ON STOCK.PNO1=PRODUCT.PNO1)left join party On product.company=party.pcode where STOCK.batchno=purchasedetail.batchno and purchase.sdate between #" & Mid(ds, 4, 2) & "-" & Mid(ds, 1, 2) & "-" & Mid(ds, 7, 4) & "# and #" & Mid(t, 4, 2) & "-" & Mid(t, 1, 2) & "-" & Mid(t, 7, 4) & "# group by " & comps1 & "purchasedetail.Godownname,purchasedetail.pno1 "
 
             strdtcredit = "select creditdetail.Godownname,creditdetail.pno1" & comps & ", sum(creditdetail.quantity+creditdetail.quantityfree) as temp from (((creditdetail left join credit on credit.creditno=creditdetail.creditno)RIGHT JOIN PRODUCT ON PRODUCT.PNO1=CREDITDETAIL.PNO1)LEFT JOIN STOCK ON STOCK.PNO1=prodUCT.PNO1)left join party On product.company=party.pcode where STOCK.batchno=creditdetail.batchno and credit.creditdate between #" & Mid(ds, 4, 2) & "-" & Mid(ds, 1, 2) & "-" & Mid(ds, 7, 4) & "# and #" & Mid(t, 4, 2) & "-" & Mid(t, 1, 2) & "-" & Mid(t, 7, 4) & "# and creditdetail.status='F' group by " & comps1 & "creditdetail.Godownname,creditdetail.pno1 "
@@ -206,8 +206,8 @@ Partial Module clsConvert
             strdttoutreturn = "select toutreturndetail.Godownname,toutreturndetail.pno1" & comps & ", sum(toutreturndetail.quantity+toutreturndetail.quantityfree) as temp from (((toutreturndetail left join transferout on transferout.invno=toutreturndetail.creditno)RIGHT JOIN PRODUCT ON PRODUCT.PNO1=TOUTRETURNDETAIL.PNO1)LEFT JOIN STOCK ON STOCK.PNO1=prodUCT.PNO1)left join party On product.company=party.pcode  where STOCK.batchno=toutreturndetail.batchno and transferout.invdate between #" & Mid(ds, 4, 2) & "-" & Mid(ds, 1, 2) & "-" & Mid(ds, 7, 4) & "# and #" & Mid(t, 4, 2) & "-" & Mid(t, 1, 2) & "-" & Mid(t, 7, 4) & "# and toutreturndetail.status='F' group by " & comps1 & "toutreturndetail.Godownname,toutreturndetail.pno1 "
             strdtpackreturn = "select packreturndetail.Godownname,packreturndetail.pno1" & comps & ", sum(packreturndetail.quantity+packreturndetail.quantityfree) as temp from (((packreturndetail left join PACK on packreturndetail.creditno=PACK.INVNO)RIGHT JOIN PRODUCT ON PRODUCT.PNO1=packreturndetail.PNO1)LEFT JOIN STOCK ON STOCK.PNO1=prodUCT.PNO1)left join party On product.company=party.pcode where STOCK.batchno=packreturndetail.batchno and pack.invdate between #" & Mid(ds, 4, 2) & "-" & Mid(ds, 1, 2) & "-" & Mid(ds, 7, 4) & "# and #" & Mid(t, 4, 2) & "-" & Mid(t, 1, 2) & "-" & Mid(t, 7, 4) & "# and convert=false and packreturndetail.status='F' group by " & comps1 & "packreturndetail.Godownname,packreturndetail.pno1 "
 
-            strdtProcessingonsql = "select processingoutdetail.Godownname,processingoutdetail.outpno1qty as pno1" & comps & ", sum(processingoutdetail.outpno1qty) as temp from (((processingoutdetail LEFT join PROCESSING on processingoutdetail.processingname = PROCESSING.processingname)RIGHT JOIN PRODUCT ON PRODUCT.PNO1= PROCESSINGOUTDETAIL.outpno1)LEFT JOIN STOCK ON STOCK.PNO1=prodUCT.PNO1)left join party On product.company=party.pcode where STOCK.batchno=processingoutdetail.batchno and Processing.dateofprocessing between #" & Mid(ds, 4, 2) & "-" & Mid(ds, 1, 2) & "-" & Mid(ds, 7, 4) & "# and #" & Mid(t, 4, 2) & "-" & Mid(t, 1, 2) & "-" & Mid(t, 7, 4) & "# group by " & comps1 & "processingoutdetail.Godownname,processingoutdetail.outpno1qty  "
-            strdtProcessinginsql = "select processingindetail.Godownname,processingindetail.inpno1qty as pno1" & comps & ", sum(processingindetail.inpno1qty)*(-1) as temp from (((processingINdetail LEFT join PROCESSING on processingINdetail.processingname = PROCESSING.processingname)RIGHT JOIN PRODUCT ON PRODUCT.PNO1= PROCESSINGINDETAIL.INpno1)LEFT JOIN STOCK ON STOCK.PNO1=prodUCT.PNO1)left join party On product.company=party.pcode where STOCK.batchno=processingindetail.batchno and Processing.dateofprocessing between #" & Mid(ds, 4, 2) & "-" & Mid(ds, 1, 2) & "-" & Mid(ds, 7, 4) & "# and #" & Mid(t, 4, 2) & "-" & Mid(t, 1, 2) & "-" & Mid(t, 7, 4) & "# group by " & comps1 & "processingindetail.Godownname,processingindetail.inpno1qty  "
+            strdtProcessingonsql = "select processingoutdetail.Godownname,processingoutdetail.outpno1 as pno1" & comps & ", sum(processingoutdetail.outpno1qty) as temp from (((processingoutdetail LEFT join PROCESSING on processingoutdetail.processingname = PROCESSING.processingname)RIGHT JOIN PRODUCT ON PRODUCT.PNO1= PROCESSINGOUTDETAIL.outpno1)LEFT JOIN STOCK ON STOCK.PNO1=prodUCT.PNO1)left join party On product.company=party.pcode where STOCK.batchno=processingoutdetail.batchno and Processing.dateofprocessing between #" & Mid(ds, 4, 2) & "-" & Mid(ds, 1, 2) & "-" & Mid(ds, 7, 4) & "# and #" & Mid(t, 4, 2) & "-" & Mid(t, 1, 2) & "-" & Mid(t, 7, 4) & "# group by " & comps1 & "processingoutdetail.Godownname,processingoutdetail.outpno1  "
+            strdtProcessinginsql = "select processingindetail.Godownname,processingindetail.inpno1 as pno1" & comps & ", sum(processingindetail.inpno1qty)*(-1) as temp from (((processingINdetail LEFT join PROCESSING on processingINdetail.processingname = PROCESSING.processingname)RIGHT JOIN PRODUCT ON PRODUCT.PNO1= PROCESSINGINDETAIL.INpno1)LEFT JOIN STOCK ON STOCK.PNO1=prodUCT.PNO1)left join party On product.company=party.pcode where STOCK.batchno=processingindetail.batchno and Processing.dateofprocessing between #" & Mid(ds, 4, 2) & "-" & Mid(ds, 1, 2) & "-" & Mid(ds, 7, 4) & "# and #" & Mid(t, 4, 2) & "-" & Mid(t, 1, 2) & "-" & Mid(t, 7, 4) & "# group by " & comps1 & "processingindetail.Godownname,processingindetail.inpno1  "
 
         End If
 
