@@ -27,6 +27,7 @@ Partial Module clsConvert
 
         If conx12.State = 1 Then conx12.Close()
         conx12.Open(constring)
+        Try
         ' Gname is pasted into SQL string literals below, so each single quote is doubled, e.g.
         ' O'Brien becomes O''Brien.
         Gname = Replace(Gname, "'", "''")
@@ -103,6 +104,7 @@ Partial Module clsConvert
         ' 01/04/2019 is counted, because BETWEEN includes both ends.
         If dtenddate < dtbegindate Then
             ReturnOpeningStock_Oledb_12082019 = tp
+            rsgu21.Close()
             Exit Function
         End If
         ' The two branches must build the same sub-selects with the same Type1 signs and differ
@@ -210,8 +212,10 @@ Partial Module clsConvert
             End While
         End If
 
-        If conx12.State = 1 Then conx12.Close()
         ReturnOpeningStock_Oledb_12082019 = tp
+        Finally
+            If conx12.State = 1 Then conx12.Close()
+        End Try
     End Function
 
     ''' <summary>
