@@ -123,6 +123,7 @@ Partial Module clsConvert
         ' Only the first company row is read.
         dpd31.Open(dtsql1, G_con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockPessimistic)
         GCompName = dpd31.Fields("name").Value
+        dpd31.Close()
 
         Dim newcmptable() As Object
         newcmptable = New Object(200) {}
@@ -224,7 +225,7 @@ Partial Module clsConvert
             dtsql4 = "select sum(quantity) as qt1 from saledetail where invno in (select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(pa))
             dtOrd = mpReturnDatatable(dtsql4, G_DtoleCon)
             If dtOrd.Rows.Count > 0 Then
-                If Not IsDBNull(dtOrd.Rows(0)("qt1").ToString) Then
+                If Not IsDBNull(dtOrd.Rows(0)("qt1")) Then
                     dpd23 = dtOrd.Rows(0)("qt1").ToString
                 Else
                     dpd23 = 0
@@ -237,7 +238,7 @@ Partial Module clsConvert
             dtsql5 = "Select sum(freequantity) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(pa))
             dtOrd = mpReturnDatatable(dtsql5, G_DtoleCon)
             If dtOrd.Rows.Count > 0 Then
-                If Not IsDBNull(dtOrd.Rows(0)("qt1").ToString) Then
+                If Not IsDBNull(dtOrd.Rows(0)("qt1")) Then
                     dpd26 = dtOrd.Rows(0)("qt1").ToString
                 Else
                     dpd26 = 0
@@ -252,7 +253,7 @@ Partial Module clsConvert
             dtsql6 = "Select max(discountper) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(pa))
             dtOrd = mpReturnDatatable(dtsql6, G_DtoleCon)
             If dtOrd.Rows.Count > 0 Then
-                If Not IsDBNull(dtOrd.Rows(0)("qt1").ToString) Then
+                If Not IsDBNull(dtOrd.Rows(0)("qt1")) Then
                     dpd25 = dtOrd.Rows(0)("qt1").ToString
                 Else
                     dpd25 = 0
@@ -265,7 +266,7 @@ Partial Module clsConvert
             dtsql7 = "Select max(discount) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(pa))
             dtOrd = mpReturnDatatable(dtsql7, G_DtoleCon)
             If dtOrd.Rows.Count > 0 Then
-                If Not IsDBNull(dtOrd.Rows(0)("qt1").ToString) Then
+                If Not IsDBNull(dtOrd.Rows(0)("qt1")) Then
                     dpd20 = dtOrd.Rows(0)("qt1").ToString
                 Else
                     dpd20 = 0
@@ -278,7 +279,7 @@ Partial Module clsConvert
             dtsql8 = "Select max(rate) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(pa))
             dtOrd = mpReturnDatatable(dtsql8, G_DtoleCon)
             If dtOrd.Rows.Count > 0 Then
-                If Not IsDBNull(dtOrd.Rows(0)("qt1").ToString) Then
+                If Not IsDBNull(dtOrd.Rows(0)("qt1")) Then
                     dpd19 = dtOrd.Rows(0)("qt1").ToString
                 Else
                     dpd19 = 0
@@ -311,7 +312,7 @@ Partial Module clsConvert
             dtsql10 = "Select sum(quantity+quantityfree) As qt1 from creditdetail where creditno In (Select credit.creditno from credit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(pa))
             dtOrd = mpReturnDatatable(dtsql10, G_DtoleCon)
             If dtOrd.Rows.Count > 0 Then
-                If Not IsDBNull(dtOrd.Rows(0)("qt1").ToString) Then
+                If Not IsDBNull(dtOrd.Rows(0)("qt1")) Then
                     myqty1 = dtOrd.Rows(0)("qt1").ToString
                 Else
                     myqty1 = 0
@@ -328,7 +329,7 @@ Partial Module clsConvert
             dtOrd = mpReturnDatatable(dtsql11, G_DtoleCon)
             If dtOrd.Rows.Count > 0 Then
                 If Not IsDBNull(dtOrd.Rows(0)("qt1").ToString) Then
-                    myqty1 = dtOrd.Rows(0)("qt1").ToString
+                    myqty1 = myqty1 + CDbl(dtOrd.Rows(0)("qt1").ToString)
                 Else
                     myqty1 = 0
                 End If
@@ -493,11 +494,12 @@ Partial Module clsConvert
         ' The name never contains ".ZIP" here, so ".zip" is always appended, giving for example
         ' "xxxx3101.033.zip".
         If FileName.ToUpper.Contains(".ZIP") = False Then FileName &= ".zip"
+        Err.Clear()
         zip.Save(FileName)
         zip.Dispose()
-        ' Success is judged only by whether the file exists after Save. An archive left from an
-        ' earlier run with the same name also counts.
-        If System.IO.File.Exists(FileName) = True Then
+        ' Success is judged by Save raising no error and the file existing after it, so an archive
+        ' left from an earlier run with the same name does not count.
+        If Err.Number = 0 AndAlso System.IO.File.Exists(FileName) = True Then
             i = 1
         End If
 
