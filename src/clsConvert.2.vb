@@ -131,6 +131,9 @@ Partial Module clsConvert
             CustomParty.List3.Visible = False
             CustomParty.List4.Visible = False
         Else
+            Mrs70.Close()
+            _dao_rs1.Close()
+            _Dao_db.Close()
             Exit Sub
         End If
 
@@ -149,7 +152,7 @@ Partial Module clsConvert
                 Mytable3_.MoveFirst()
                 ' The party is located by its displayed name. If two parties share a name, Find
                 ' stops at the first match after MoveFirst.
-                Mytable3_.Find("pname='" & CustomParty.List1.Items.Item(x) & "'")
+                Mytable3_.Find("pname='" & Replace(CustomParty.List1.Items.Item(x), "'", "''") & "'")
                 Mytable334_.Fields("dinteger").Value = Mytable3_.Fields("pcode").Value
                 Mytable334_.Update()
                 _dao_rs1.AddNew()
@@ -430,12 +433,8 @@ Partial Module clsConvert
                 MRST.MoveFirst()
 
                 If Not IsDBNull(MRST.Fields("qt1").Value) Then
-                    dqt1 = MRST.Fields("qt1").Value
-                Else
-                    dqt1 = 0
+                    dqt1 = dqt1 + MRST.Fields("qt1").Value
                 End If
-            Else
-                dqt1 = 0
             End If
             _dao_rs2.Fields("sret_qty").Value = dqt1
             If MRST.State = 1 Then MRST.Close()
@@ -594,6 +593,14 @@ Partial Module clsConvert
             _dao_rs2.Update()
             Mrs1.MoveNext()
         Loop
+        Mrs70.Close()
+        SMRS1.Close()
+        Mrs1.Close()
+        Mrs2.Close()
+        Mrs_t.Close()
+        _dao_rs1.Close()
+        _dao_rs2.Close()
+        _dao_rs7.Close()
         ' The DAO database is closed before its .dbf files are read into the archive.
         _Dao_db.Close()
         MsgBox("Import Completed", MsgBoxStyle.Information)
