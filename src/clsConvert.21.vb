@@ -107,6 +107,7 @@ Partial Module clsConvert
                 G_con.Close()
                 End
             Else
+                dtLAstDate = Convert.ToDateTime(sfile1.Rows(0).Item("LastUploadDateTime"))
                 If dtLAstDate > Now.Date Then
                     G_DtoleCon.Close()
                     If G_con.State = ConnectionState.Open Then
@@ -133,9 +134,9 @@ Partial Module clsConvert
             ' dd/MM/yyyy text. A last upload on day 17 of a month gives day 01 of that month.
             cdt1 = Format(cdt1, "01/MM/yyyy")
 
-            ' The period ends on the last upload date itself, unless quarterly or half-yearly
-            ' moves it 3 or 6 months on below.
-            cdt2 = dtLAstDate
+            ' The period ends today, unless quarterly or half-yearly sets it 3 or 6 months after
+            ' the last upload date below.
+            cdt2 = Now.Date
 
             Dim sPerText As String = ""
 
@@ -323,8 +324,7 @@ Partial Module clsConvert
         Dim sSASTxt As String = True
 
         ' All output names follow the pattern: prefix, stockist code, then the end date as ddMMyy.
-        ' Code 00123 ending on day 05 of month 03 with year 24 gives P00123050324.txt. The zip
-        ' step picks text files by this suffix, so a file named without it is left out.
+        ' Code 00123 ending on day 05 of month 03 with year 24 gives P00123050324.txt.
         sProdTxt = "P" & scustcode & sTodayIMSDate & sTodayIMSMonth & sTodayIMSYear & ".txt" 'Product
         sSaleTxt = "S" & scustcode & sTodayIMSDate & sTodayIMSMonth & sTodayIMSYear & ".txt" 'Sale
         sCustTxt = "C" & scustcode & sTodayIMSDate & sTodayIMSMonth & sTodayIMSYear & ".txt" 'Customer
@@ -594,18 +594,18 @@ Partial Module clsConvert
             If I = 0 Then StrSelectstr.Append("[")
             StrSelectstr.Append("{")
 
-            StrSelectstr.Append("""STK_CODE"":" & scustcode & ",")
+            StrSelectstr.Append("""STK_CODE"":""" & scustcode & """,")
             StrSelectstr.Append("""CUST_CODE"":""" & CUST_CODE & """,")
-            StrSelectstr.Append("""CUST_NAME"":""" & CUST_NAME & """,")
-            StrSelectstr.Append("""CUST_ADD"":""" & CUST_ADD & """,")
-            StrSelectstr.Append("""CUST_ADD1"":""" & cust_add1 & """,")
-            StrSelectstr.Append("""CUST_ADD2"":""" & cust_add2 & """,")
-            StrSelectstr.Append("""CITY"":""" & city & """,")
-            StrSelectstr.Append("""STATE"":""" & state & """,")
-            StrSelectstr.Append("""ZIP"":" & zip & ",")
-            StrSelectstr.Append("""TEL"":""" & tel & """,")
-            StrSelectstr.Append("""DL_Number"":""" & DL_Number & """,")
-            StrSelectstr.Append("""GSTIN"":""" & GSTIN & """")
+            StrSelectstr.Append("""CUST_NAME"":""" & JsonText(CUST_NAME) & """,")
+            StrSelectstr.Append("""CUST_ADD"":""" & JsonText(CUST_ADD) & """,")
+            StrSelectstr.Append("""CUST_ADD1"":""" & JsonText(cust_add1) & """,")
+            StrSelectstr.Append("""CUST_ADD2"":""" & JsonText(cust_add2) & """,")
+            StrSelectstr.Append("""CITY"":""" & JsonText(city) & """,")
+            StrSelectstr.Append("""STATE"":""" & JsonText(state) & """,")
+            StrSelectstr.Append("""ZIP"":" & Val(zip) & ",")
+            StrSelectstr.Append("""TEL"":""" & JsonText(tel) & """,")
+            StrSelectstr.Append("""DL_Number"":""" & JsonText(DL_Number) & """,")
+            StrSelectstr.Append("""GSTIN"":""" & JsonText(GSTIN) & """")
             If I = imCount Then
                 StrSelectstr.Append("}")
                 StrSelectstr.Append("]")
@@ -742,9 +742,9 @@ Partial Module clsConvert
 
             StrSelectstrProd.Append("""STK_CODE"":""" & PSTK_CODE & """,")
             StrSelectstrProd.Append("""COMP_CODE"":""" & COMP_CODE & """,")
-            StrSelectstrProd.Append("""COMP_NAME"":""" & COMP_NAME & """,")
+            StrSelectstrProd.Append("""COMP_NAME"":""" & JsonText(COMP_NAME) & """,")
             StrSelectstrProd.Append("""PROD_CODE"":""" & PROD_CODE & """,")
-            StrSelectstrProd.Append("""PROD_NAME"":""" & PROD_NAME & """,")
+            StrSelectstrProd.Append("""PROD_NAME"":""" & JsonText(PROD_NAME) & """,")
             StrSelectstrProd.Append("""PACK_NAME"":""" & PACK_NAME & """,")
             ' Prices become JSON numbers through Val. Val reads only "." as the decimal separator,
             ' so "12.50" gives 12.5, and an empty value gives 0.
@@ -964,9 +964,13 @@ Partial Module clsConvert
             Mytable8_.Find("pno1=" & Val(mytemp5.Rows(I).Item("pNO1").ToString), 0, SearchDirectionEnum.adSearchForward)
 
             STK_CODE2 = scustcode
-            ' A return with no RetInvno is written with an empty customer code.
-            Dim sRetInvno As String = mytemp5.Rows(I).Item("RetInvno").ToString
-            If sRetInvno <> "" Then
+            ' Customer and date come from the sale invoice named by RetInvno, less a "SALE-"
+            ' prefix. A return with no RetInvno, or one whose invoice is not in the sale table,
+            ' gets them empty.
+            Dim sRetInvno As String = Replace(mytemp5.Rows(I).Item("RetInvno").ToString.ToUpper, "SALE-", "")
+            Mytable5_.MoveFirst()
+            Mytable5_.Find("invno='" & sRetInvno.Replace("'", "''") & "'")
+            If sRetInvno <> "" And Not Mytable5_.EOF Then
                 CUST_CODE2 = LTrim(Str(Mytable5_.Fields("pcode").Value))
             Else
                 CUST_CODE2 = ""
@@ -974,13 +978,14 @@ Partial Module clsConvert
 
             PROD_CODE2 = LTrim(Str(mytemp5.Rows(I).Item("pNO1").ToString))
 
-            TRAN_DATE2 = Format(Mytable5_.Fields("invdate").Value, "dd/MM/yyyy")
+            TRAN_DATE2 = If(Mytable5_.EOF, "", Format(Mytable5_.Fields("invdate").Value, "dd/MM/yy"))
             INV_NUM2 = mytemp5.Rows(I).Item("creditno").ToString
             BATCH_NUM2 = mytemp5.Rows(I).Item("batchno").ToString
 
+            EXP_DATE2 = ""
             Dim PTRRows53() As DataRow
             ' The returned batch's expiry comes from the first matching row of mysas.
-            PTRRows53 = mysas.Select("pno1=" & PROD_CODE2.ToString & " and batchno='" & BATCH_NUM2 & "'")
+            PTRRows53 = mysas.Select("pno1=" & PROD_CODE2.ToString & " and batchno='" & BATCH_NUM2.Replace("'", "''") & "'")
 
             If PTRRows53.Length > 0 Then
                 If IsDBNull(PTRRows53(0).Item("expdate")) Then
@@ -1062,6 +1067,7 @@ Partial Module clsConvert
             My.Computer.FileSystem.WriteAllText(WArea & "\" & sSaleJson, StrSelectstrSale.ToString, False)
             My.Computer.FileSystem.WriteAllText(WArea & "\" & sSaleJson, StrCRTnSaleJson.ToString, True)
         Else
+            If StrSelectstrSale.Length = 0 Then StrSelectstrSale.Append("[")
             StrSelectstrSale.Append("]")
             My.Computer.FileSystem.WriteAllText(WArea & "\" & sSaleJson, StrSelectstrSale.ToString, False)
         End If
@@ -1134,8 +1140,9 @@ Partial Module clsConvert
             Minv_date = Format(mytemp7.Rows(I).Item("invdate"), "dd/MM/yyyy")
 
             mprod_CODE = LTrim(Str(mytemp7.Rows(I).Item("pNO1").ToString))
+            mprod_name = mytemp7.Rows(I).Item("PrdName").ToString
 
-            mpack_size = LTrim(Str(mytemp7.Rows(I).Item("pack1").ToString)) & "X" & LTrim(Str(mytemp7.Rows(I).Item("pack1").ToString))
+            mpack_size = LTrim(Str(mytemp7.Rows(I).Item("pack1").ToString)) & "X" & LTrim(Str(mytemp7.Rows(I).Item("pack2").ToString))
             mcomp_name = mytemp7.Rows(I).Item("companyname").ToString
 
             mcomp_code = mytemp7.Rows(I).Item("companycode").ToString
@@ -1190,9 +1197,9 @@ Partial Module clsConvert
             StrCMStkJson.Append("""STK_CODE"":""" & MSTK_CODE & """,")
             StrCMStkJson.Append("""inv_date"":""" & Minv_date & """,")
             StrCMStkJson.Append("""prod_CODE"":""" & mprod_CODE & """,")
-            StrCMStkJson.Append("""prod_name"":""" & mprod_name & """,")
+            StrCMStkJson.Append("""prod_name"":""" & JsonText(mprod_name) & """,")
             StrCMStkJson.Append("""pack_size"":""" & mpack_size & """,")
-            StrCMStkJson.Append("""comp_name"":""" & mcomp_name & """,")
+            StrCMStkJson.Append("""comp_name"":""" & JsonText(mcomp_name) & """,")
             StrCMStkJson.Append("""comp_code"":""" & mcomp_code & """,")
             StrCMStkJson.Append("""BatchNum"":""" & mBatchNum & """,")
             StrCMStkJson.Append("""EXP_DATE"":""" & mexp_date & """,")
@@ -1480,12 +1487,12 @@ Partial Module clsConvert
             ' Every lookup in this loop uses the same filter: product number, batch and the
             ' company's party name must all match. With no match the sum is DBNull, ToString gives
             ' "" and Val turns that into 0 opening stock.
-            dblQty = Val(mytempop.Compute("sum(Qty)", "pno1=" & Val(str5) & " And batchno='" & bacthno & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString & "'").ToString)
+            dblQty = Val(mytempop.Compute("sum(Qty)", "pno1=" & Val(str5) & " And batchno='" & bacthno.Replace("'", "''") & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString & "'").ToString)
             open_qty = 0
             open_qty = dblQty.ToString
             purqty = "0"
 
-            PTRRows = mypur.Select("pno1=" & Val(str5) & " and batchno='" & bacthno & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString & "'")
+            PTRRows = mypur.Select("pno1=" & Val(str5) & " and batchno='" & bacthno.Replace("'", "''") & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString & "'")
 
             If PTRRows.Length > 0 Then
                 If Not IsDBNull(PTRRows(0).Item("qt1")) Then
@@ -1506,7 +1513,7 @@ Partial Module clsConvert
 
             Dim tinqty As String = "0"
             Dim tinfreeqty As String = "0"
-            PTRRows = mytrfin.Select("pno1=" & Val(str5) & " and batchno='" & bacthno & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString & "'")
+            PTRRows = mytrfin.Select("pno1=" & Val(str5) & " and batchno='" & bacthno.Replace("'", "''") & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString & "'")
 
             If PTRRows.Length > 0 Then
                 If Not IsDBNull(PTRRows(0).Item("qt1")) Then
@@ -1534,7 +1541,7 @@ Partial Module clsConvert
             purreturnqty = "0"
             purreturnfreeqty = "0"
 
-            PTRRows = mycdn.Select("pno1=" & Val(str5) & " and batchno='" & bacthno & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString & "'")
+            PTRRows = mycdn.Select("pno1=" & Val(str5) & " and batchno='" & bacthno.Replace("'", "''") & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString & "'")
 
             If PTRRows.Length > 0 Then
                 If Not IsDBNull(PTRRows(0).Item("qt1")) Then
@@ -1555,7 +1562,7 @@ Partial Module clsConvert
 
             salereturnqty = "0"
             salereturnfreeqty = "0"
-            PTRRows = mycredit.Select("pno1=" & Val(str5) & " and batchno='" & bacthno & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString & "'")
+            PTRRows = mycredit.Select("pno1=" & Val(str5) & " and batchno='" & bacthno.Replace("'", "''") & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString & "'")
 
             If PTRRows.Length > 0 Then
                 If Not IsDBNull(PTRRows(0).Item("qt1")) Then
@@ -1574,7 +1581,7 @@ Partial Module clsConvert
                 salereturnfreeqty = "0"
             End If
 
-            PTRRows = mysale.Select("pno1=" & Val(str5) & " and batchno='" & bacthno & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString & "'")
+            PTRRows = mysale.Select("pno1=" & Val(str5) & " and batchno='" & bacthno.Replace("'", "''") & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString & "'")
 
             If PTRRows.Length > 0 Then
                 If Not IsDBNull(PTRRows(0).Item("qt1")) Then
@@ -1595,7 +1602,7 @@ Partial Module clsConvert
 
             Dim trfoutqty As String = "0"
             Dim trfoutfreeqty As String = "0"
-            PTRRows = mytrfout.Select("pno1=" & Val(str5) & " and batchno='" & bacthno & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString & "'")
+            PTRRows = mytrfout.Select("pno1=" & Val(str5) & " and batchno='" & bacthno.Replace("'", "''") & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString & "'")
 
             If PTRRows.Length > 0 Then
                 If Not IsDBNull(PTRRows(0).Item("qt1")) Then
@@ -1620,7 +1627,7 @@ Partial Module clsConvert
             sscfreeqty = Val(sscfreeqty) + Val(trfoutfreeqty)
 
             Dim trfoutadjqty As String = "0"
-            PTRRows = mytrfout.Select("pno1=" & Val(str5) & " and batchno='" & bacthno & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString & "'")
+            PTRRows = mytrfout.Select("pno1=" & Val(str5) & " and batchno='" & bacthno.Replace("'", "''") & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString & "'")
 
             If PTRRows.Length > 0 Then
                 If Not IsDBNull(PTRRows(0).Item("qt1")) Then
@@ -1633,11 +1640,15 @@ Partial Module clsConvert
             End If
 
             Dim adjinqty As String = "0"
-            PTRRows = myadj.Select("pno1=" & Val(str5) & " and batchno='" & bacthno & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString & "'")
+            PTRRows = myadj.Select("pno1=" & Val(str5) & " and batchno='" & bacthno.Replace("'", "''") & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString & "'")
 
             If PTRRows.Length > 0 Then
                 If Not IsDBNull(PTRRows(0).Item("qt1")) Then
-                    adjinqty = PTRRows(0).Item("qt1").ToString
+                    Dim dAdjQty As Double = 0
+                    For Each rAdj As DataRow In PTRRows
+                        If Not IsDBNull(rAdj.Item("qt1")) Then dAdjQty += CDbl(rAdj.Item("qt1"))
+                    Next
+                    adjinqty = dAdjQty.ToString
                 Else
                     adjinqty = "0"
                 End If
@@ -1650,7 +1661,7 @@ Partial Module clsConvert
             adjustmentqty = CStr(CDbl(adjinqty) - CDbl(trfoutadjqty))
 
             dblQty = 0.0
-            dblQty = Convert.ToDouble(mytempcls.Compute("sum(Qty)", "pno1=" & Val(prodcutcode) & " And batchno='" & bacthno & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString & "'").ToString)
+            dblQty = Convert.ToDouble(mytempcls.Compute("sum(Qty)", "pno1=" & Val(prodcutcode) & " And batchno='" & bacthno.Replace("'", "''") & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString & "'").ToString)
 
             closinstockqty = 0
             closinstockqty = dblQty.ToString
@@ -1673,7 +1684,7 @@ Partial Module clsConvert
             StrSasStkJson.Append("""Prod_Code"":""" & prodcutcode & """,")
             StrSasStkJson.Append("""PRODUCT_IUC"":""" & productiuc & """,")
             StrSasStkJson.Append("""IMS_COMPANY_CODE"":""" & imscode & """,")
-            StrSasStkJson.Append("""PRODUCT_NAME"":""" & pname & """,")
+            StrSasStkJson.Append("""PRODUCT_NAME"":""" & JsonText(pname) & """,")
             StrSasStkJson.Append("""BATCH_NUMBER"":""" & bacthno & """,")
             StrSasStkJson.Append("""EXPIRY_DATE"":""" & expirydate & """,")
             StrSasStkJson.Append("""OPENING_STOCK"":" & Val(open_qty) & ",")
@@ -1749,10 +1760,9 @@ Partial Module clsConvert
 
         Dim filestr() As String
 
-        ' Only .txt files ending with the code plus cdt2's ddMMyy are zipped, and they are placed
-        ' at the archive root. The JSON files stay only in WArea. Any other text file in WArea
-        ' with the same ending is included too.
-        filestr = IO.Directory.GetFiles(WArea, "*" & scustcode & Format(cdt2, "dd") & Format(cdt2, "MM") & Format(cdt2, "yy") & ".txt")
+        ' Only the five .txt files written above are zipped, and they are placed at the archive
+        ' root. The JSON files stay only in WArea.
+        filestr = {WArea & "\" & sCustTxt, WArea & "\" & sProdTxt, WArea & "\" & sSaleTxt, WArea & "\" & sStkTxt, WArea & "\" & sSASTxt}
 
         For Each sFl As String In filestr
             ZipFiles.AddFile(sFl, "")
@@ -1775,7 +1785,7 @@ Partial Module clsConvert
         If sumfleend <> 0 Then
             Using cd As New OleDbCommand
                 cd.Connection = G_DtoleCon
-                ' LastUploadDateTime becomes the period end cdt2, not today, written as an Access
+                ' LastUploadDateTime becomes the period end cdt2, written as an Access
                 ' date literal. The scheduled gates above compare against this value.
                 cd.CommandText = "update ExportDetail_AI set LastUploadDateTime=#" & Format(cdt2, "MM/dd/yyyy") & "#"
                 cd.CommandType = CommandType.Text
@@ -1804,7 +1814,7 @@ Partial Module clsConvert
             spth = System.Windows.Forms.Application.StartupPath & "\OPERATION\PatchAutoUploadHistory\IMS_History_" & Format(Now.Date, "ddMMyy") & ".txt"
             Dim stra As String = vbCrLf & "=========================================" & vbCrLf
 
-            stra = loStrMsg & vbCrLf
+            stra = stra & loStrMsg & vbCrLf
             If sumfleend > 0 Then
                 stra &= Format(Now, "dd/MM/yy hh:mm:ss tt") & ":     Text And Json Files Generated Successfully At: " & sDattpath
             Else
@@ -1830,16 +1840,30 @@ Partial Module clsConvert
 Gagal:
         ' Any runtime error in this procedure lands here. The message and number go to the
         ' ImsError_JSon log, and the last argument differs by whether the file already exists.
-        ' Resume Next then carries on with the statement after the one that failed. A failed query
-        ' therefore leaves its table with its earlier value, and the export keeps going.
+        ' The export then stops. An interactive run hides the Wait form, reports the failure and
+        ' returns, and a scheduled run closes both connections and ends.
         If System.IO.File.Exists(spath) = True Then
             mpWriteToTextFile(spath, Err.Description & " " & Err.Number, 1)
         Else
             mpWriteToTextFile(spath, Err.Description & " " & Err.Number, 0)
         End If
-        Resume Next
+        If CallingSource = False Then
+            Wait.Hide()
+            MsgBox("Text And Json Files Generated Failed!", MsgBoxStyle.Critical, "PMS IMS")
+            Exit Sub
+        Else
+            G_DtoleCon.Close()
+            If G_con.State = ConnectionState.Open Then
+                G_con.Close()
+            End If
+            End
+        End If
 
     End Sub
+
+    Private Function JsonText(ByVal s As String) As String
+        Return s.Replace("\", "\\").Replace("""", "\""")
+    End Function
 
 
 End Module
