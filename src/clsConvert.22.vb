@@ -5,6 +5,7 @@ Partial Module clsConvert
     Public Sub OpenTableIMS_DtOleDbAll_G040121()
         On Error GoTo Err_Handler
         Dim e As String = ""
+        Dim hadError As Boolean = False
         ' CallingSource False means an interactive run, with message boxes, the company picker and
         ' the progress form. True means the unattended run, which ends by closing the connections
         ' and exiting the application.
@@ -31,6 +32,7 @@ Partial Module clsConvert
                 G_DtoleCon.Close()
                 G_con.Close()
                 Call Application.Exit()
+                Exit Sub
             Else
                 Exit Sub
             End If
@@ -86,6 +88,7 @@ Partial Module clsConvert
                 G_DtoleCon.Close()
                 G_con.Close()
                 Call Application.Exit()
+                Exit Sub
             Else
                 dt = Convert.ToDateTime(DtIms.Rows(0)("LastUploadDateTime"))
                 ' A last-upload date later than today means the window is not due yet.
@@ -95,6 +98,7 @@ Partial Module clsConvert
                         G_con.Close()
                     End If
                     Call Application.Exit()
+                    Exit Sub
                 End If
 
             End If
@@ -105,6 +109,7 @@ Partial Module clsConvert
                 G_DtoleCon.Close()
                 G_con.Close()
                 Call Application.Exit()
+                Exit Sub
             End If
             ' e collects the company list, last upload date and window text. The daily history
             ' file receives it at the end of a scheduled run.
@@ -534,18 +539,18 @@ Partial Module clsConvert
                 JsonbldP.Append("[")
             End If
             JsonbldP.Append("{")
-            JsonbldP.Append("""STK_CODE"":" & qno & ",")
+            JsonbldP.Append("""STK_CODE"":" & """" & qno & """" & ",")
             JsonbldP.Append("""CUST_CODE"":" & """" & qno_code & """" & ",")
-            JsonbldP.Append("""CUST_NAME"":" & """" & qno_name & """" & ",")
-            JsonbldP.Append("""CUST_ADD"":" & """" & qno_add & """" & ",")
-            JsonbldP.Append("""CUST_ADD1"":" & """" & qno_add1 & """" & ",")
-            JsonbldP.Append("""CUST_ADD2"":" & """" & qno_add2 & """" & ",")
-            JsonbldP.Append("""CITY"":" & """" & qno_city & """" & ",")
-            JsonbldP.Append("""STATE"":" & """" & qno_state & """" & ",")
-            JsonbldP.Append("""ZIP"":" & qno_zip & ",")
-            JsonbldP.Append("""TEL"":" & """" & qno_tel & """" & ",")
-            JsonbldP.Append("""DL_Number"":" & """" & qno_dl & """" & ",")
-            JsonbldP.Append("""GSTIN"":" & """" & qno_gst & """")
+            JsonbldP.Append("""CUST_NAME"":" & """" & JsonText(qno_name) & """" & ",")
+            JsonbldP.Append("""CUST_ADD"":" & """" & JsonText(qno_add) & """" & ",")
+            JsonbldP.Append("""CUST_ADD1"":" & """" & JsonText(qno_add1) & """" & ",")
+            JsonbldP.Append("""CUST_ADD2"":" & """" & JsonText(qno_add2) & """" & ",")
+            JsonbldP.Append("""CITY"":" & """" & JsonText(qno_city) & """" & ",")
+            JsonbldP.Append("""STATE"":" & """" & JsonText(qno_state) & """" & ",")
+            JsonbldP.Append("""ZIP"":" & Val(qno_zip) & ",")
+            JsonbldP.Append("""TEL"":" & """" & JsonText(qno_tel) & """" & ",")
+            JsonbldP.Append("""DL_Number"":" & """" & JsonText(qno_dl) & """" & ",")
+            JsonbldP.Append("""GSTIN"":" & """" & JsonText(qno_gst) & """")
             If j = COUNTER Then
                 JsonbldP.Append("}")
                 JsonbldP.Append("]")
@@ -670,9 +675,9 @@ Partial Module clsConvert
             JsonbldC.Append("{")
             JsonbldC.Append("""STK_CODE"":" & """" & qno1 & """" & ",")
             JsonbldC.Append("""COMP_CODE"":" & """" & qno_comp_code & """" & ",")
-            JsonbldC.Append("""COMP_NAME"":" & """" & qno_comp_name & """" & ",")
+            JsonbldC.Append("""COMP_NAME"":" & """" & JsonText(qno_comp_name) & """" & ",")
             JsonbldC.Append("""PROD_CODE"":" & """" & qno_prod_code & """" & ",")
-            JsonbldC.Append("""PROD_NAME"":" & """" & qno_prod_name & """" & ",")
+            JsonbldC.Append("""PROD_NAME"":" & """" & JsonText(qno_prod_name) & """" & ",")
             JsonbldC.Append("""PACK_NAME"":" & """" & qno_pack_name & """" & ",")
             ' Numeric JSON values go through Val. Empty or non-numeric text becomes 0, and only
             ' leading digits are read, so "12.5abc" gives 12.5.
@@ -891,21 +896,25 @@ Partial Module clsConvert
             Mytable8_.Find("pno1=" & Val(dtcredit.Rows(j)("pNO1").ToString))
 
             q_date_numsr = qno
-            Dim retInvno As String = dtcredit.Rows(j)("RetInvno").ToString
-            If retInvno <> "" Then
+            ' Customer and date come from the sale invoice named by RetInvno, less a "SALE-"
+            ' prefix; empty when there is none or it is not in the sale table.
+            Dim retInvno As String = Replace(dtcredit.Rows(j)("RetInvno").ToString.ToUpper, "SALE-", "")
+            Mytable5_.MoveFirst()
+            Mytable5_.Find("invno='" & retInvno.Replace("'", "''") & "'")
+            If retInvno <> "" And Not Mytable5_.EOF Then
                 q_cust_codesr = LTrim(Str(Mytable5_.Fields("pcode").Value))
             Else
                 q_cust_codesr = ""
             End If
             q_prod_codesr = LTrim(Str(dtcredit.Rows(j)("pNO1").ToString))
-            q_tran_datesr = Format((Mytable5_.Fields("invdate").Value), "dd/MM/yyyy")
+            q_tran_datesr = If(Mytable5_.EOF, "", Format((Mytable5_.Fields("invdate").Value), "dd/MM/yy"))
             q_inv_numsr = dtcredit.Rows(j)("creditno").ToString
             q_batch_numsr = dtcredit.Rows(j)("batchno").ToString
             Dim result As DataRow()
 
             ' The batch lookup uses the product code unquoted and the batch number quoted, so the
             ' product code must be numeric.
-            result = dtStock.Select("pno1=" & q_prod_codesr.ToString & " and batchno='" & q_batch_numsr & "'")
+            result = dtStock.Select("pno1=" & q_prod_codesr.ToString & " and batchno='" & q_batch_numsr.Replace("'", "''") & "'")
 
             If result.Length > 0 Then
                 If IsDBNull(result(0)("expdate")) = True Then
@@ -986,6 +995,7 @@ Partial Module clsConvert
             Call My.Computer.FileSystem.WriteAllText(WArea & "\" & jkeyS, JsonbldM.ToString, True)
 
         Else
+            If JsonbldS.Length = 0 Then JsonbldS.Append("[")
             JsonbldS.Append("]")
 
             Call My.Computer.FileSystem.WriteAllText(WArea & "\" & jkeyS, JsonbldS.ToString, False)
@@ -1100,9 +1110,9 @@ Partial Module clsConvert
             JsonbldMS.Append("""STK_CODE"":" & """" & m_stk_code & """" & ",")
             JsonbldMS.Append("""inv_date"":" & """" & m_inv_date & """" & ",")
             JsonbldMS.Append("""prod_CODE"":" & """" & m_prod_code & """" & ",")
-            JsonbldMS.Append("""prod_name"":" & """" & m_prod_name & """" & ",")
+            JsonbldMS.Append("""prod_name"":" & """" & JsonText(m_prod_name) & """" & ",")
             JsonbldMS.Append("""pack_size"":" & """" & m_pack_size & """" & ",")
-            JsonbldMS.Append("""comp_name"":" & """" & m_comp_name & """" & ",")
+            JsonbldMS.Append("""comp_name"":" & """" & JsonText(m_comp_name) & """" & ",")
             JsonbldMS.Append("""comp_code"":" & """" & m_comp_code & """" & ",")
             JsonbldMS.Append("""BatchNum"":" & """" & m_batch_num & """" & ",")
             JsonbldMS.Append("""EXP_DATE"":" & """" & m_exp_date & """" & ",")
@@ -1337,6 +1347,7 @@ Partial Module clsConvert
         Dim tempQty As Double
         Dim tempTrIn, tempTrInFree, tempTrOut, tempTrOutFree, tempAdjOut, tempAdjIn As String
         Dim rowsFound As DataRow()
+        Dim dtIuc As DataTable = mpReturnDatatable("select pno1, iuc from product", G_DtoleCon)
 
         Do Until j >= dtStockTran.Rows.Count
             sbTimeCheck.Append((j + 1).ToString.PadLeft(8) & ". " & Now.ToString & vbCrLf)
@@ -1351,9 +1362,13 @@ Partial Module clsConvert
 
             ProductCode = PRODCODE
 
+            PRODUCT_IUC = ""
+            rowsFound = dtIuc.Select("pno1=" & Val(ProductCode))
+            If rowsFound.Length > 0 Then PRODUCT_IUC = rowsFound(0)("iuc").ToString
+
             BATCHNO = ""
             IMS_COMPCODE = LTrim(Str(dtStockTran.Rows(j)("company").ToString))
-            IMS_PRODNAME = dtStockTran.Rows(j)("company").ToString.Trim
+            IMS_PRODNAME = dtStockTran.Rows(j)("pname").ToString.Trim
             BATCHNO = dtStockTran.Rows(j)("batchno").ToString
             EXPDATE = ""
             If Not IsDBNull(dtStockTran.Rows(j)("expdate")) Then
@@ -1361,13 +1376,13 @@ Partial Module clsConvert
             End If
 
             '************For OPENING STOCK********************
-            tempQty = Val(dtopen.Compute("sum(Qty)", "pno1=" & Val(ProductCode) & " And batchno='" & BATCHNO & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString & "'").ToString)
+            tempQty = Val(dtopen.Compute("sum(Qty)", "pno1=" & Val(ProductCode) & " And batchno='" & BATCHNO.Replace("'", "''") & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString & "'").ToString)
             OPENINGSTK = 0
             OPENINGSTK = tempQty.ToString
 
             '************For GOODS RECEIVED********************
             GRECEIVED = "0"
-            rowsFound = dtpo1.Select("pno1=" & Val(ProductCode) & " and batchno='" & BATCHNO & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString & "'")
+            rowsFound = dtpo1.Select("pno1=" & Val(ProductCode) & " and batchno='" & BATCHNO.Replace("'", "''") & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString & "'")
             If rowsFound.Length > 0 Then
                 If Not IsDBNull(rowsFound(0)("qt1")) Then
                     GRECEIVED = rowsFound(0)("qt1").ToString
@@ -1386,7 +1401,7 @@ Partial Module clsConvert
 
             tempTrIn = "0"
             tempTrInFree = "0"
-            rowsFound = dtpo2.Select("pno1=" & Val(ProductCode) & " and batchno='" & BATCHNO & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString & "'")
+            rowsFound = dtpo2.Select("pno1=" & Val(ProductCode) & " and batchno='" & BATCHNO.Replace("'", "''") & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString & "'")
             If rowsFound.Length > 0 Then
                 If Not IsDBNull(rowsFound(0)("qt1")) Then
                     tempTrIn = rowsFound(0)("qt1").ToString
@@ -1411,7 +1426,7 @@ Partial Module clsConvert
             '************For PURCHASE RETURN********************
             PRETURN = "0"
             PRETURNFREE = "0"
-            rowsFound = dtpo3.Select("pno1=" & Val(ProductCode) & " and batchno='" & BATCHNO & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString & "'")
+            rowsFound = dtpo3.Select("pno1=" & Val(ProductCode) & " and batchno='" & BATCHNO.Replace("'", "''") & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString & "'")
             If rowsFound.Length > 0 Then
                 If Not IsDBNull(rowsFound(0)("qt1")) Then
                     PRETURN = rowsFound(0)("qt1").ToString
@@ -1431,7 +1446,7 @@ Partial Module clsConvert
             '**********For SECONDARY SALES RETURN*****************
             SRETURN = "0"
             SRETURNFREE = "0"
-            rowsFound = dtpo4.Select("pno1=" & Val(ProductCode) & " and batchno='" & BATCHNO & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString & "'")
+            rowsFound = dtpo4.Select("pno1=" & Val(ProductCode) & " and batchno='" & BATCHNO.Replace("'", "''") & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString & "'")
             If rowsFound.Length > 0 Then
                 If Not IsDBNull(rowsFound(0)("qt1")) Then
                     ' SRETURN is still "0" at this point, so the sum is just the credit-note
@@ -1451,7 +1466,7 @@ Partial Module clsConvert
             End If
 
             '************For SECONDARY SALES********************
-            rowsFound = dtpr3.Select("pno1=" & Val(ProductCode) & " and batchno='" & BATCHNO & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString & "'")
+            rowsFound = dtpr3.Select("pno1=" & Val(ProductCode) & " and batchno='" & BATCHNO.Replace("'", "''") & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString & "'")
             If rowsFound.Length > 0 Then
                 If Not IsDBNull(rowsFound(0)("qt1")) Then
                     SECONDARYSALES = rowsFound(0)("qt1").ToString
@@ -1470,7 +1485,7 @@ Partial Module clsConvert
 
             tempTrOut = "0"
             tempTrOutFree = "0"
-            rowsFound = dtpr4.Select("pno1=" & Val(ProductCode) & " and batchno='" & BATCHNO & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString & "'")
+            rowsFound = dtpr4.Select("pno1=" & Val(ProductCode) & " and batchno='" & BATCHNO.Replace("'", "''") & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString & "'")
             If rowsFound.Length > 0 Then
                 If Not IsDBNull(rowsFound(0)("qt1")) Then
                     tempTrOut = rowsFound(0)("qt1").ToString
@@ -1493,7 +1508,7 @@ Partial Module clsConvert
 
             '**********For ADJUSTMENT************************************
             tempAdjOut = "0"
-            rowsFound = dtpr4.Select("pno1=" & Val(ProductCode) & " and batchno='" & BATCHNO & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString & "'")
+            rowsFound = dtpr4.Select("pno1=" & Val(ProductCode) & " and batchno='" & BATCHNO.Replace("'", "''") & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString & "'")
             If rowsFound.Length > 0 Then
                 If Not IsDBNull(rowsFound(0)("qt1")) Then
                     tempAdjOut = rowsFound(0)("qt1").ToString
@@ -1505,16 +1520,11 @@ Partial Module clsConvert
             End If
 
             tempAdjIn = "0"
-            rowsFound = dtpr5.Select("pno1=" & Val(ProductCode) & " and batchno='" & BATCHNO & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString & "'")
-            If rowsFound.Length > 0 Then
-                If Not IsDBNull(rowsFound(0)("qt1")) Then
-                    tempAdjIn = rowsFound(0)("qt1").ToString
-                Else
-                    tempAdjIn = "0"
-                End If
-            Else
-                tempAdjIn = "0"
-            End If
+            rowsFound = dtpr5.Select("pno1=" & Val(ProductCode) & " and batchno='" & BATCHNO.Replace("'", "''") & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString & "'")
+            ' dtpr5 is a UNION ALL of five sources, so every matching row is added.
+            For Each rAdj As DataRow In rowsFound
+                If Not IsDBNull(rAdj("qt1")) Then tempAdjIn = (CDbl(tempAdjIn) + CDbl(rAdj("qt1"))).ToString
+            Next
 
             ' The adjustment is the incoming adjustment quantity minus the outgoing one. For
             ' example, 5 in and 2 out give 3.
@@ -1522,7 +1532,7 @@ Partial Module clsConvert
 
             '**********For CLOSING STOCK************************************
             tempQty = 0
-            tempQty = Val(dtcls.Compute("sum(Qty)", "pno1=" & Val(PRODCODE) & " And batchno='" & BATCHNO & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString & "'").ToString)
+            tempQty = Val(dtcls.Compute("sum(Qty)", "pno1=" & Val(PRODCODE) & " And batchno='" & BATCHNO.Replace("'", "''") & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString & "'").ToString)
             CLOSINGSTOCK = 0
             CLOSINGSTOCK = tempQty.ToString
 
@@ -1549,7 +1559,7 @@ Partial Module clsConvert
             JsonbldSas.Append("""Prod_Code"":" & """" & PRODCODE & """" & ",")
             JsonbldSas.Append("""PRODUCT_IUC"":" & """" & PRODUCT_IUC & """" & ",")
             JsonbldSas.Append("""IMS_COMPANY_CODE"":" & """" & IMS_COMPCODE & """" & ",")
-            JsonbldSas.Append("""PRODUCT_NAME"":" & """" & IMS_PRODNAME & """" & ",")
+            JsonbldSas.Append("""PRODUCT_NAME"":" & """" & JsonText(IMS_PRODNAME) & """" & ",")
             JsonbldSas.Append("""BATCH_NUMBER"":" & """" & BATCHNO & """" & ",")
             JsonbldSas.Append("""EXPIRY_DATE"":" & """" & EXPDATE & """" & ",")
             JsonbldSas.Append("""OPENING_STOCK"":" & Val(OPENINGSTK) & ",")
@@ -1617,10 +1627,9 @@ Partial Module clsConvert
                             Format(cdt1, "yy")
         Dim kfile As String = diK & "\" & kyr
 
-        ' Only files in WArea that end with the stockist code, the ddMMyy of cdt2 and ".txt" are
-        ' zipped, whatever their prefix. The .json files stay in WArea beside the zip.
-        Dim files() As String = Directory.GetFiles(WArea, "*" & qno & Format(cdt2, "dd") & Format(cdt2, "MM") &
-                                                            Format(cdt2, "yy") & ".txt")
+        ' Only the five .txt files written above are zipped. The .json files stay in WArea beside
+        ' the zip.
+        Dim files() As String = {WArea & "\" & keyc, WArea & "\" & key, WArea & "\" & keys, WArea & "\" & keym, WArea & "\" & keyfill}
 
         For Each s As String In files
 
@@ -1635,12 +1644,14 @@ Partial Module clsConvert
 
         Dim isSaveFlag As Integer
 
-        ' Success is judged only by whether the zip file exists after Save. LastUploadDateTime
+        ' Success is judged by whether the zip file exists after Save and no error was logged
+        ' during the run. LastUploadDateTime
         ' advances only in that case, so a run that produces no zip is retried over the same
         ' window next time.
         If System.IO.File.Exists(kfile) Then
             isSaveFlag = 1
         End If
+        If hadError Then isSaveFlag = 0
 
         If isSaveFlag Then
             Using cmd2 As New OleDb.OleDbCommand
@@ -1680,7 +1691,7 @@ Partial Module clsConvert
             ex2 = Application.StartupPath & "\OPERATION\PatchAutoUploadHistory\IMS_History_" & Format(Now.Date, "ddMMyy") & ".txt"
             Dim ex As String = vbCrLf & "=========================================" & vbCrLf
 
-            ex = e & vbCrLf
+            ex = ex & e & vbCrLf
             If isSaveFlag > 0 Then
                 ex = ex & Format(Now, "dd/MM/yy hh:mm:ss tt") & ":     Text And Json Files Generated Successfully At: " & kfile
             Else
@@ -1712,6 +1723,7 @@ Err_Handler:
             Call mpWriteToTextFile(f, Err.Description & " " & Err.Number, 0)
         End If
 
+        hadError = True
         Resume Next
     End Sub
 End Module
