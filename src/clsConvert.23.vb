@@ -490,18 +490,18 @@ Partial Module clsConvert
             ' rather than "[]".
             If Mycount = 0 Then JsonParty.Append("[")
             JsonParty.Append("{")
-            JsonParty.Append("""STK_CODE"":" & BatchNo & ",")
+            JsonParty.Append("""STK_CODE"":""" & BatchNo & """,")
             JsonParty.Append("""CUST_CODE"":""" & MCustomer_Code & """,")
-            JsonParty.Append("""CUST_NAME"":""" & MCustomer_Name & """,")
-            JsonParty.Append("""CUST_ADD"":""" & MCustomer_Add & """,")
-            JsonParty.Append("""CUST_ADD1"":""" & MCustomer_Add1 & """,")
-            JsonParty.Append("""CUST_ADD2"":""" & MCustomer_Add2 & """,")
-            JsonParty.Append("""CITY"":""" & mCustomer_City & """,")
-            JsonParty.Append("""STATE"":""" & Mcustomer_State & """,")
-            JsonParty.Append("""ZIP"":" & mCustomer_Pincode & ",")
-            JsonParty.Append("""TEL"":""" & mCustomer_Mob & """,")
-            JsonParty.Append("""DL_Number"":""" & mCustomer_licNo1 & """,")
-            JsonParty.Append("""GSTIN"":""" & mCustomer_licNo2 & """")
+            JsonParty.Append("""CUST_NAME"":""" & JsonText(MCustomer_Name) & """,")
+            JsonParty.Append("""CUST_ADD"":""" & JsonText(MCustomer_Add) & """,")
+            JsonParty.Append("""CUST_ADD1"":""" & JsonText(MCustomer_Add1) & """,")
+            JsonParty.Append("""CUST_ADD2"":""" & JsonText(MCustomer_Add2) & """,")
+            JsonParty.Append("""CITY"":""" & JsonText(mCustomer_City) & """,")
+            JsonParty.Append("""STATE"":""" & JsonText(Mcustomer_State) & """,")
+            JsonParty.Append("""ZIP"":" & Val(mCustomer_Pincode) & ",")
+            JsonParty.Append("""TEL"":""" & JsonText(mCustomer_Mob) & """,")
+            JsonParty.Append("""DL_Number"":""" & JsonText(mCustomer_licNo1) & """,")
+            JsonParty.Append("""GSTIN"":""" & JsonText(mCustomer_licNo2) & """")
 
             If Mycount = countNew Then
                 JsonParty.Append("}")
@@ -632,9 +632,9 @@ Partial Module clsConvert
             JsonProduct.Append("{")
             JsonProduct.Append("""STK_CODE"":""" & MItem_Code & """,")
             JsonProduct.Append("""COMP_CODE"":""" & MCompany_Code & """,")
-            JsonProduct.Append("""COMP_NAME"":""" & MCompany_Name & """,")
+            JsonProduct.Append("""COMP_NAME"":""" & JsonText(MCompany_Name) & """,")
             JsonProduct.Append("""PROD_CODE"":""" & MProduct_Code & """,")
-            JsonProduct.Append("""PROD_NAME"":""" & MProduct_Name & """,")
+            JsonProduct.Append("""PROD_NAME"":""" & JsonText(MProduct_Name) & """,")
             JsonProduct.Append("""PACK_NAME"":""" & MPack & """,")
             JsonProduct.Append("""PTS"":" & Val(MPTS) & ",")
             JsonProduct.Append("""PTR"":" & Val(MPTR) & ",")
@@ -840,25 +840,26 @@ Partial Module clsConvert
 
             stStockist_Code_SR = BatchNo
 
-            ProdtQty = dtSaleRet.Rows(Mycount)("RetInvno").ToString
+            ProdtQty = Replace(dtSaleRet.Rows(Mycount)("RetInvno").ToString.ToUpper, "SALE-", "")
 
-            ' stPart_Code_SR is filled only when RetInvno is non-empty, and then from Mytable5_'s
-            ' current record. The transaction date at 790 also comes from Mytable5_, and this loop
-            ' never moves that recordset.
-            If ProdtQty <> "" Then
+            ' Customer and date come from the sale invoice named by RetInvno, less a "SALE-"
+            ' prefix; empty when there is none or it is not in the sale table.
+            Mytable5_.MoveFirst()
+            Mytable5_.Find("invno='" & ProdtQty.Replace("'", "''") & "'")
+            If ProdtQty <> "" And Not Mytable5_.EOF Then
                 stPart_Code_SR = LTrim(Str(Mytable5_.Fields("pcode").Value))
             Else
                 stPart_Code_SR = ""
             End If
 
             stProduct_Code_SR = LTrim(Str(dtSaleRet.Rows(Mycount)("pNO1").ToString))
-            stTran_Date_SR = Format(Mytable5_.Fields("invdate").Value, "dd/MM/yyyy")
+            stTran_Date_SR = If(Mytable5_.EOF, "", Format(Mytable5_.Fields("invdate").Value, "dd/MM/yy"))
             stINV_Num_SR = dtSaleRet.Rows(Mycount)("creditno").ToString
             stBatch_Num_SR = dtSaleRet.Rows(Mycount)("batchno").ToString
             stExp_Date_SR = ""
             ' Expiry is looked up in dtStockBatch by product and batch. When several rows match
             ' with different rates, only the first is used. With no match the expiry stays empty.
-            findExpiry = dtStockBatch.Select("pno1=" & stProduct_Code_SR.ToString & " and batchno='" & stBatch_Num_SR & "'")
+            findExpiry = dtStockBatch.Select("pno1=" & stProduct_Code_SR.ToString & " and batchno='" & stBatch_Num_SR.Replace("'", "''") & "'")
             If findExpiry.Length > 0 Then
                 If IsDBNull(findExpiry(0)("expdate")) Then
                     stExp_Date_SR = ""
@@ -940,6 +941,7 @@ Partial Module clsConvert
             My.Computer.FileSystem.WriteAllText((WArea & "\" & mJSONSale), _
                                                     JsonSaleReturn.ToString, True)
         Else
+            If JsonSale.Length = 0 Then JsonSale.Append("[")
             JsonSale.Append("]")
             My.Computer.FileSystem.WriteAllText((WArea & "\" & mJSONSale), _
                                                    JsonSale.ToString, False)
@@ -1005,6 +1007,7 @@ Partial Module clsConvert
             MStockist_Code = BatchNo
             mINV_Date = Format(dtSale.Rows(Mycount)("invdate"), "dd/MM/yyyy")
             msProduct_Code = LTrim(Str(dtSale.Rows(Mycount)("pNO1").ToString))
+            msProduct_Name = dtSale.Rows(Mycount)("PrdName").ToString
 
             ' The M file joins pack sizes with an upper-case X, while the P file uses a lower-case
             ' x.
@@ -1057,9 +1060,9 @@ Partial Module clsConvert
             jsonMSale.Append("""STK_CODE"":""" & MStockist_Code & """,")
             jsonMSale.Append("""inv_date"":""" & mINV_Date & """,")
             jsonMSale.Append("""prod_CODE"":""" & msProduct_Code & """,")
-            jsonMSale.Append("""prod_name"":""" & msProduct_Name & """,")
+            jsonMSale.Append("""prod_name"":""" & JsonText(msProduct_Name) & """,")
             jsonMSale.Append("""pack_size"":""" & mPackine & """,")
-            jsonMSale.Append("""comp_name"":""" & msCompany_Name & """,")
+            jsonMSale.Append("""comp_name"":""" & JsonText(msCompany_Name) & """,")
             jsonMSale.Append("""comp_code"":""" & msCompany_Code & """,")
             jsonMSale.Append("""BatchNum"":""" & MBatch_Num & """,")
             jsonMSale.Append("""EXP_DATE"":""" & MEXP_DATE & """,")
@@ -1385,7 +1388,7 @@ Partial Module clsConvert
             mPRODUCT_IUC = ""
             mIMS_Company_Code = LTrim(Str(dtTrans.Rows(Mycount)("company").ToString))
 
-            mPROD_NAME = dtTrans.Rows(Mycount)("company").ToString.Trim
+            mPROD_NAME = dtTrans.Rows(Mycount)("pname").ToString.Trim
             mBATCH_NUMBER = dtTrans.Rows(Mycount)("batchno").ToString
 
             mEXPIRY_DATE = ""
@@ -1394,13 +1397,13 @@ Partial Module clsConvert
             End If
 
             ' Opening
-            mClose = Val(dtOpening.Compute("sum(Qty)", "pno1=" & Val(lPnoA) & " And batchno='" & mBATCH_NUMBER & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString & "'").ToString)
+            mClose = Val(dtOpening.Compute("sum(Qty)", "pno1=" & Val(lPnoA) & " And batchno='" & mBATCH_NUMBER.Replace("'", "''") & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString & "'").ToString)
             mOPENING_STOCK = 0
             mOPENING_STOCK = mClose.ToString
 
             mGOODS_RECEIVED = "0"
 
-            drCol = dtPurchase.Select("pno1=" & Val(lPnoA) & " and batchno='" & mBATCH_NUMBER & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString & "'")
+            drCol = dtPurchase.Select("pno1=" & Val(lPnoA) & " and batchno='" & mBATCH_NUMBER.Replace("'", "''") & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString & "'")
 
             If drCol.Length > 0 Then
                 If Not IsDBNull(drCol(0)("qt1")) Then
@@ -1424,7 +1427,7 @@ Partial Module clsConvert
             Dim TinQty As String = "0"
             Dim TinFree As String = "0"
 
-            drCol = dtTrsIn.Select("pno1=" & Val(lPnoA) & " and batchno='" & mBATCH_NUMBER & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString & "'")
+            drCol = dtTrsIn.Select("pno1=" & Val(lPnoA) & " and batchno='" & mBATCH_NUMBER.Replace("'", "''") & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString & "'")
             If drCol.Length > 0 Then
                 If Not IsDBNull(drCol(0)("qt1")) Then
                     TinQty = drCol(0)("qt1").ToString
@@ -1453,7 +1456,7 @@ Partial Module clsConvert
             mPURCHASE_RETURN_FREE = "0"
 
             ' Debit notes (status F) supply the purchase return figures.
-            drCol = dtDC3.Select("pno1=" & Val(lPnoA) & " and batchno='" & mBATCH_NUMBER & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString & "'")
+            drCol = dtDC3.Select("pno1=" & Val(lPnoA) & " and batchno='" & mBATCH_NUMBER.Replace("'", "''") & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString & "'")
 
             If drCol.Length > 0 Then
                 If Not IsDBNull(drCol(0)("qt1")) Then
@@ -1478,7 +1481,7 @@ Partial Module clsConvert
             mSALES_RETURN_FREE = "0"
 
             ' Credit notes (status F) supply the sales return figures.
-            drCol = dtCN3.Select("pno1=" & Val(lPnoA) & " and batchno='" & mBATCH_NUMBER & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString & "'")
+            drCol = dtCN3.Select("pno1=" & Val(lPnoA) & " and batchno='" & mBATCH_NUMBER.Replace("'", "''") & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString & "'")
 
             If drCol.Length > 0 Then
                 If Not IsDBNull(drCol(0)("qt1")) Then
@@ -1498,7 +1501,7 @@ Partial Module clsConvert
                 mSALES_RETURN_FREE = "0"
             End If
 
-            drCol = dtSale3.Select("pno1=" & Val(lPnoA) & " and batchno='" & mBATCH_NUMBER & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString & "'")
+            drCol = dtSale3.Select("pno1=" & Val(lPnoA) & " and batchno='" & mBATCH_NUMBER.Replace("'", "''") & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString & "'")
 
             If drCol.Length > 0 Then
                 If Not IsDBNull(drCol(0)("qt1")) Then
@@ -1521,7 +1524,7 @@ Partial Module clsConvert
 
             Dim TinRQty As String = "0"
             Dim TinRFree As String = "0"
-            drCol = dtNe3.Select("pno1=" & Val(lPnoA) & " and batchno='" & mBATCH_NUMBER & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString & "'")
+            drCol = dtNe3.Select("pno1=" & Val(lPnoA) & " and batchno='" & mBATCH_NUMBER.Replace("'", "''") & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString & "'")
 
             If drCol.Length > 0 Then
                 If Not IsDBNull(drCol(0)("qt1")) Then
@@ -1549,7 +1552,7 @@ Partial Module clsConvert
 
             Dim sqourcerever As String = "0"
 
-            drCol = dtNe3.Select("pno1=" & Val(lPnoA) & " and batchno='" & mBATCH_NUMBER & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString & "'")
+            drCol = dtNe3.Select("pno1=" & Val(lPnoA) & " and batchno='" & mBATCH_NUMBER.Replace("'", "''") & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString & "'")
 
             If drCol.Length > 0 Then
                 If Not IsDBNull(drCol(0)("qt1")) Then
@@ -1564,22 +1567,22 @@ Partial Module clsConvert
 
             Dim mADJ As String = "0"
 
-            ' dtSH is a UNION ALL of five sources, so several rows can match one batch. Only
-            ' drCol(0) is read here.
-            drCol = dtSH.Select("pno1=" & Val(lPnoA) & " and batchno='" & mBATCH_NUMBER & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString & "'")
+            ' dtSH is a UNION ALL of five sources, so several rows can match one batch. Every
+            ' matching row is added here.
+            drCol = dtSH.Select("pno1=" & Val(lPnoA) & " and batchno='" & mBATCH_NUMBER.Replace("'", "''") & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString & "'")
 
             If drCol.Length > 0 Then
-                If Not IsDBNull(drCol(0)("qt1")) Then
-                    mADJ = drCol(0)("qt1").ToString
-                Else
-                    mADJ = "0"
-                End If
+                Dim mAdjSum As Double = 0
+                For Each drSH As DataRow In drCol
+                    If Not IsDBNull(drSH("qt1")) Then mAdjSum += CDbl(drSH("qt1"))
+                Next
+                mADJ = mAdjSum.ToString
 
             Else
                 mADJ = "0"
             End If
 
-            ' mADJUSTMENTS is the first dtSH row's combined quantity (qty + free) minus
+            ' mADJUSTMENTS is the matching dtSH rows' summed combined quantity (qty + free) minus
             ' sqourcerever, which is read from dtNe3, the same table as TinRQty. For example, 5
             ' from dtSH and 3 from dtNe3 give 2.
             mADJUSTMENTS = CDbl(mADJ) - CDbl(sqourcerever)
@@ -1588,7 +1591,7 @@ Partial Module clsConvert
             ' by the error handler leaves 0 rather than the opening figure.
             mClose = 0
 
-            mClose = Convert.ToDouble(dtClosing.Compute("sum(Qty)", "pno1=" & Val(mProd_Code) & " And batchno='" & mBATCH_NUMBER & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString & "'").ToString)
+            mClose = Convert.ToDouble(dtClosing.Compute("sum(Qty)", "pno1=" & Val(mProd_Code) & " And batchno='" & mBATCH_NUMBER.Replace("'", "''") & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString & "'").ToString)
 
             mCLOSING_STOCK = "0"
             mCLOSING_STOCK = mClose.ToString
@@ -1612,7 +1615,7 @@ Partial Module clsConvert
             jsonSas.Append("""Prod_Code"":""" & mProd_Code & """,")
             jsonSas.Append("""PRODUCT_IUC"":""" & mPRODUCT_IUC & """,")
             jsonSas.Append("""IMS_COMPANY_CODE"":""" & mIMS_Company_Code & """,")
-            jsonSas.Append("""PRODUCT_NAME"":""" & mPROD_NAME & """,")
+            jsonSas.Append("""PRODUCT_NAME"":""" & JsonText(mPROD_NAME) & """,")
             jsonSas.Append("""BATCH_NUMBER"":""" & mBATCH_NUMBER & """,")
             jsonSas.Append("""EXPIRY_DATE"":""" & mEXPIRY_DATE & """,")
             jsonSas.Append("""OPENING_STOCK"":" & Val(mOPENING_STOCK) & ",")
@@ -1684,12 +1687,9 @@ Partial Module clsConvert
 
         mTemp = mCopyLoc & "\" & mTempFolderName
         Dim mFiles As String()
-        ' The mask picks every .txt in WArea ending with stockist code + ddMMyy of cdt2. That
-        ' covers the C, P, S, M and Sas text files named at 176-180, plus any other file with that
-        ' ending. JSON files are not zipped. This must run after the last text write at 1527.
-        mFiles = Directory.GetFiles(WArea, "*" & BatchNo & _
-                                Format(cdt2, "dd") & Format(cdt2, "MM") & _
-                                    Format(cdt2, "yy") & ".txt")
+        ' Only the C, P, S, M and Sas text files named above are zipped. JSON files are not
+        ' zipped. This must run after the last text write.
+        mFiles = {WArea & "\" & mTextPartyFile, WArea & "\" & mTextProduct, WArea & "\" & mTextSale, WArea & "\" & mTextMSale, WArea & "\" & mTextSas}
         ' Each file is added at the root of the archive, without its folder path.
         For Each fileName As String In mFiles
             zip.AddFile(fileName, "")
