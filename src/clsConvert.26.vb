@@ -504,18 +504,18 @@ Partial Module clsConvert
                 ' loop, so its JSON file is written empty rather than as [].
                 If rowindex = 0 Then PartysbDataHoleRow_json2.Append("[")
                 PartysbDataHoleRow_json2.Append("{")
-                PartysbDataHoleRow_json2.Append("""STK_CODE"":" & stCode & ",")
+                PartysbDataHoleRow_json2.Append("""STK_CODE"":""" & JsonText(stCode) & """,")
                 PartysbDataHoleRow_json2.Append("""CUST_CODE"":""" & CUST_CODE & """,")
-                PartysbDataHoleRow_json2.Append("""CUST_NAME"":""" & CUST_NAME & """,")
-                PartysbDataHoleRow_json2.Append("""CUST_ADD"":""" & CUST_ADD & """,")
-                PartysbDataHoleRow_json2.Append("""CUST_ADD1"":""" & CUST_ADD1 & """,")
-                PartysbDataHoleRow_json2.Append("""CUST_ADD2"":""" & CUST_ADD2 & """,")
-                PartysbDataHoleRow_json2.Append("""CITY"":""" & CITY & """,")
-                PartysbDataHoleRow_json2.Append("""STATE"":""" & STATE & """,")
-                PartysbDataHoleRow_json2.Append("""ZIP"":" & ZIP & ",")
-                PartysbDataHoleRow_json2.Append("""TEL"":""" & TEL & """,")
-                PartysbDataHoleRow_json2.Append("""DL_Number"":""" & DL_Number & """,")
-                PartysbDataHoleRow_json2.Append("""GSTIN"":""" & GSTIN & """")
+                PartysbDataHoleRow_json2.Append("""CUST_NAME"":""" & JsonText(CUST_NAME) & """,")
+                PartysbDataHoleRow_json2.Append("""CUST_ADD"":""" & JsonText(CUST_ADD) & """,")
+                PartysbDataHoleRow_json2.Append("""CUST_ADD1"":""" & JsonText(CUST_ADD1) & """,")
+                PartysbDataHoleRow_json2.Append("""CUST_ADD2"":""" & JsonText(CUST_ADD2) & """,")
+                PartysbDataHoleRow_json2.Append("""CITY"":""" & JsonText(CITY) & """,")
+                PartysbDataHoleRow_json2.Append("""STATE"":""" & JsonText(STATE) & """,")
+                PartysbDataHoleRow_json2.Append("""ZIP"":" & Val(ZIP) & ",")
+                PartysbDataHoleRow_json2.Append("""TEL"":""" & JsonText(TEL) & """,")
+                PartysbDataHoleRow_json2.Append("""DL_Number"":""" & JsonText(DL_Number) & """,")
+                PartysbDataHoleRow_json2.Append("""GSTIN"":""" & JsonText(GSTIN) & """")
                 If rowindex = llctr Then
                     PartysbDataHoleRow_json2.Append("}")
                     PartysbDataHoleRow_json2.Append("]")
@@ -683,9 +683,9 @@ Partial Module clsConvert
                 Prod_sbDataHoleRow_json2.Append("{")
                 Prod_sbDataHoleRow_json2.Append("""STK_CODE"":""" & P_Stk_Code & """,")
                 Prod_sbDataHoleRow_json2.Append("""COMP_CODE"":""" & COMP_CODE & """,")
-                Prod_sbDataHoleRow_json2.Append("""COMP_NAME"":""" & COMP_NAME & """,")
+                Prod_sbDataHoleRow_json2.Append("""COMP_NAME"":""" & JsonText(COMP_NAME) & """,")
                 Prod_sbDataHoleRow_json2.Append("""PROD_CODE"":""" & PROD_CODE & """,")
-                Prod_sbDataHoleRow_json2.Append("""PROD_NAME"":""" & PROD_NAME & """,")
+                Prod_sbDataHoleRow_json2.Append("""PROD_NAME"":""" & JsonText(PROD_NAME) & """,")
                 Prod_sbDataHoleRow_json2.Append("""PACK_NAME"":""" & PACK_NAME & """,")
                 ' Val turns these into numbers for the JSON. Empty text gives 0 and reading stops
                 ' at the first non-numeric character, so an HSN code "0401" becomes 401.
@@ -783,11 +783,11 @@ Partial Module clsConvert
 
             BATCH_NUM = mytable6.Rows(rowindex)("batchno").ToString
             Dim dr12() As DataRow
-            dr12 = dbtb.Select("pno1=" & S_PROD_CODE.ToString & " and batchno='" & BATCH_NUM & "'")
+            S_EXP_DATE = ""
+            dr12 = dbtb.Select("pno1=" & S_PROD_CODE.ToString & " and batchno='" & BATCH_NUM.Replace("'", "''") & "'")
             ' The expiry is moved to the last day of its month, but only the month and year are
             ' written. An expiry on any day of month 10 gives 10/ followed by its four-digit year.
-            ' When no dbtb row matches, S_EXP_DATE is not reset and keeps the previous row's
-            ' value.
+            ' When no dbtb row matches, S_EXP_DATE stays empty.
             If dr12.Length > 0 Then
                 If IsDBNull(dr12(0)("expdate")) Then
                     S_EXP_DATE = ""
@@ -934,20 +934,24 @@ Partial Module clsConvert
             Mytable8_.MoveFirst()
             Mytable8_.Find("pno1=" & Val(MyTable3.Rows(rowindex)("pNO1").ToString))
             SR_Stk_Code = stCode
-            Dim Retinvno As String = MyTable3.Rows(rowindex)("RetInvno").ToString
-            ' A return line with no RetInvno gets an empty customer code.
-            If Retinvno <> "" Then
+            Dim Retinvno As String = Replace(MyTable3.Rows(rowindex)("RetInvno").ToString.ToUpper, "SALE-", "")
+            ' Customer and date come from the sale invoice named by RetInvno, less a "SALE-"
+            ' prefix; empty when there is none or it is not in the sale table.
+            Mytable5_.MoveFirst()
+            Mytable5_.Find("invno='" & Retinvno.Replace("'", "''") & "'")
+            If Retinvno <> "" And Not Mytable5_.EOF Then
                 SR_CUST_CODE = LTrim(Str(Mytable5_.Fields!pcode.Value))
             Else
                 SR_CUST_CODE = ""
             End If
 
             R_PROD_CODE = LTrim(Str(MyTable3.Rows(rowindex)("pNO1").ToString))
-            R_TRAN_DATE = Format(Mytable5_.Fields!invdate.Value, "dd/MM/yyyy")
+            R_TRAN_DATE = If(Mytable5_.EOF OrElse IsDBNull(Mytable5_.Fields!invdate.Value), "", Format(Mytable5_.Fields!invdate.Value, "dd/MM/yy"))
             RINV_NUM = MyTable3.Rows(rowindex)("creditno").ToString
             RBATCH_NUM = MyTable3.Rows(rowindex)("batchno").ToString
             Dim dr1223() As DataRow
-            dr1223 = dbtb.Select("pno1=" & R_PROD_CODE.ToString & " and batchno='" & RBATCH_NUM & "'")
+            R_EXP_DATE = ""
+            dr1223 = dbtb.Select("pno1=" & R_PROD_CODE.ToString & " and batchno='" & RBATCH_NUM.Replace("'", "''") & "'")
             If dr1223.Length > 0 Then
                 If IsDBNull(dr1223(0)("expdate")) Then
                     R_EXP_DATE = ""
@@ -1039,8 +1043,7 @@ Partial Module clsConvert
 
         ' There are four outcomes for the S JSON file. Sales and returns together give one array
         ' of sale objects followed by return objects. Sales alone get their array closed here.
-        ' Returns alone give one array opened by the returns. With neither, the file holds only
-        ' "]".
+        ' Returns alone give one array opened by the returns. With neither, the file holds "[]".
         If SaleRtn_json.Length > 0 Then
 
             SaleRtn_json.Append("]")
@@ -1049,6 +1052,7 @@ Partial Module clsConvert
             My.Computer.FileSystem.WriteAllText(WArea & "\" & s_file_json, SaleRtn_json.ToString, True)
         Else
 
+            If sbDataHoleRow_json2.Length = 0 Then sbDataHoleRow_json2.Append("[")
             sbDataHoleRow_json2.Append("]")
             My.Computer.FileSystem.WriteAllText(WArea & "\" & s_file_json, sbDataHoleRow_json2.ToString, False)
         End If
@@ -1126,8 +1130,8 @@ Partial Module clsConvert
             mcompCode = Mytable3_.Fields!pcode.Value
             mBatchNo = mytable6.Rows(rowindex)("batchno").ToString
             Dim dr4() As DataRow
-
-            dr4 = dbtb.Select("pno1=" & mProd_Code.ToString & " and batchno='" & mBatchNo & "'")
+            mExpDate = ""
+            dr4 = dbtb.Select("pno1=" & mProd_Code.ToString & " and batchno='" & mBatchNo.Replace("'", "''") & "'")
             If dr4.Length > 0 Then
                 If IsDBNull(dr4(0)("expdate")) Then
                     mExpDate = ""
@@ -1210,9 +1214,9 @@ Partial Module clsConvert
                 msbDataHoleRow_json.Append("""STK_CODE"":""" & mStk_Code & """,")
                 msbDataHoleRow_json.Append("""inv_date"":""" & mInv_Date & """,")
                 msbDataHoleRow_json.Append("""prod_CODE"":""" & mProd_Code & """,")
-                msbDataHoleRow_json.Append("""prod_name"":""" & mprod_Name & """,")
+                msbDataHoleRow_json.Append("""prod_name"":""" & JsonText(mprod_Name) & """,")
                 msbDataHoleRow_json.Append("""pack_size"":""" & mPack_Zise & """,")
-                msbDataHoleRow_json.Append("""comp_name"":""" & mcompany & """,")
+                msbDataHoleRow_json.Append("""comp_name"":""" & JsonText(mcompany) & """,")
                 msbDataHoleRow_json.Append("""comp_code"":""" & mcompCode & """,")
                 msbDataHoleRow_json.Append("""BatchNum"":""" & mBatchNo & """,")
                 msbDataHoleRow_json.Append("""EXP_DATE"":""" & mExpDate & """,")
@@ -1247,7 +1251,7 @@ Partial Module clsConvert
         ' sale, a purchase, a status-'F' credit note or a status-'F' debit note. The transaction
         ' loop writes one T record per row. DISTINCT applies to every column, so a product and
         ' batch repeat only when their joined stock rows differ.
-        sas_Q1 = "select product.pno1, product.pname, product.pack1, product.pack2, product.pno, product.prodpack,product.saletax,party.pname As CompanyName,product.company, " _
+        sas_Q1 = "select product.pno1, product.pname, product.pack1, product.pack2, product.pno, product.prodpack,product.saletax,party.pname As CompanyName,product.company,product.iuc as product_iuc, " _
                    & " stock.batchno,stock.salerate As pts, stock.traderate As ptr,stock.mrp As smrp,stock.expdate" _
                    + " from ((((sale inner join saledetail On sale.invno=saledetail.invno) " _
                    + " inner join stock On saledetail.pno1=stock.pno1 And saledetail.batchno=stock.batchno) " _
@@ -1256,7 +1260,7 @@ Partial Module clsConvert
                    + " where (sale.invdate between " & fccheck0 & " and " & fccheck1 & ")"
 
 
-        sas_Q11 = "select product.pno1, product.pname, product.pack1, product.pack2, product.pno, product.prodpack,product.saletax,party.pname As CompanyName,product.company, " _
+        sas_Q11 = "select product.pno1, product.pname, product.pack1, product.pack2, product.pno, product.prodpack,product.saletax,party.pname As CompanyName,product.company,product.iuc as product_iuc, " _
                    & " stock.batchno,stock.salerate As pts, stock.traderate As ptr,stock.mrp As smrp,stock.expdate" _
                    + " from ((((purchase inner join purchasedetail On purchase.sno=purchasedetail.sno) " _
                    + " inner join stock On purchasedetail.pno1=stock.pno1 And purchasedetail.batchno=stock.batchno) " _
@@ -1265,14 +1269,14 @@ Partial Module clsConvert
                    + " where (purchase.sdate between " & fccheck0 & " and " & fccheck1 & ")"
 
 
-        sas_Q12 = "select product.pno1, product.pname, product.pack1, product.pack2, product.pno, product.prodpack,product.saletax,party.pname As CompanyName,product.company, " _
+        sas_Q12 = "select product.pno1, product.pname, product.pack1, product.pack2, product.pno, product.prodpack,product.saletax,party.pname As CompanyName,product.company,product.iuc as product_iuc, " _
                    & " stock.batchno,stock.salerate As pts, stock.traderate As ptr,stock.mrp As smrp,stock.expdate" _
                    + " from ((((credit inner join creditdetail On credit.creditno=creditdetail.creditno) " _
                    + " inner join stock On creditdetail.pno1=stock.pno1 And creditdetail.batchno=stock.batchno) " _
                    + " inner join product On creditdetail.pno1=product.pno1) " _
                    + " left join party On product.company=party.pcode)" _
                    + " where (credit.creditdate between " & fccheck0 & " and " & fccheck1 & ") and creditdetail.status='F'"
-        sas_Q13 = "select product.pno1, product.pname, product.pack1, product.pack2, product.pno, product.prodpack,product.saletax,party.pname As CompanyName,product.company, " _
+        sas_Q13 = "select product.pno1, product.pname, product.pack1, product.pack2, product.pno, product.prodpack,product.saletax,party.pname As CompanyName,product.company,product.iuc as product_iuc, " _
                  & " stock.batchno,stock.salerate As pts, stock.traderate As ptr,stock.mrp As smrp,stock.expdate" _
                 + " from ((((debit inner join debitdetail On debit.creditno=debitdetail.creditno) " _
                 + " inner join stock On debitdetail.pno1=stock.pno1 And debitdetail.batchno=stock.batchno) " _
@@ -1386,6 +1390,7 @@ Partial Module clsConvert
             Wait.ProgressBar1.Value = rowindex
             TRECORD_TYPE = "T"
             PRODUCT_CODE = LTrim(Str(mytableSas.Rows(rowindex)("pno1").ToString))
+            T_PRODUCT_IUC = mytableSas.Rows(rowindex)("product_iuc").ToString
             Dim codx As String = PRODUCT_CODE
             Mytable8_.MoveFirst()
             Mytable8_.Find("pno1=" & PRODUCT_CODE)
@@ -1394,7 +1399,8 @@ Partial Module clsConvert
             PRODUCT_NAME = Mytable8_.Fields!pname.Value
             BATCH_NUMBER = mytableSas.Rows(rowindex)("batchno").ToString
             Dim dr2() As DataRow
-            dr2 = dbtb.Select("pno1=" & PRODUCT_CODE.ToString & " and batchno='" & BATCH_NUMBER & "'")
+            EXPIRY_DATE = ""
+            dr2 = dbtb.Select("pno1=" & PRODUCT_CODE.ToString & " and batchno='" & BATCH_NUMBER.Replace("'", "''") & "'")
             If dr2.Length > 0 Then
                 If IsDBNull(dr2(0)("expdate")) Then
                     EXPIRY_DATE = ""
@@ -1542,7 +1548,7 @@ Partial Module clsConvert
             sqlb8 = "Select sum(quantity+freequantity) As qt1 from surplusdetail inner join surplus On surplusdetail.invno = surplus.invno " _
                 & " where surplus.invno In (Select surplus.invno from surplus " _
                 & " where (invdate  between " & fccheck0 & " and " & fccheck1 & ")) " _
-                & "And pno1 = " & LTrim(Str(codx))
+                & "And pno1 = " & LTrim(Str(codx)) & " and batchno='" & BATCH_NUMBER.Replace("'", "''") & "'"
 
             dtb8 = mpReturnDatatable(sqlb8, G_DtoleCon)
             If dtb8.Rows.Count > 0 Then
@@ -1598,7 +1604,7 @@ Partial Module clsConvert
             sbDataHoleRow_json5.Append("""Prod_Code"":""" & PRODUCT_CODE & """,")
             sbDataHoleRow_json5.Append("""PRODUCT_IUC"":""" & T_PRODUCT_IUC & """,")
             sbDataHoleRow_json5.Append("""IMS_COMPANY_CODE"":""" & IMS_COMPANY_CODE & """,")
-            sbDataHoleRow_json5.Append("""PRODUCT_NAME"":""" & PRODUCT_NAME & """,")
+            sbDataHoleRow_json5.Append("""PRODUCT_NAME"":""" & JsonText(PRODUCT_NAME) & """,")
             sbDataHoleRow_json5.Append("""BATCH_NUMBER"":""" & BATCH_NUMBER & """,")
             sbDataHoleRow_json5.Append("""EXPIRY_DATE"":""" & EXPIRY_DATE & """,")
             sbDataHoleRow_json5.Append("""OPENING_STOCK"":" & Val(OPENING_STOCK) & ",")
@@ -1643,10 +1649,9 @@ Partial Module clsConvert
         ' year here come from cdt1, while the file names use cdt2.
         Dim z1 As String = "IMS" & "_" & stCode & "_" & Format(cdt1, "dd") & Format(cdt2, "dd") & Format(cdt1, "MM") & Format(cdt1, "yy")
         zfile = Target & "\" & z1
-        ' This picks every .txt file in WArea that ends in the stockist code plus the ddMMyy of
-        ' cdt2. That matches the five text files written above and any other file with the same
-        ' ending. The .json files are never added to the zip.
-        Dim filesToZip As String() = Directory.GetFiles(WArea, "*" & stCode & Format(cdt2, "dd") & Format(cdt2, "MM") & Format(cdt2, "yy") & ".txt")
+        ' This picks the five text files written above. The .json files are never added to the
+        ' zip.
+        Dim filesToZip As String() = {WArea & "\" & c_file1, WArea & "\" & p_file1, WArea & "\" & s_file1, WArea & "\" & m_file1, WArea & "\" & sas_file1}
 
         For Each FileToZIp As String In filesToZip
             ' An empty archive path places each file at the root of the zip, with no folder.
