@@ -266,22 +266,21 @@ Partial Module clsConvert
             Exit Sub
         End If
 
-        ' cdt1 is turned into text, and its pieces are rearranged into a month-first Jet date
-        ' literal. This relies on the system short date being dd/MM/yyyy: "31/03/2019" becomes
+        ' cdt1 and cdt2 are formatted as month-first Jet date literals: 31/03/2019 becomes
         ' #03-31-2019#. BETWEEN includes both bounds.
-        strsqlINV = "select party.* from party where pcode in (select sale.pcode from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# " & "and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#" & ")"
+        strsqlINV = "select party.* from party where pcode in (select sale.pcode from sale where invdate between #" & Format(cdt1, "MM-dd-yyyy") & "# " & "and #" & Format(cdt2, "MM-dd-yyyy") & "#" & ")"
         dtInv = mpReturnDatatable(strsqlINV, G_DtoleCon)
         ' These are the products that appear on any invoice line in the period.
-        strsqlPROD = "select product.* from product where pno1 in (select saledetail.pno1 from saledetail where invno in (select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# " & "and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#" & "))"
+        strsqlPROD = "select product.* from product where pno1 in (select saledetail.pno1 from saledetail where invno in (select sale.invno from sale where invdate between #" & Format(cdt1, "MM-dd-yyyy") & "# " & "and #" & Format(cdt2, "MM-dd-yyyy") & "#" & "))"
         dtPROD = mpReturnDatatable(strsqlPROD, G_DtoleCon)
-        strsubinvsales = "select saledetail.* from saledetail where invno in (select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# " & "and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#" & ")"
+        strsubinvsales = "select saledetail.* from saledetail where invno in (select sale.invno from sale where invdate between #" & Format(cdt1, "MM-dd-yyyy") & "# " & "and #" & Format(cdt2, "MM-dd-yyyy") & "#" & ")"
         dtComInv = mpReturnDatatable(strsubinvsales, G_DtoleCon)
 
         ' Sales returns are selected by credit note date, not invoice date.
-        strsubinvcreditdetail = "select creditdetail.* from creditdetail where creditno in (select credit.creditno from credit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# " & "and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#" & ")"
+        strsubinvcreditdetail = "select creditdetail.* from creditdetail where creditno in (select credit.creditno from credit where creditdate between #" & Format(cdt1, "MM-dd-yyyy") & "# " & "and #" & Format(cdt2, "MM-dd-yyyy") & "#" & ")"
         dtCredit = mpReturnDatatable(strsubinvcreditdetail, G_DtoleCon)
         ' This selects opening stock rows, for products sold in the period only.
-        strsubinvstockrecord = "select prodstockopening.* from prodstockopening where pno1 in (select saledetail.pno1 from saledetail where invno in (select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# " & "and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#" & "))"
+        strsubinvstockrecord = "select prodstockopening.* from prodstockopening where pno1 in (select saledetail.pno1 from saledetail where invno in (select sale.invno from sale where invdate between #" & Format(cdt1, "MM-dd-yyyy") & "# " & "and #" & Format(cdt2, "MM-dd-yyyy") & "#" & "))"
         dtBatchAll = mpReturnDatatable(strsubinvstockrecord, G_DtoleCon)
 
         Wait.Show()
@@ -317,7 +316,7 @@ Partial Module clsConvert
         Dim partyWrite = New StringBuilder
         partyWrite.Clear()
 
-        strHead1 = "STK_CODE|CUST_CODE|CUST_NAME|CUST_ADD|CUST_ADD1|CUST_ADD2|PROD_CODE|PROD_NAME|PACK_NAME|PTS|PTR|MRP|HSNCODE|GST|PRODUCT_IUC"
+        strHead1 = "STK_CODE|CUST_CODE|CUST_NAME|CUST_ADD|CUST_ADD1|CUST_ADD2|CITY|STATE|ZIP|TEL|DL_NUMBER|GSTIN"
         partyWrite.AppendLine(strHead1)
 
         Dim comp1 As String = ""
@@ -364,6 +363,12 @@ Partial Module clsConvert
                 If add3.Length > 50 Then
                     add3 = add3.Substring(0, 50)
                 End If
+                city = IIf(IsDBNull(dtInv.Rows(i)("city")), "", dtInv.Rows(i)("city").ToString)
+                state1 = IIf(IsDBNull(dtInv.Rows(i)("state")), "", dtInv.Rows(i)("state").ToString)
+                zip1 = IIf(IsDBNull(dtInv.Rows(i)("pincode")), "", dtInv.Rows(i)("pincode").ToString)
+                tel = IIf(IsDBNull(dtInv.Rows(i)("phone1")), "", dtInv.Rows(i)("phone1").ToString)
+                dlno = dtInv.Rows(i)("dlno").ToString
+                gstno = dtInv.Rows(i)("bstno").ToString
 
                 cmd = New OleDbCommand(strinsertSRT, dbfcon)
 
@@ -373,7 +378,7 @@ Partial Module clsConvert
                 cmd.Parameters.AddWithValue("@CUST_ADD", add2)
                 cmd.Parameters.AddWithValue("@cust_add1", add3)
 
-                strBody1 = batno & "|" & custcode1 & "|" & custnam1 & "|" & add1 & "|" & add2 & "|" & add3 & "|" & badd3 & "|" & city & "|" & state1 & "|" & tel & "|" & dlno & "|" & add1 & "|" & add2 & "|" & add3 & "|" & badd3 & "|" & city & "|" & state1 & "|" & tel & "|" & dlno
+                strBody1 = batno & "|" & custcode1 & "|" & custnam1 & "|" & add1 & "|" & add2 & "|" & add3 & "|" & city & "|" & state1 & "|" & zip1 & "|" & tel & "|" & dlno & "|" & gstno
                 partyWrite.AppendLine(strBody1)
 
                 Dim dRow As DataRow = dtBody1.NewRow()
@@ -398,7 +403,7 @@ Partial Module clsConvert
         strdbffile = "select product.*,s.batchno,s.salerate as pts,s.traderate as ptr,s.mrp as smrp,s.batchno,s.expdate from  (product " & _
             " left join stock as s on product.pno1=s.pno1) where product.pno1 in " & _
             " (select saledetail.pno1 from saledetail where invno in " & _
-            " (select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#" & "))"
+            " (select sale.invno from sale where invdate between #" & Format(cdt1, "MM-dd-yyyy") & "# And #" & Format(cdt2, "MM-dd-yyyy") & "#" & "))"
         dtProd1 = mpReturnDatatable(strdbffile, G_DtoleCon)
 
         Wait.ProgressBar1.Maximum = dtPROD.Rows.Count + 1
@@ -467,17 +472,18 @@ Partial Module clsConvert
             ' handler logs.
             Mytable3_.MoveFirst()
 
-            Mytable3_.Find("pcode=" & Val(dtProd1.Rows(i)("company").ToString))
+            Dim prodRow As DataRow = dtProd1.Select("pno1=" & Val(dtPROD.Rows(i)("pno1").ToString))(0)
+            Mytable3_.Find("pcode=" & Val(prodRow("company").ToString))
             comcode1 = Mytable3_.Fields("pcode").Value.ToString
             comnam1 = Mytable3_.Fields("pname").Value.ToString
 
-            pcode1 = dtProd1.Rows(i)("PNO1").ToString
+            pcode1 = prodRow("PNO1").ToString
             ' The pack is written as pack1 "x" pack2. For example, 10 and 15 give "10x15".
-            pnam1 = LTrim(Str(dtProd1.Rows(i)("pack1").ToString)) & "x" & LTrim(Str(dtProd1.Rows(i)("pack2").ToString))
-            PTS1 = LTrim(Str(dtProd1.Rows(i)("pts").ToString))
-            PTR1 = dtProd1.Rows(i)("ptr").ToString
-            MRP1 = LTrim(Str(dtProd1.Rows(i)("smrp").ToString))
-            HSNCODE1 = dtProd1.Rows(i)("ProdPack").ToString
+            pnam1 = LTrim(Str(prodRow("pack1").ToString)) & "x" & LTrim(Str(prodRow("pack2").ToString))
+            PTS1 = LTrim(Str(prodRow("pts").ToString))
+            PTR1 = prodRow("ptr").ToString
+            MRP1 = LTrim(Str(prodRow("smrp").ToString))
+            HSNCODE1 = prodRow("ProdPack").ToString
             PRODUCT_IUC1 = dtPROD.Rows(i)("product_iuc").ToString
 
             Wait.ProgressBar1.Value = i
@@ -575,7 +581,7 @@ Partial Module clsConvert
         Dim strWrite = New StringBuilder
         strWrite.Clear()
 
-        strHead3 = "COMP_CODE|PROD_CODE|TRAN_DATE|INV_NUM|BATCH_NUM|EXP_DATE|QTY|FREE_UNITS|DISCOUNTS|SALE_PRICE|GST|TRAN_TYPE"
+        strHead3 = "COMP_CODE|CUST_CODE|PROD_CODE|TRAN_DATE|INV_NUM|BATCH_NUM|EXP_DATE|QTY|FREE_UNITS|DISCOUNTS|SALE_PRICE|GST|TRAN_TYPE"
         ' One line is written per invoice line. Each line is tagged SO.
         strWrite.Append(strHead3)
         strWrite.Append(vbNewLine)
@@ -716,7 +722,7 @@ Partial Module clsConvert
         Dim strSRWrite = New StringBuilder
         strSRWrite.Clear()
 
-        strHeadSR = "COMP_CODE|PROD_CODE|TRAN_DATE|INV_NUM|BATCH_NUM|EXP_DATE|QTY|FREE_UNITS|DISCOUNTS|SALE_PRICE|GST|TRAN_TYPE"
+        strHeadSR = "COMP_CODE|CUST_CODE|PROD_CODE|TRAN_DATE|INV_NUM|BATCH_NUM|EXP_DATE|QTY|FREE_UNITS|DISCOUNTS|SALE_PRICE|GST|TRAN_TYPE"
         strSRWrite.AppendLine(strHeadSR)
 
         Dim comcodeSR As String = ""
@@ -744,14 +750,16 @@ Partial Module clsConvert
             comcodeSR = Mytable8_.Fields("company").Value.ToString
 
             Dim retinvSR As String = dtCredit.Rows(i)("RetInvno").ToString
+            custcodeSR = ""
+            trn_dateSR = ""
             If retinvSR <> "" Then
+                Mytable5_.MoveFirst()
+                Mytable5_.Find("invno='" & Replace(retinvSR.ToUpper, "SALE-", "") & "'")
                 custcodeSR = LTrim(Str(Mytable5_.Fields("pcode").Value))
-            Else
-                custcodeSR = ""
+                trn_dateSR = Format(Mytable5_.Fields("invdate").Value, "dd/MM/yy")
             End If
 
             pcodeSR = LTrim(Str(dtCredit.Rows(i)("pNO1").ToString))
-            trn_dateSR = Format(Mytable5_.Fields("invdate").Value, "dd/MM/yy")
             ' A return uses the credit note number in the invoice-number field and is tagged SR.
             invnumSR = dtCredit.Rows(i)("creditno").ToString
             batchnumSR = dtCredit.Rows(i)("batchno").ToString
@@ -984,10 +992,10 @@ Partial Module clsConvert
         Dim h_crtdt As String = ""
         Dim h_crttm As String = ""
 
-        ' This is the single header record of the Sas file. The supplier code is fixed to "stk".
+        ' This is the single header record of the Sas file. The supplier code is the stockist code.
         h_rectype = "H"
         h_docver = "1.1"
-        h_suppcode = "stk"
+        h_suppcode = batno
         ' All dates in the header record are ddMMyyyy. The creation time is HHmmss in 24-hour
         ' form.
         h_ssgendt = Format(Now(), "ddMMyyyy")
@@ -998,7 +1006,7 @@ Partial Module clsConvert
         h_crttm = Format(Now(), "HHmmss")
 
         stkrecordWriteSAS.AppendLine(strHeadSASTRN)
-        ' A sample record is "H|1.1|stk|05042020|31032019|01042020||05042020|143000".
+        ' A sample record is "H|1.1|AB12|05042020|31032019|01042020||05042020|143000".
         h = "H|1.1|" & h_suppcode & "|" & h_ssgendt & "|" & h_ptStartDt & "|" & h_ptEndDt & "|" & h_srcid & "|" & h_crtdt & "|" & h_crttm
         stkrecordWriteSAS.AppendLine(h)
 
@@ -1097,10 +1105,9 @@ Partial Module clsConvert
         vbfile3 = "c" & batno & Format(cdt1, "MM") & Mid(LTrim(Format(cdt1, "yyyy")), 4, 1)
 
         Dim ZipToUnzip As New Ionic.Zip.ZipFile
-        ' The pattern takes every .txt file in the work area ending in this stem, which includes
-        ' all five files written above. Passing "" to AddFile stores each file at the zip root
-        ' with no folders.
-        pyFiles = Directory.GetFiles(ModuleGlobalMain.WArea, "*" & batno & Format(cdt1, "MM") & Mid(LTrim(Format(cdt1, "yyyy")), 4, 1) & ".txt")
+        ' The five files written above are taken. Passing "" to AddFile stores each file at the
+        ' zip root with no folders.
+        pyFiles = {WArea & "\" & tmptxt1, WArea & "\" & tmptxt2, WArea & "\" & tmptxt3, WArea & "\" & tmptxt4, WArea & "\" & tmptxtsalestk}
         For Each FileName As String In pyFiles
             ZipToUnzip.AddFile(FileName, "")
         Next
