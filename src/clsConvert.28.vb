@@ -148,12 +148,10 @@ Partial Module clsConvert
         dbcon3 = New OleDbCommand
         Dim Dval1 As String = ""
         Dim Dval2 As String = ""
-        ' Mid reads cdt1 as text in the current short date format and assumes dd/MM/yyyy, so
-        ' positions 1-2, 4-5 and 7-10 are day, month and year. The result is a Jet literal
-        ' #MM-dd-yyyy#; for example, text 05/04/yyyy becomes #04-05-yyyy#. Any other regional date
-        ' layout gives wrong bounds to every date filter below.
-        Dval1 = "#" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "#"
-        Dval2 = "#" + Mid(cdt2, 4, 2) + "-" + Mid(cdt2, 1, 2) + "-" + Mid(cdt2, 7, 4) + "#"
+        ' cdt1 and cdt2 are formatted as Jet literals #MM-dd-yyyy#; for example, 05/04/yyyy
+        ' becomes #04-05-yyyy#.
+        Dval1 = "#" + Format(cdt1, "MM-dd-yyyy") + "#"
+        Dval2 = "#" + Format(cdt2, "MM-dd-yyyy") + "#"
         dtliss = "Select distinct p.pcode, p.pname, p.address1, p.address2, p.city, p.[state],p.pincode,p.phone1 from sale inner join party p On sale.pcode=p.pcode " & _
                   "  where sale.invdate between " & Dval1 & " And " & Dval2
         ' This lists only parties who bought a product of a selected manufacturer inside the
@@ -267,7 +265,7 @@ Partial Module clsConvert
                 dbcon1.Parameters.AddWithValue("@pack_name", ddProduct.Rows(iii).Item("pack1").ToString.Trim + "X" + ddProduct.Rows(iii).Item("pack2").ToString.Trim)
                 ' A positive stock MRP is written in preference; otherwise the product master MRP
                 ' is used.
-                If ddProduct.Rows(iii).Item("smrp") > 0 Then
+                If Not IsDBNull(ddProduct.Rows(iii).Item("smrp")) AndAlso ddProduct.Rows(iii).Item("smrp") > 0 Then
                     dbcon1.Parameters.AddWithValue("@price", ddProduct.Rows(iii).Item("smrp").ToString)
                 Else
                     dbcon1.Parameters.AddWithValue("@price", ddProduct.Rows(iii).Item("pmrp").ToString)
@@ -423,9 +421,9 @@ Partial Module clsConvert
         stName3 = "c" & stName & Format(cdt1, "MM") & Mid(LTrim(Format(cdt1, "yyyy")), 4, 1)
 
         Dim zipFiles As Ionic.Zip.ZipFile = New Ionic.Zip.ZipFile
-        ' Every .dbf in WArea ending in the code and period suffix is added at the root of the
-        ' archive, which takes in all four files written above.
-        Dim filesToZip() As String = Directory.GetFiles(WArea, "*" & stName & Format(cdt1, "MM") & Mid(LTrim(Format(cdt1, "yyyy")), 4, 1) & ".dbf")
+        ' The four .dbf files written above for this code and period are added at the root of the
+        ' archive.
+        Dim filesToZip() As String = {WArea & "\" & stName1 & ".dbf", WArea & "\" & stName2 & ".dbf", WArea & "\" & stName3 & ".dbf", WArea & "\" & stName4 & ".dbf"}
         For Each fileName As String In filesToZip
             zipFiles.AddFile(fileName, "")
         Next fileName
@@ -433,7 +431,7 @@ Partial Module clsConvert
         If Not StArea1.ToUpper.Contains(".ZIP") Then StArea1 = StArea1 + ".zip"
         zipFiles.Save(StArea1)
         zipFiles.Dispose()
-        ' Success is judged only by the zip existing; row failures show up only in the log.
+        ' Success is judged by the zip existing; a failed row has already stopped the export.
         If System.IO.File.Exists(StArea1) Then created = 1
         If created <> 0 Then
             MsgBox("File Created Sucessfully." & Chr(13) & Chr(10) & StArea1)
@@ -448,10 +446,10 @@ Err1:
         Else
             mpWriteToTextFile(StPath, Err.Description & " " & Err.Number, 0)
         End If
-        ' Any error is appended to ImsError_DBF.txt and execution carries on at the next
-        ' statement. A failed insert loses only that row, and the run still reports success if the
-        ' zip is saved.
-        Resume Next
+        ' Any error is appended to ImsError_DBF.txt, and the export reports failure and stops.
+        Wait.Close()
+        MsgBox("File Creation Failed. Try Again.")
+        Exit Sub
     End Sub
 
 
