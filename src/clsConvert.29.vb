@@ -18,8 +18,7 @@ Partial Module clsConvert
     ''' </summary>
     Sub OpenTableIMS_DtOleDbAll_Dbf_G160520()
         Dim k1 As Integer
-        ' Any runtime error is logged and followed by Resume Next, so a failing row or step is
-        ' skipped and the export carries on.
+        ' Any runtime error is logged and stops the export with a failure message.
         On Error GoTo ErrHandler
         Dim strFilenameString As String = WArea & "/operation/ImsError.txt"
         mpWriteToTextFile(strFilenameString, "IMS Started", 0)
@@ -128,10 +127,9 @@ Partial Module clsConvert
         oDt2 = New OleDbCommand()
         Dim d1 As String = ""
         Dim d2 As String = ""
-        ' Slices the dd/MM/yyyy text of cdt1 into an Access literal #MM-dd-yyyy#; this relies on
-        ' two-digit day and month in that text.
-        d1 = "#" & Mid(cdt1, 4, 2) & "-" & Mid(CStr(cdt1), 1, 2) & "-" & Mid(CStr(cdt1), 7, 4) & "#"
-        d2 = "#" & Mid(cdt2, 4, 2) & "-" & Mid(CStr(cdt2), 1, 2) & "-" & Mid(CStr(cdt2), 7, 4) & "#"
+        ' Formats cdt1 and cdt2 as Access literals #MM-dd-yyyy#.
+        d1 = "#" & Format(cdt1, "MM-dd-yyyy") & "#"
+        d2 = "#" & Format(cdt2, "MM-dd-yyyy") & "#"
         ' Customers are only parties with at least one sale in the range.
         q1DtProductBillWise = "select distinct p.pcode, p.pname, p.address1, p.address2, p.city, p.[state],p.pincode,p.phone1 from sale inner join party p on sale.pcode=p.pcode " & _
         "  where sale.invdate between " & d1 & " And " & d2
@@ -198,7 +196,7 @@ Partial Module clsConvert
             oDt = New OleDbCommand(QUERY1, dbfcon)
             oDt.Parameters.AddWithValue("@STK_CODE", bstk)
             ' Str turns the code into a number and adds a leading space that LTrim removes, e.g.
-            ' "0042" becomes "42"; a non-numeric code raises an error and the row is skipped.
+            ' "0042" becomes "42"; a non-numeric code raises an error and the export stops.
             oDt.Parameters.AddWithValue("@CUST_CODE", LTrim(Str(dtDtOleCustomer.Rows(kq)("pcode").ToString())))
             oDt.Parameters.AddWithValue("@CUST_NAME", Mid(dtDtOleCustomer.Rows(kq)("pname").ToString(), 1, 30))
             oDt.Parameters.AddWithValue("@CUST_ADD", addr1)
@@ -242,7 +240,7 @@ Partial Module clsConvert
                 oDt1.Parameters.AddWithValue("@pack_name", dtDtOleCompany.Rows(kq)("pack1").ToString().Trim() & "X" & dtDtOleCompany.Rows(kq)("pack2").ToString().Trim())
                 ' The stock MRP is preferred when positive; otherwise the product master MRP is
                 ' used.
-                If dtDtOleCompany.Rows(kq)("smrp") > 0 Then
+                If Not IsDBNull(dtDtOleCompany.Rows(kq)("smrp")) AndAlso dtDtOleCompany.Rows(kq)("smrp") > 0 Then
                     oDt1.Parameters.AddWithValue("@price", dtDtOleCompany.Rows(kq)("smrp").ToString())
                 Else
                     oDt1.Parameters.AddWithValue("@price", dtDtOleCompany.Rows(kq)("pmrp").ToString())
@@ -411,9 +409,8 @@ Partial Module clsConvert
         m = "c" & bstk & Format(cdt1, "MM") & Mid(LTrim(Format(cdt1, "yyyy")), 4, 1)
 
         Dim zip As New Ionic.Zip.ZipFile
-        ' Picks every .dbf in WArea ending in this suffix, so another code that ends with this one
-        ' (e.g. XAB1 for AB1) would also be included; the templates never match.
-        Dim files As String() = Directory.GetFiles(WArea, "*" & bstk & Format(cdt1, "MM") & Mid(LTrim(Format(cdt1, "yyyy")), 4, 1) & ".dbf")
+        ' Picks the four .dbf files built above for this code and period.
+        Dim files As String() = {WArea & "\" & m1 & ".dbf", WArea & "\" & m2 & ".dbf", WArea & "\" & m & ".dbf", WArea & "\" & Y & ".dbf"}
         For Each file As String In files
             ' An empty directory name places the entries at the zip root.
             zip.AddFile(file, "")
@@ -440,14 +437,16 @@ Partial Module clsConvert
         End If
         Wait.Close()
         Exit Sub
-' Logs the error text and number, then continues at the statement after the one that failed.
+' Logs the error text and number, then reports failure and stops the export.
 ErrHandler:    ' Error-handling routine.
         If System.IO.File.Exists(strFilenameString) Then
             mpWriteToTextFile(strFilenameString, Err.Description & " " & Err.Number.ToString, 1)
         Else
             mpWriteToTextFile(strFilenameString, Err.Description & " " & Err.Number.ToString, 0)
         End If
-        Resume Next
+        Wait.Close()
+        MsgBox("File Creation Failed. Try Again.")
+        Exit Sub
 
     End Sub
 
