@@ -70,6 +70,7 @@ Partial Module clsConvert
                 MsgBox("AutoBackup date Filled sucessfully")
             End If
 
+            Dim StockistCodeA As String = stockistcode
             If ModuleGlobalMain.Mytable307_.RecordCount > 0 Then
                 ModuleGlobalMain.Mytable307_.MoveFirst()
                 stockistcode = IIf(IsDBNull(ModuleGlobalMain.Mytable307_.Fields("batchno").Value), "", ModuleGlobalMain.Mytable307_.Fields("batchno").Value)
@@ -145,6 +146,7 @@ Partial Module clsConvert
             Qry = "select company.* from company"
             RsMyYear.Open(Qry, ModuleGlobalMain.G_con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockPessimistic)
             TradName = RsMyYear.Fields("name").Value
+            RsMyYear.Close()
             Dim Arrayppw As Object() = New Object(200) {}
 
             Arrayppw(1) = "SAMPLE STOCKIST 01"
@@ -247,18 +249,18 @@ Partial Module clsConvert
                 End If
                 i = i + 1
             Loop
+            stockistcode = StockistCodeA
 
             Dim d1, d2 As String
             'txt file
             d1 = ""
             d2 = ""
 
-            ' Mid reads the date's string form as dd/MM/yyyy and rearranges it into a
-            ' #MM-dd-yyyy# literal for the OLE DB queries. For example, 05/04/2019 becomes
-            ' #04-05-2019#. A different short-date layout on the machine would move these
-            ' character positions.
-            d1 = "#" & Mid(ModuleGlobalMain.cdt1, 4, 2) & "-" & Mid(ModuleGlobalMain.cdt1, 1, 2) & "-" & Mid(ModuleGlobalMain.cdt1, 7, 4) & "#"
-            d2 = "#" & Mid(ModuleGlobalMain.cdt2, 4, 2) & "-" & Mid(ModuleGlobalMain.cdt2, 1, 2) & "-" & Mid(ModuleGlobalMain.cdt2, 7, 4) & "#"
+            ' The date is written as a #MM-dd-yyyy# literal for the OLE DB queries. For
+            ' example, 5 April 2019 becomes #04-05-2019#, whatever the machine's short-date
+            ' layout.
+            d1 = "#" & ModuleGlobalMain.cdt1.ToString("MM-dd-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "#"
+            d2 = "#" & ModuleGlobalMain.cdt2.ToString("MM-dd-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "#"
 
             Dim strsql As String = ""
             ' ip lists every stock batch of every product sold in the period, not only the
@@ -320,7 +322,7 @@ Partial Module clsConvert
 
                 ItemNumber = dt.Rows(rowindex).Item("pno1").ToString
 
-                If IsDBNull(Mytable5_.Fields("invdate")) Then
+                If IsDBNull(Mytable5_.Fields("invdate").Value) Then
                     MInvDate = ""
                 Else
                     MInvDate = Format(Mytable5_.Fields("invdate").Value, "ddMMyyyy")
@@ -333,8 +335,7 @@ Partial Module clsConvert
                 batchnoss = dt.Rows(rowindex).Item("batchno").ToString
                 DEV3_Expiry = ""
                 ' The expiry comes from the ip row matching both product and batch. If no row
-                ' matches, the expiry from the previous line is kept, because DEV3_Expiry is
-                ' only reset before the lookup.
+                ' matches, the expiry is written blank.
                 Dim rdm_New As System.Data.DataRow() = ip.Select("pno1=" & ItemNumber.ToString & " and batchno='" & batchnoss & "'")
                 If rdm_New.Length > 0 Then
                     If IsDBNull(rdm_New(0)("expdate")) Then
@@ -422,7 +423,7 @@ Partial Module clsConvert
 
                 ItemNumber = ds.Rows(rowindex).Item("pno1").ToString
 
-                If IsDBNull(Mytable18_.Fields("creditdate")) Then
+                If IsDBNull(Mytable18_.Fields("creditdate").Value) Then
                     MInvDate = ""
                 Else
                     MInvDate = Format(Mytable18_.Fields("creditdate").Value, "ddMMyyyy")
@@ -433,6 +434,7 @@ Partial Module clsConvert
                 rate = ds.Rows(rowindex).Item("rate1").ToString
                 Taxamt = ds.Rows(rowindex).Item("amount").ToString
                 batchnoss = ds.Rows(rowindex).Item("batchno").ToString
+                DEV3_Expiry = ""
                 Dim rdm_New As System.Data.DataRow() = ip.Select("pno1=" & ItemNumber.ToString & " and batchno='" & batchnoss & "'")
                 If rdm_New.Length > 0 Then
                     If IsDBNull(rdm_New(0)("expdate")) Then
@@ -540,6 +542,7 @@ Partial Module clsConvert
                 MsAmtExcel = dt.Rows(rowindex).Item("amount").ToString
                 MBatchNoExcel = dt.Rows(rowindex).Item("batchno").ToString
 
+                MBatchExpiryExcel = ""
                 Dim rdm_New1 As System.Data.DataRow() = ip.Select("pno1=" & MItemNumber.ToString & " and batchno='" & MBatchNoExcel & "'")
                 If rdm_New1.Length > 0 Then
                     If IsDBNull(rdm_New1(0)("expdate")) Then
@@ -619,6 +622,7 @@ Partial Module clsConvert
                 MsarateExcel = ds.Rows(rowindex).Item("rate1").ToString
                 MsAmtExcel = ds.Rows(rowindex).Item("amount").ToString
                 MBatchNoExcel = ds.Rows(rowindex).Item("batchno").ToString
+                MBatchExpiryExcel = ""
 
                 Dim rdm_New As System.Data.DataRow() = ip.Select("pno1=" & MItemNumber.ToString & " and batchno='" & MBatchNoExcel & "'")
                 If rdm_New.Length > 0 Then
@@ -1045,6 +1049,13 @@ Partial Module clsConvert
                     End If
                 End If
 
+                rowq = tbqty.Select("tp='sale'")
+                If rowq.Length > 0 AndAlso Not IsDBNull(rowq(0)("Fqt1")) Then
+                    bonusqtyP = rowq(0)("Fqt1").ToString
+                Else
+                    bonusqtyP = "0"
+                End If
+
                 Dim taxsale As String = ""
                 taxsale = Dtinvoiceh.Rows(rowindex).Item("SALETAX").ToString
                 If taxsale = "" Then
@@ -1165,6 +1176,7 @@ Partial Module clsConvert
                 Pack1 = LTrim(Str(ip.Rows(rowindex).Item("pack1").ToString)) & "x" & LTrim(Str(ip.Rows(rowindex).Item("pack2").ToString))
                 UPC = ip.Rows(rowindex).Item("pno").ToString
                 Batchno = ip.Rows(rowindex).Item("batchno").ToString
+                Expirydt2 = ""
 
                 Dim rdm_New As System.Data.DataRow() = ip.Select("pno1=" & ip.Rows(rowindex).Item("pno1").ToString & " And batchno='" & Batchno & "'")
                 If rdm_New.Length > 0 Then
@@ -1395,7 +1407,6 @@ Partial Module clsConvert
             If System.IO.File.Exists(newfile1) = True Then
                 lErr = 1
             End If
-            lErr = 1
             If lErr <> 0 Then
                 MsgBox("!! Back Up Completed !!")
             Else
