@@ -222,16 +222,15 @@ Partial Module clsConvert
         ' batch record added to Mytable307_ above has already been saved.
         If findx = True Then
 
-            ' The Mid calls assume cdt1 and cdt2 turn into text as dd/MM/yyyy; they reorder that
-            ' into MM-dd-yyyy for the # date literals. Under any other short-date format the
-            ' filter dates come out wrong.
-            sql_party = "Select party.* from party where pcode In (Select sale.pcode from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#)"
+            ' cdt1 and cdt2 are formatted directly as MM-dd-yyyy for the # date literals, so the
+            ' machine's short-date format does not affect the filter dates.
+            sql_party = "Select party.* from party where pcode In (Select sale.pcode from sale where invdate between #" & Format(cdt1, "MM-dd-yyyy") & "# And #" & Format(cdt2, "MM-dd-yyyy") & "#)"
             tbl_party = mpReturnDatatable(sql_party, G_DtoleCon)
-            sql_product = "Select product.* from product where pno1 In (Select saledetail.pno1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#))"
+            sql_product = "Select product.* from product where pno1 In (Select saledetail.pno1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Format(cdt1, "MM-dd-yyyy") & "# And #" & Format(cdt2, "MM-dd-yyyy") & "#))"
             tbl_product = mpReturnDatatable(sql_product, G_DtoleCon)
-            sql_sale = "Select saledetail.* from saledetail where invno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#)"
+            sql_sale = "Select saledetail.* from saledetail where invno In (Select sale.invno from sale where invdate between #" & Format(cdt1, "MM-dd-yyyy") & "# And #" & Format(cdt2, "MM-dd-yyyy") & "#)"
             tbl_sale = mpReturnDatatable(sql_sale, G_DtoleCon)
-            stk_qry = "Select creditdetail.* from creditdetail where creditno In (Select credit.creditno from credit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#)"
+            stk_qry = "Select creditdetail.* from creditdetail where creditno In (Select credit.creditno from credit where creditdate between #" & Format(cdt1, "MM-dd-yyyy") & "# And #" & Format(cdt2, "MM-dd-yyyy") & "#)"
             tbl_sr = mpReturnDatatable(stk_qry, G_DtoleCon)
             Wait.Show()
             ' Maximum is the row count plus one, so Value never goes past it, and with zero rows
@@ -358,10 +357,11 @@ Partial Module clsConvert
                     Dim st As String = "select stock.mrp from  stock where pno1 = " & LTrim(Str(tbl_product.Rows(i_).Item("pno1").ToString)) & " order by pno2 desc"
                     Dim dtst As DataTable = mpReturnDatatable(st, G_DtoleCon)
                     If dtst.Rows.Count > 0 Then
-                        prcmd.Parameters.AddWithValue("@price", dtst.Rows(0).Item("mrp").ToString)
+                        mrp = dtst.Rows(0).Item("mrp").ToString
                     Else
-                        prcmd.Parameters.AddWithValue("@price", tbl_product.Rows(i_).Item("mrp").ToString)
+                        mrp = tbl_product.Rows(i_).Item("mrp").ToString
                     End If
+                    prcmd.Parameters("@MRP").Value = mrp
                     prcmd.ExecuteNonQuery()
                     Dim r As DataRow = prdt.NewRow
                     r("STK_CODE") = ims_batch
@@ -405,7 +405,7 @@ Partial Module clsConvert
             Do While i_ < tbl_sale.Rows.Count
                 mpWriteToTextFile(mpErrFile, "Sale Row:" & i_ + 1, 1)
                 Wait.ProgressBar1.Value = i_
-                sdetail = "insert into " & str_SaleDetail & ".dbf(COMP_CODE,cust_CODE,prod_CODE,tran_date,Inv_Num,Batch_Num,exp_date,Qty,Free_units,Discounts,Sale_price,GST,Tran_type) values(?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)"
+                sdetail = "insert into " & str_SaleDetail & ".dbf(COMP_CODE,cust_CODE,prod_CODE,tran_date,Inv_Num,Batch_Num,exp_date,Qty,Free_units,Discounts,Sale_price,GST,Tran_type) values(?,?,?,?,?,?,?,?,?,?,?,?,?)"
                 Using scmd
                     scmd = New System.Data.OleDb.OleDbCommand(sdetail, dbfcon)
                     scmd.Parameters.AddWithValue("@COMP_CODE", SALE)
@@ -442,7 +442,6 @@ Partial Module clsConvert
                     Mytable70_.MoveFirst()
                     Mytable70_.Find("taxname='" & tbl_sale.Rows(i_).Item("taxper").ToString & "'")
                     scmd.Parameters.AddWithValue("@Tran_type", 0)
-                    scmd.Parameters.AddWithValue("@Sale", SALE)
                     scmd.ExecuteNonQuery()
                     Dim r As DataRow = sadt.NewRow
                     r("COMP_CODE") = SALE
@@ -479,17 +478,19 @@ Partial Module clsConvert
                     ' "SALE-" prefix is removed before the sale header lookup. An empty RetInvno
                     ' gives an empty customer code.
                     Dim sr_invno As String = tbl_sr.Rows(i_).Item("RetInvno").ToString
+                    Dim sr_date As String = ""
                     If sr_invno <> "" Then
                         sr_invno = Replace(sr_invno.ToUpper, "SALE-", "")
                         Mytable5_.MoveFirst()
                         Mytable5_.Find("invno='" & sr_invno & "'")
                         scmd.Parameters.AddWithValue("@cust_CODE", LTrim(Str(Mytable5_.Fields("pcode").Value)))
+                        sr_date = Format(Mytable5_.Fields("invdate").Value, "dd/MM/yy")
                     Else
                         scmd.Parameters.AddWithValue("@cust_CODE", "")
                     End If
 
                     scmd.Parameters.AddWithValue("@prod_CODE", LTrim(Str(tbl_sr.Rows(i_).Item("pNO1").ToString)))
-                    scmd.Parameters.AddWithValue("@tran_date", Format(Mytable5_.Fields("invdate").Value, "dd/MM/yy"))
+                    scmd.Parameters.AddWithValue("@tran_date", sr_date)
                     scmd.Parameters.AddWithValue("@Inv_Num", tbl_sr.Rows(i_).Item("creditno").ToString)
                     scmd.Parameters.AddWithValue("@Batch_Num", tbl_sr.Rows(i_).Item("batchno").ToString)
                     If Not IsDBNull(tbl_sr.Rows(i_).Item("expdate")) Then
@@ -511,6 +512,7 @@ Partial Module clsConvert
                     Mytable70_.Find("taxname='" & tbl_sr.Rows(i_).Item("taxtype").ToString & "'")
                     scmd.Parameters.AddWithValue("@Sale_Tax", Mytable70_.Fields("percent").Value)
                     scmd.Parameters.AddWithValue("@Tran_type", "SR")
+                    scmd.ExecuteNonQuery()
                 End Using
                 i_ += 1
             Loop
@@ -597,10 +599,8 @@ Partial Module clsConvert
 
             Dim zp As Ionic.Zip.ZipFile = New Ionic.Zip.ZipFile
 
-            ' Every file in WArea whose name ends with batch, month and year digit plus .dbf goes
-            ' into the zip, so the four outputs are always included along with any other file that
-            ' happens to share that suffix. Files go in at the archive root.
-            Dim fileEntries As String() = Directory.GetFiles(WArea, "*" & ims_batch & Format(cdt1, "MM") & Mid(LTrim(Format(cdt1, "yyyy")), 4, 1) & ".dbf")
+            ' The four output files of this run go into the zip. Files go in at the archive root.
+            Dim fileEntries As String() = {WArea & "\" & str_productname & ".dbf", WArea & "\" & str_SaleDetail & ".dbf", WArea & "\" & str_Saleheader & ".dbf", WArea & "\" & tb_SrHeader & ".dbf"}
 
             For Each fileName As String In fileEntries
                 zp.AddFile(fileName, "")

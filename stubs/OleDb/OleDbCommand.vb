@@ -67,6 +67,12 @@ Namespace Global.System.Data.OleDb
             Items.Add(p)
             Return p
         End Function
+
+        Default Public ReadOnly Property Item(ByVal parameterName As String) As OleDbParameter
+            Get
+                Return Items.Find(Function(p) p.ParameterName = parameterName)
+            End Get
+        End Property
     End Class
 
 End Namespace
