@@ -503,7 +503,7 @@ Partial Module clsConvert
                 End If
 
                 excommand3.Parameters.AddWithValue("@prod_CODE", LTrim(Str(asaleprice2.Rows(i).Item("pNO1").ToString)))
-                excommand3.Parameters.AddWithValue("@tran_date", Format(Mytable5_.Fields("invdate").Value, "dd/MM/yy"))
+                excommand3.Parameters.AddWithValue("@tran_date", If(asaledr_ = "", "", Format(Mytable5_.Fields("invdate").Value, "dd/MM/yy")))
                 ' The credit note number, not the sale invoice number, identifies a return.
                 excommand3.Parameters.AddWithValue("@Inv_Num", asaleprice2.Rows(i).Item("creditno").ToString)
                 excommand3.Parameters.AddWithValue("@Batch_Num", asaleprice2.Rows(i).Item("batchno").ToString)
@@ -630,9 +630,8 @@ Partial Module clsConvert
         sstk_code = "s" & Batch & Format(cdt1, "MM") & Mid(LTrim(Format(cdt1, "yyyy")), 4, 1)
         cstk_code = "c" & Batch & Format(cdt1, "MM") & Mid(LTrim(Format(cdt1, "yyyy")), 4, 1)
         Dim x As New Ionic.Zip.ZipFile()
-        ' The pattern matches every dbf in WArea ending in that stem, which includes the four
-        ' files written above.
-        Dim files = IO.Directory.GetFiles(WArea, "*" & Batch & Format(cdt1, "MM") & Mid(LTrim(Format(cdt1, "yyyy")), 4, 1) & ".dbf")
+        ' The four files written above are taken.
+        Dim files = {WArea & "\" & pstk_code & ".dbf", WArea & "\" & sstk_code & ".dbf", WArea & "\" & cstk_code & ".dbf", WArea & "\" & dpjhj & ".dbf"}
         For Each file In files
             ' An empty directory path places each file at the root of the archive.
             x.AddFile(file, "")
