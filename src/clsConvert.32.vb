@@ -21,12 +21,13 @@ Partial Module clsConvert
             sw = New StreamWriter(Filename)
         End If
 
-        ' Only write errors are swallowed; errors opening the file above reach the caller.
+        ' Write errors are returned as the message text; errors opening the file above reach the caller.
         Try
             sw.WriteLine(text1)
             sw.Close()
 
         Catch Ex As Exception
+            rtn = Ex.Message
             sw.Close()
         End Try
 
