@@ -86,6 +86,7 @@ Partial Module clsConvert
             cdt1 = aFromDate
             cdt2 = aToDate
         End If
+        Dim StockistCode As String = JoinStr
         If Mytable307_.RecordCount > 0 Then
             Mytable307_.MoveFirst()
             JoinStr = IIf(IsDBNull(Mytable307_.Fields("batchno").Value) = True, "", Mytable307_.Fields("batchno").Value)
@@ -162,6 +163,7 @@ Partial Module clsConvert
         SQLSTR = "select company.* from company"
         Rtbl.Open(SQLSTR, G_con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockPessimistic)
         Fname = Rtbl.Fields("name").Value
+        Rtbl.Close()
 
         Dim FileName(200) As Object
         FileName(1) = "EXAMPLE OUTLET 1"
@@ -257,17 +259,17 @@ Partial Module clsConvert
             If findok Then Exit For
             If JoinStr <> "" Then MsgBox("Database found  sucessfully")
         Next
+        JoinStr = StockistCode
         If findok = False Then
 
         End If
         ToDat = ""
         FrDat = ""
 
-        ' Builds an #MM-dd-yyyy# literal by slicing the Date's string form. This assumes the
-        ' machine's short date prints as dd/MM/yyyy: characters 1-2 are the day, 4-5 the month and
-        ' 7-10 the year. Any other regional format produces a wrong or invalid literal.
-        FrDat = "#" & Mid(cdt1, 4, 2) + "-" & Mid(cdt1, 1, 2) + "-" & Mid(cdt1, 7, 4) & "#"
-        ToDat = "#" & Mid(cdt2, 4, 2) + "-" & Mid(cdt2, 1, 2) + "-" & Mid(cdt2, 7, 4) & "#"
+        ' Builds an #MM-dd-yyyy# literal from the Date with a fixed format, so the machine's
+        ' regional short date format does not change it.
+        FrDat = "#" & Format(cdt1, "MM-dd-yyyy") & "#"
+        ToDat = "#" & Format(cdt2, "MM-dd-yyyy") & "#"
 
         Str2 = ""
         ' Every query below filters on date >= FrDat and date < ToDat, so the end date is
@@ -325,7 +327,7 @@ Partial Module clsConvert
             pcode = Mytable5_.Fields("pcode").Value.ToString()
             pno1 = dt.Rows(i8)("pno1").ToString
 
-            If IsDBNull(Mytable5_.Fields("invdate")) Then
+            If IsDBNull(Mytable5_.Fields("invdate").Value) Then
 
                 DocDate = ""
             Else
@@ -415,7 +417,7 @@ Partial Module clsConvert
 
             pcode = Mytable18_.Fields("pcode").Value.ToString()
             pno1 = dtcredit.Rows(i8)("pno1").ToString
-            If IsDBNull(Mytable18_.Fields("creditdate")) Then
+            If IsDBNull(Mytable18_.Fields("creditdate").Value) Then
 
                 DocDate = ""
             Else
@@ -740,9 +742,8 @@ Partial Module clsConvert
         Dim dtbatch As New DataTable
 
         ' This query has no date filter, so it spans every sale line on file. It yields one row
-        ' per sale line joined to the exact stock batch sold, which means a batch sold on several
-        ' invoices appears once per line.
-        Dim SQteSTR As String = "select product.pno1, product.pname, product.pack1, product.pack2, product.pno, product.prodpack,product.saletax,party.pname as CompanyName,product.company,  stock.batchno,stock.salerate as pts, stock.traderate as ptr,stock.mrp as smrp,stock.expdate from ((((sale inner join saledetail on sale.invno=saledetail.invno) " &
+        ' per product and stock batch that has been sold, however many invoices carried it.
+        Dim SQteSTR As String = "select distinct product.pno1, product.pname, product.pack1, product.pack2, product.pno, product.prodpack,product.saletax,party.pname as CompanyName,product.company,  stock.batchno,stock.salerate as pts, stock.traderate as ptr,stock.mrp as smrp,stock.expdate from ((((sale inner join saledetail on sale.invno=saledetail.invno) " &
                           " inner join stock on saledetail.pno1=stock.pno1 And saledetail.batchno=stock.batchno) " &
                           " inner join product on saledetail.pno1=product.pno1) " &
                           " left join party on product.company=party.pcode)"
@@ -882,7 +883,7 @@ Partial Module clsConvert
                 End If
 
                 If IsDBNull(dtexpdate(0)("Fqt1")) = False Then
-                    Bbl1 = dtexpdate(0)("Fqt1").ToString
+                    Bbl1 = (Val(Bbl1) + Val(dtexpdate(0)("Fqt1").ToString)).ToString
 
                 Else
                     Bbl1 = "0"
@@ -906,7 +907,7 @@ Partial Module clsConvert
                     Dn1 = "0"
                 End If
                 If IsDBNull(dtexpdate(0)("Fqt1")) = False Then
-                    Bbl1 = dtexpdate(0)("Fqt1").ToString
+                    Bbl1 = (Val(Bbl1) + Val(dtexpdate(0)("Fqt1").ToString)).ToString
 
                 Else
                     Bbl1 = "0"
@@ -927,7 +928,7 @@ Partial Module clsConvert
                     pur1 = "0"
                 End If
                 If IsDBNull(dtexpdate(0)("Fqt1")) = False Then
-                    Bbl1 = dtexpdate(0)("Fqt1").ToString
+                    Bbl1 = (Val(Bbl1) + Val(dtexpdate(0)("Fqt1").ToString)).ToString
 
                 Else
                     Bbl1 = "0"
@@ -949,7 +950,7 @@ Partial Module clsConvert
                     Dn3 = "0"
                 End If
                 If IsDBNull(dtexpdate(0)("Fqt1")) = False Then
-                    Bbl1 = dtexpdate(0)("Fqt1").ToString
+                    Bbl1 = (Val(Bbl1) + Val(dtexpdate(0)("Fqt1").ToString)).ToString
                 Else
                     Bbl1 = "0"
                 End If
@@ -971,7 +972,7 @@ Partial Module clsConvert
                 End If
 
                 If IsDBNull(dtexpdate(0)("Fqt1")) = False Then
-                    Bbl1 = dtexpdate(0)("Fqt1").ToString
+                    Bbl1 = (Val(Bbl1) + Val(dtexpdate(0)("Fqt1").ToString)).ToString
                 Else
                     Bbl1 = "0"
                 End If
@@ -994,7 +995,7 @@ Partial Module clsConvert
                     Sh1 = "0"
                 End If
                 If IsDBNull(dtexpdate(0)("Fqt1")) = False Then
-                    Bbl1 = dtexpdate(0)("Fqt1").ToString
+                    Bbl1 = (Val(Bbl1) + Val(dtexpdate(0)("Fqt1").ToString)).ToString
                 Else
                     Bbl1 = "0"
                 End If
@@ -1015,7 +1016,7 @@ Partial Module clsConvert
                     Sh2 = "0"
                 End If
                 If IsDBNull(dtexpdate(0)("Fqt1")) = False Then
-                    Bbl1 = dtexpdate(0)("Fqt1").ToString
+                    Bbl1 = (Val(Bbl1) + Val(dtexpdate(0)("Fqt1").ToString)).ToString
                 Else
                     Bbl1 = "0"
                 End If
@@ -1323,7 +1324,6 @@ Partial Module clsConvert
         If System.IO.File.Exists(BUP) Then
             b = 1
         End If
-        b = 1
         If b <> 0 Then
             MsgBox("!! Back Up Completed !!")
         Else
