@@ -498,14 +498,14 @@ AioCdRetryLoop:
         ' sale line. The where test on product.company drops lines with no matching product,
         ' despite the left joins.
         sql92 = "Select sd.invno, sale.invdate,sale.pcode,party.pincode,party.pname, sd.pno1, sd.Quantity, sd.FreeQuantity, sd.Rate, sd.amount, sd.batchno," _
-       & " sd.taxper, stock.expdate , sum(percent) As taxpercent " _
+       & " sd.taxper, stock.expdate , sale.gross, sum(percent) As taxpercent " _
        & " from ((((sale left join saledetail As sd On sale.invno=sd.invno) " _
          & " left join product On sd.pno1=product.pno1 ) left join stock" _
          & " On sd.pno1=stock.pno1 And sd.batchno=stock.batchno) left join taxplan On sd.taxper=taxplan.taxname) " _
          & " left join party On sale.pcode=party.pcode " _
          & " where product.company In (" & ToComId & ") And sale.invdate between " & dtfrom1 & " And " & dtto1 _
          & " group by sd.invno, sd.pno1, sd.Quantity, sd.FreeQuantity, sd.Rate, sd.amount, sd.batchno," _
-         & " sd.taxper, stock.expdate, sale.invdate,sale.pcode,party.pincode,party.pname"
+         & " sd.taxper, stock.expdate, sale.invdate,sale.pcode,party.pincode,party.pname,sale.gross"
         Mytable18 = mpReturnDatatable(sql92, G_DtoleCon)
 
         '+++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++
@@ -1334,7 +1334,7 @@ AioCdRetryLoop:
 
             ' Product-wise stock is matched on pno1 and on a company column compared with the
             ' company name, not the company code.
-            StockArray = Mytable12.Select("pno1=" & Val(Mytable53.Rows(nm)("pNO1").ToString) & " And company='" & Mytable53.Rows(nm)("companyname").ToString & "'")
+            StockArray = Mytable12.Select("pno1=" & Val(Mytable53.Rows(nm)("pNO1").ToString) & " And company='" & Mytable53.Rows(nm)("companyname").ToString.Replace("'", "''") & "'")
 
             qtys1 = 0
             If StockArray.Length > 0 Then
@@ -1570,7 +1570,7 @@ AioCdRetryLoop:
 
             ' Closing stock is matched the same way as opening stock, by pno1 and company name. No
             ' match leaves 0.
-            StockArray = Mytable61.Select("pno1=" & Val(Mytable53.Rows(nm)("pNO1").ToString) & " And company='" & Mytable53.Rows(nm)("companyname").ToString & "'")
+            StockArray = Mytable61.Select("pno1=" & Val(Mytable53.Rows(nm)("pNO1").ToString) & " And company='" & Mytable53.Rows(nm)("companyname").ToString.Replace("'", "''") & "'")
 
             qty1 = 0
             If StockArray.Length > 0 Then
@@ -1686,7 +1686,7 @@ AioCdRetryLoop:
             End If
             ' Batch-wise closing stock is matched on pno1, batch number and company name. No match
             ' writes 0.
-            StockArray = Mytable11.Select("pno1=" & Val(Mytable17.Rows(nm)("pNO1").ToString) & " And batchno='" & tm8 & "' And company='" & Mytable17.Rows(nm)("companyname").ToString & "'")
+            StockArray = Mytable11.Select("pno1=" & Val(Mytable17.Rows(nm)("pNO1").ToString) & " And batchno='" & tm8.Replace("'", "''") & "' And company='" & Mytable17.Rows(nm)("companyname").ToString.Replace("'", "''") & "'")
 
             tm10 = 0
             If StockArray.Length > 0 Then
@@ -1768,8 +1768,8 @@ AioCdRetryLoop:
             tn19 = Mytable18.Rows(nm)("pname").ToString
             Mytable5_.MoveFirst()
             Mytable5_.Find("invno='" & tn20 & "'")
-            tn21 = If(IsDBNull(Mytable5_.Fields("invdate").Value), "", Format(Mytable5_.Fields("invdate").Value, "ddMMyyyy"))
-            tn22 = CStr(Mytable5_.Fields("gross").Value)
+            tn21 = If(IsDBNull(Mytable18.Rows(nm)("invdate")), "", Format(Mytable18.Rows(nm)("invdate"), "ddMMyyyy"))
+            tn22 = Mytable18.Rows(nm)("gross").ToString
 
             tn26 = tn16.PadRight(2) & "|" & tn17.PadRight(6) & "|" & tn18.PadRight(10) & "|" & tn19.PadRight(30) & "|" & tn20.PadRight(15) & "|" & tn21.PadRight(8) & "|" & tn22.PadRight(9)
             Call AioCdBufferedFileWriter.WriteAllText(WArea & "\" & WAreaSaleStock, tn26 & vbCrLf, True)
@@ -1895,6 +1895,8 @@ AioCdRetryLoop:
                         .ExecuteNonQuery()
                     End With
                 End Using
+                defaultconnection1.Close()
+                defaultconnection1.Dispose()
 
             End If
             ' This update goes through G_DtoleCon, the connection the settings are read from at
