@@ -27,12 +27,12 @@ Module clsConvert
         Dim dtfilt1 As New DataTable
         Dim dsview As New DataView
         dsview = tblC.DefaultView
-        dsview.RowFilter = "TEMP Is Not null"
+        If ds.Tables.Count > 1 Then dsview.RowFilter = "TEMP Is Not null"
         dtfilt1 = dsview.ToTable
         dsview.Dispose()
         dtfilt1.Dispose()
-        Dim dblGrossBal As Double = 0
-        ' With no non-null TEMP rows, 0 is returned even if the opening quantity is nonzero.
+        Dim dblGrossBal As Double = dbltemp1
+        ' With no non-null TEMP rows, the opening quantity is returned.
         If dtfilt1.Rows.Count > 0 Then
             Try
                 dbltotTR = Val(dtfilt1.Compute("sum(temp)", "type1=1").ToString)
