@@ -104,8 +104,7 @@ Partial Module clsConvert
         End If
 
         ' The uppercase prefixes name the customer (C), product (P), sales and returns (S),
-        ' sale-line (M) and header plus stock (Sas) files. All must end in the shared suffix so
-        ' the zip step's wildcard collects them.
+        ' sale-line (M) and header plus stock (Sas) files, all ending in the shared suffix.
         Dim textPMaster As String = "P" & stkcode & Format(cdt1, "MM") & Mid(LTrim(Format(cdt1, "yyyy")), 4, 1) & ".txt"
         Dim textTStock As String = "S" & stkcode & Format(cdt1, "MM") & Mid(LTrim(Format(cdt1, "yyyy")), 4, 1) & ".txt"
         Dim textTCustomer As String = "C" & stkcode & Format(cdt1, "MM") & Mid(LTrim(Format(cdt1, "yyyy")), 4, 1) & ".txt"
@@ -263,23 +262,21 @@ Partial Module clsConvert
             Exit Sub
         End If
 
-        ' Jet date literals are read month first, so each bound is cut from CStr by position.
-        ' Characters 1-2 are taken as the day, 4-5 as the month and 7-10 as the year, so
-        ' "DD/MM/YYYY" becomes #MM-DD-YYYY#. This holds only while the short date format is day
-        ' first, with a two-digit day and month and a four-digit year.
-        strPartyQry = "select party.* from party where pcode in (select sale.pcode from sale where invdate between #" & Mid(CStr(cdt1), 4, 2) & "-" & Mid(CStr(cdt1), 1, 2) & "-" & Mid(CStr(cdt1), 7, 4) & "# and #" & Mid(CStr(cdt2), 4, 2) & "-" & Mid(CStr(cdt2), 1, 2) & "-" & Mid(CStr(cdt2), 7, 4) & "#)"
+        ' Jet date literals are read month first, so each bound is written as #MM-dd-yyyy#,
+        ' whatever the machine's short date format.
+        strPartyQry = "select party.* from party where pcode in (select sale.pcode from sale where invdate between #" & Format(cdt1, "MM-dd-yyyy") & "# and #" & Format(cdt2, "MM-dd-yyyy") & "#)"
         dtCust = mpReturnDatatable(strPartyQry, G_DtoleCon)
         ' Products and sale lines are keyed off invoices dated in the widened period. Returns are
         ' selected by credit date instead.
-        strProdQry = "select product.* from product where pno1 in (select saledetail.pno1 from saledetail where invno in (select sale.invno from sale where invdate between #" & Mid(CStr(cdt1), 4, 2) & "-" & Mid(CStr(cdt1), 1, 2) & "-" & Mid(CStr(cdt1), 7, 4) & "# and #" & Mid(CStr(cdt2), 4, 2) & "-" & Mid(CStr(cdt2), 1, 2) & "-" & Mid(CStr(cdt2), 7, 4) & "#))"
+        strProdQry = "select product.* from product where pno1 in (select saledetail.pno1 from saledetail where invno in (select sale.invno from sale where invdate between #" & Format(cdt1, "MM-dd-yyyy") & "# and #" & Format(cdt2, "MM-dd-yyyy") & "#))"
         dtProduct = mpReturnDatatable(strProdQry, G_DtoleCon)
-        strSaleQry = "select saledetail.* from saledetail where invno in (select sale.invno from sale where invdate between #" & Mid(CStr(cdt1), 4, 2) & "-" & Mid(CStr(cdt1), 1, 2) & "-" & Mid(CStr(cdt1), 7, 4) & "# and #" & Mid(CStr(cdt2), 4, 2) & "-" & Mid(CStr(cdt2), 1, 2) & "-" & Mid(CStr(cdt2), 7, 4) & "#)"
+        strSaleQry = "select saledetail.* from saledetail where invno in (select sale.invno from sale where invdate between #" & Format(cdt1, "MM-dd-yyyy") & "# and #" & Format(cdt2, "MM-dd-yyyy") & "#)"
         dtSaleDetail = mpReturnDatatable(strSaleQry, G_DtoleCon)
-        strSaleRetQry = "select creditdetail.* from creditdetail where creditno in (select credit.creditno from credit where creditdate between #" & Mid(CStr(cdt1), 4, 2) & "-" & Mid(CStr(cdt1), 1, 2) & "-" & Mid(CStr(cdt1), 7, 4) & "# and #" & Mid(CStr(cdt2), 4, 2) & "-" & Mid(CStr(cdt2), 1, 2) & "-" & Mid(CStr(cdt2), 7, 4) & "#)"
+        strSaleRetQry = "select creditdetail.* from creditdetail where creditno in (select credit.creditno from credit where creditdate between #" & Format(cdt1, "MM-dd-yyyy") & "# and #" & Format(cdt2, "MM-dd-yyyy") & "#)"
         dtSaleRet = mpReturnDatatable(strSaleRetQry, G_DtoleCon)
         ' Opening stock is limited to products with at least one sale line in the period. Stock
         ' for unsold products gets no T record.
-        strStockQry = "select prodstockopening.* from prodstockopening where pno1 in (select saledetail.pno1 from saledetail where invno in (select sale.invno from sale where invdate between #" & Mid(CStr(cdt1), 4, 2) & "-" & Mid(CStr(cdt1), 1, 2) & "-" & Mid(CStr(cdt1), 7, 4) & "# and #" & Mid(CStr(cdt2), 4, 2) & "-" & Mid(CStr(cdt2), 1, 2) & "-" & Mid(CStr(cdt2), 7, 4) & "#))"
+        strStockQry = "select prodstockopening.* from prodstockopening where pno1 in (select saledetail.pno1 from saledetail where invno in (select sale.invno from sale where invdate between #" & Format(cdt1, "MM-dd-yyyy") & "# and #" & Format(cdt2, "MM-dd-yyyy") & "#))"
         dtStock = mpReturnDatatable(strStockQry, G_DtoleCon)
 
         Wait.Show()
@@ -539,7 +536,7 @@ Partial Module clsConvert
         Dim SaleLine As String = ""
         Dim SaleData As StringBuilder = New StringBuilder
         SaleData.Clear()
-        SalesItem = "COMP_CODE|PROD_CODE|TRAN_DATE|INV_NUM|BATCH_NUM|EXP_DATE|QTY|FREE_UNITS|DISCOUNTS|SALE_PRICE|GST|TRAN_TYPE"
+        SalesItem = "COMP_CODE|CUST_CODE|PROD_CODE|TRAN_DATE|INV_NUM|BATCH_NUM|EXP_DATE|QTY|FREE_UNITS|DISCOUNTS|SALE_PRICE|GST|TRAN_TYPE"
         SaleData.Append(SalesItem)
         SaleData.Append(vbNewLine)
 
@@ -686,7 +683,7 @@ Partial Module clsConvert
 
         Dim SaleDataR As StringBuilder = New StringBuilder
         SaleDataR.Clear()
-        SalesItemR = "COMP_CODE|PROD_CODE|TRAN_DATE|INV_NUM|BATCH_NUM|EXP_DATE|QTY|FREE_UNITS|DISCOUNTS|SALE_PRICE|GST|TRAN_TYPE"
+        SalesItemR = "COMP_CODE|CUST_CODE|PROD_CODE|TRAN_DATE|INV_NUM|BATCH_NUM|EXP_DATE|QTY|FREE_UNITS|DISCOUNTS|SALE_PRICE|GST|TRAN_TYPE"
 
         SaleDataR.AppendLine(SalesItemR)
         Dim scomp_Coder As String = ""
@@ -713,16 +710,19 @@ Partial Module clsConvert
             Mytable8_.Find("pno1=" & Val(dtSaleRet.Rows(varSaleRow)("pNO1").ToString))
             scomp_Coder = Mytable8_.Fields("company").Value.ToString
 
-            mcust_Coder = dtSaleRet.Rows(varSaleRow)("RetInvno").ToString
-            If mcust_Coder <> "" Then
+            ' The customer and date are those of the sale the return reverses. RetInvno may
+            ' carry the invoice as "SALE-" plus the number, so the prefix is removed first.
+            Dim sRetInvr As String = Replace(dtSaleRet.Rows(varSaleRow)("RetInvno").ToString.ToUpper, "SALE-", "")
+            mcust_Coder = ""
+            mtran_Dater = ""
+            If sRetInvr <> "" Then
+                Mytable5_.MoveFirst()
+                Mytable5_.Find("invno='" & sRetInvr & "'")
                 mcust_Coder = LTrim(Str(Mytable5_.Fields("pcode").Value))
-            Else
-                mcust_Coder = ""
+                mtran_Dater = Format(Mytable5_.Fields("invdate").Value, "dd/MM/yy")
             End If
 
             mprod_Coder = LTrim(Str(dtSaleRet.Rows(varSaleRow)("pNO1").ToString))
-
-            mtran_Dater = Format(Mytable5_.Fields("invdate").Value, "dd/MM/yy")
 
             sInv_Numr = dtSaleRet.Rows(varSaleRow)("creditno").ToString
 
@@ -955,7 +955,7 @@ Partial Module clsConvert
 
         srecordtype = "H"
         sDocumentversion = "1.1"
-        screateddate = "stk"
+        screateddate = stkcode
         decCreatedDate = Format(Now(), "ddMMyyyy")
         decSsGenDates = Format(cdt1, "ddMMyyyy")
 
@@ -967,7 +967,7 @@ Partial Module clsConvert
         decCreatedTime = Format(Now(), "HHmmss")
 
         VatSaleData.AppendLine(vstockHd)
-        ' By position under the header: SUPPLIEER_CODE gets the literal "stk" and SS_GEN_DATE gets
+        ' By position under the header: SUPPLIEER_CODE gets the stockist code and SS_GEN_DATE gets
         ' today. PERIOD_START_DATE and PERIOD_END_DATE get the widened cdt1 and cdt2. SOURCE_ID is
         ' empty, CREATED_DATE is today and CREATED_TIME is the current HHmmss. All dates are
         ' ddMMyyyy.
@@ -1021,9 +1021,8 @@ Partial Module clsConvert
                 sEXPIRY_DATE = Format(dtStock.Rows(varSaleRow)("expdate"), "MM/yyyy")
             End If
 
-            ' A null quantity cannot be converted to String. The error is logged and the previous
-            ' row's quantity is written instead.
-            sOPENING_STOCK = dtStock.Rows(varSaleRow)("quantity")
+            ' A null quantity gives an empty field.
+            sOPENING_STOCK = dtStock.Rows(varSaleRow)("quantity").ToString
 
             sGOODS_RECEIVED = ""
 
@@ -1060,9 +1059,9 @@ Partial Module clsConvert
         custcode = "c" & stkcode & Format(cdt1, "MM") & Mid(LTrim(Format(cdt1, "yyyy")), 4, 1)
 
         Dim zip1 As Ionic.Zip.ZipFile = New Ionic.Zip.ZipFile
-        ' The pattern takes every .txt in WArea whose name ends with the suffix, including files
-        ' this run did not write. Entries are stored at the archive root with no folder path.
-        Dim strFileList() As String = Directory.GetFiles(WArea, "*" & stkcode & Format(cdt1, "MM") & Mid(LTrim(Format(cdt1, "yyyy")), 4, 1) & ".txt")
+        ' The five .txt files this run wrote are taken. Entries are stored at the archive root
+        ' with no folder path.
+        Dim strFileList() As String = {WArea & "\" & textTCustomer, WArea & "\" & textPMaster, WArea & "\" & textTStock, WArea & "\" & textTStockist, WArea & "\" & textPSaleMent}
 
         For Each File1 As String In strFileList
             zip1.AddFile(File1, "")
