@@ -317,15 +317,15 @@ Partial Module Module17
                 rs1 = db.OpenRecordset("Select sum(quantity) As qt1 from " & FILE & ".saledetail where invno In (Select sale.invno from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
                 ' A sum over no rows is Null, so a product with no sales in the period exports
                 ' 0.
-                If IsDBNull(rs1.qt1) = False Then
-                    x = rs1.qt1
+                If IsDBNull(rs1.Fields("qt1").Value) = False Then
+                    x = rs1.Fields("qt1").Value
                 Else
                     x = 0
                 End If
                 myrs13.Fields("sale_Qty").Value = x
                 rs1 = db.OpenRecordset("Select sum(freequantity) As qt1 from " & FILE & ".saledetail where invno In (Select sale.invno from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
-                If IsDBNull(rs1.qt1) = False Then
-                    y = rs1.qt1
+                If IsDBNull(rs1.Fields("qt1").Value) = False Then
+                    y = rs1.Fields("qt1").Value
                 Else
                     y = 0
                 End If
@@ -334,24 +334,24 @@ Partial Module Module17
                 ' Discount percent, discount amount and rate are the highest values on the
                 ' period's sale lines, not averages.
                 rs1 = db.OpenRecordset("Select max(discountper) As qt1 from " & FILE & ".saledetail where invno In (Select sale.invno from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
-                If IsDBNull(rs1.qt1) = False Then
-                    z = rs1.qt1
+                If IsDBNull(rs1.Fields("qt1").Value) = False Then
+                    z = rs1.Fields("qt1").Value
                 Else
                     z = 0
                 End If
                 myrs13.Fields("Dis_perc").Value = z
 
                 rs1 = db.OpenRecordset("Select max(discount) As qt1 from " & FILE & ".saledetail where invno In (Select sale.invno from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
-                If IsDBNull(rs1.qt1) = False Then
-                    k = rs1.qt1
+                If IsDBNull(rs1.Fields("qt1").Value) = False Then
+                    k = rs1.Fields("qt1").Value
                 Else
                     k = 0
                 End If
                 myrs13.Fields("Dis_Amt").Value = k
 
                 rs1 = db.OpenRecordset("Select max(rate) As qt1 from " & FILE & ".saledetail where invno In (Select sale.invno from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
-                If IsDBNull(rs1.qt1) = False Then
-                    l = rs1.qt1
+                If IsDBNull(rs1.Fields("qt1").Value) = False Then
+                    l = rs1.Fields("qt1").Value
                 Else
                     l = 0
                 End If
@@ -367,75 +367,75 @@ Partial Module Module17
                 ' sret_qty counts credit note lines and sales return lines in the period, each
                 ' including free quantity. dgstkst is reused here as the running total.
                 rs1 = db.OpenRecordset("Select sum(quantity+quantityfree) As qt1 from " & FILE & ".creditdetail where creditno In (Select credit.creditno from " & FILE & ".credit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
-                If IsDBNull(rs1.qt1) = False Then
-                    dgstkst = rs1.qt1
+                If IsDBNull(rs1.Fields("qt1").Value) = False Then
+                    dgstkst = rs1.Fields("qt1").Value
                 Else
                     dgstkst = 0
                 End If
 
                 rs1 = db.OpenRecordset("Select sum(quantity+quantityfree) As qt1 from " & FILE & ".salesreturndetail where creditno In (Select sale.invno from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
-                If IsDBNull(rs1.qt1) = False Then
-                    dgstkst = dgstkst + rs1.qt1
+                If IsDBNull(rs1.Fields("qt1").Value) = False Then
+                    dgstkst = dgstkst + rs1.Fields("qt1").Value
                 End If
                 myrs13.Fields("sret_qty").Value = dgstkst
 
                 rs1 = db.OpenRecordset("Select sum(quantity+quantityfree) As qt1 from " & FILE & ".debitdetail where creditno In (Select debit.creditno from " & FILE & ".debit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
-                If IsDBNull(rs1.qt1) = False Then
-                    x = rs1.qt1
+                If IsDBNull(rs1.Fields("qt1").Value) = False Then
+                    x = rs1.Fields("qt1").Value
                 Else
                     x = 0
                 End If
 
                 rs1 = db.OpenRecordset("Select sum(qtybilled+qtyfree) As qt1 from " & FILE & ".purchasedetail where sno In (Select purchase.sno from " & FILE & ".purchase where sdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
-                If IsDBNull(rs1.qt1) = False Then
-                    y = rs1.qt1
+                If IsDBNull(rs1.Fields("qt1").Value) = False Then
+                    y = rs1.Fields("qt1").Value
                 Else
                     y = 0
                 End If
 
                 rs1 = db.OpenRecordset("Select sum(quantity+quantityfree) As qt1 from " & FILE & ".prodstockopening where pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
-                If IsDBNull(rs1.qt1) = False Then
-                    y = rs1.qt1
+                If IsDBNull(rs1.Fields("qt1").Value) = False Then
+                    y = rs1.Fields("qt1").Value
                 Else
                     y = 0
                 End If
 
                 rs1 = db.OpenRecordset("Select sum(qtybilled+qtyfree) As qt1 from " & FILE & ".purchasedetail where sno In (Select purchase.sno from " & FILE & ".purchase where sdate <#" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
-                If IsDBNull(rs1.qt1) = False Then
-                    l = rs1.qt1
+                If IsDBNull(rs1.Fields("qt1").Value) = False Then
+                    l = rs1.Fields("qt1").Value
                 Else
                     l = 0
 
                 End If
 
                 rs1 = db.OpenRecordset("Select sum(quantity+quantityfree) As qt1 from " & FILE & ".debitdetail where creditno In (Select debit.creditno from " & FILE & ".debit where creditdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
-                If IsDBNull(rs1.qt1) = False Then
-                    z = rs1.qt1
+                If IsDBNull(rs1.Fields("qt1").Value) = False Then
+                    z = rs1.Fields("qt1").Value
                 Else
                     z = 0
                 End If
 
                 rs1 = db.OpenRecordset("Select sum(quantity+quantityfree) As qt1 from " & FILE & ".creditdetail where creditno In (Select credit.creditno from " & FILE & ".credit where creditdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
-                If IsDBNull(rs1.qt1) = False Then
-                    k = rs1.qt1
+                If IsDBNull(rs1.Fields("qt1").Value) = False Then
+                    k = rs1.Fields("qt1").Value
                 Else
                     k = 0
                 End If
 
                 rs1 = db.OpenRecordset("Select sum(quantity+quantityfree) As qt1 from " & FILE & ".salesreturndetail where creditno In (Select sale.invno from " & FILE & ".sale where invdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
-                If IsDBNull(rs1.qt1) = False Then
-                    k = k + rs1.qt1
+                If IsDBNull(rs1.Fields("qt1").Value) = False Then
+                    k = k + rs1.Fields("qt1").Value
                 End If
 
                 rs1 = db.OpenRecordset("Select sum(quantity) As qt1 from " & FILE & ".saledetail where invno In (Select sale.invno from " & FILE & ".sale where invdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
-                If IsDBNull(rs1.qt1) = False Then
-                    sq = rs1.qt1
+                If IsDBNull(rs1.Fields("qt1").Value) = False Then
+                    sq = rs1.Fields("qt1").Value
                 Else
                     sq = 0
                 End If
                 rs1 = db.OpenRecordset("Select sum(freequantity) As qt1 from " & FILE & ".saledetail where invno In (Select sale.invno from " & FILE & ".sale where invdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
-                If IsDBNull(rs1.qt1) = False Then
-                    cp = rs1.qt1
+                If IsDBNull(rs1.Fields("qt1").Value) = False Then
+                    cp = rs1.Fields("qt1").Value
                 Else
                     cp = 0
                 End If

@@ -235,8 +235,8 @@ Partial Module Module17
                               "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(pk)) & "" _
                             ), , )
             ' A sum over no rows returns Null, which is stored as 0.
-            If Not IsDBNull(tdf17.qt1) Then
-                val1 = tdf17.qt1
+            If Not IsDBNull(tdf17.Fields("qt1").Value) Then
+                val1 = tdf17.Fields("qt1").Value
             Else
                 val1 = 0
             End If
@@ -246,8 +246,8 @@ Partial Module Module17
                            ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & _
                              "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(pk)) & "" _
                            ), , )
-            If Not IsDBNull(tdf17.qt1) Then
-                val2 = tdf17.qt1
+            If Not IsDBNull(tdf17.Fields("qt1").Value) Then
+                val2 = tdf17.Fields("qt1").Value
             Else
                 val2 = 0
             End If
@@ -259,8 +259,8 @@ Partial Module Module17
                          ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & _
                            "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(pk)) & "" _
                          ), , )
-            If Not IsDBNull(tdf17.qt1) Then
-                val3 = tdf17.qt1
+            If Not IsDBNull(tdf17.Fields("qt1").Value) Then
+                val3 = tdf17.Fields("qt1").Value
             Else
                 val3 = 0
             End If
@@ -270,8 +270,8 @@ Partial Module Module17
                          ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & _
                            "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(pk)) & "" _
                          ), , )
-            If Not IsDBNull(tdf17.qt1) Then
-                val4 = tdf17.qt1
+            If Not IsDBNull(tdf17.Fields("qt1").Value) Then
+                val4 = tdf17.Fields("qt1").Value
             Else
                 val4 = 0
             End If
@@ -281,8 +281,8 @@ Partial Module Module17
                          ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & _
                            "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(pk)) & "" _
                          ), , )
-            If Not IsDBNull(tdf17.qt1) Then
-                val5 = tdf17.qt1
+            If Not IsDBNull(tdf17.Fields("qt1").Value) Then
+                val5 = tdf17.Fields("qt1").Value
             Else
                 val5 = 0
             End If
@@ -302,8 +302,8 @@ Partial Module Module17
                          ".credit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & _
                            "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(pk)) & "" _
                          ), , )
-            If Not IsDBNull(tdf17.qt1) Then
-                val14 = tdf17.qt1
+            If Not IsDBNull(tdf17.Fields("qt1").Value) Then
+                val14 = tdf17.Fields("qt1").Value
             Else
                 val14 = 0
             End If
@@ -314,8 +314,8 @@ Partial Module Module17
                          ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & _
                            "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(pk)) & "" _
                          ), , )
-            If Not IsDBNull(tdf17.qt1) Then
-                val14 = val14 + tdf17.qt1
+            If Not IsDBNull(tdf17.Fields("qt1").Value) Then
+                val14 = val14 + tdf17.Fields("qt1").Value
             End If
 
             tdf2.Fields("sret_qty").Value = val14
@@ -325,8 +325,8 @@ Partial Module Module17
                          ".debit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & _
                            "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(pk)) & "" _
                          ), , )
-            If Not IsDBNull(tdf17.qt1) Then
-                val21 = tdf17.qt1
+            If Not IsDBNull(tdf17.Fields("qt1").Value) Then
+                val21 = tdf17.Fields("qt1").Value
             Else
                 val21 = 0
             End If
@@ -336,8 +336,8 @@ Partial Module Module17
                          ".purchase where sdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & _
                            "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(pk)) & "" _
                          ), , )
-            If Not IsDBNull(tdf17.qt1) Then
-                val28 = tdf17.qt1
+            If Not IsDBNull(tdf17.Fields("qt1").Value) Then
+                val28 = tdf17.Fields("qt1").Value
             Else
                 val28 = 0
             End If
@@ -345,8 +345,8 @@ Partial Module Module17
             tdf17 = db.OpenRecordset(("select sum(qtybilled+qtyfree) as qt1 from " & FILE & ".purchasedetail where sno in (select purchase.sno from " & FILE & _
                          ".purchase where sdate <#" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(pk)) & "" _
                          ), , )
-            If Not IsDBNull(tdf17.qt1) Then
-                val30 = tdf17.qt1
+            If Not IsDBNull(tdf17.Fields("qt1").Value) Then
+                val30 = tdf17.Fields("qt1").Value
             Else
                 val30 = 0
             End If
@@ -355,8 +355,8 @@ Partial Module Module17
                          ".debit where creditdate <#" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) and pno1 = " & LTrim(Str(pk)) & "" _
                          ), , )
 
-            If Not IsDBNull(tdf17.qt1) Then
-                val31 = tdf17.qt1
+            If Not IsDBNull(tdf17.Fields("qt1").Value) Then
+                val31 = tdf17.Fields("qt1").Value
             Else
                 val31 = 0
             End If
@@ -366,8 +366,8 @@ Partial Module Module17
                          ".credit where creditdate <#" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) and pno1 = " & LTrim(Str(pk)) & "" _
                          ), , )
 
-            If Not IsDBNull(tdf17.qt1) Then
-                val32 = tdf17.qt1
+            If Not IsDBNull(tdf17.Fields("qt1").Value) Then
+                val32 = tdf17.Fields("qt1").Value
             Else
                 val32 = 0
             End If
@@ -376,16 +376,16 @@ Partial Module Module17
                          ".sale where invdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) and pno1 = " & LTrim(Str(pk)) & "" _
                          ), , )
 
-            If Not IsDBNull(tdf17.qt1) Then
-                val32 = val32 + tdf17.qt1
+            If Not IsDBNull(tdf17.Fields("qt1").Value) Then
+                val32 = val32 + tdf17.Fields("qt1").Value
             End If
 
             tdf17 = db.OpenRecordset(("select sum(quantity) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & _
                                 ".sale where invdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) and pno1 = " & LTrim(Str(pk)) & "" _
                               ), , )
 
-            If Not IsDBNull(tdf17.qt1) Then
-                val35 = tdf17.qt1
+            If Not IsDBNull(tdf17.Fields("qt1").Value) Then
+                val35 = tdf17.Fields("qt1").Value
             Else
                 val35 = 0
             End If
@@ -394,8 +394,8 @@ Partial Module Module17
                              ".sale where invdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) and pno1 = " & LTrim(Str(pk)) & "" _
                            ), , )
 
-            If Not IsDBNull(tdf17.qt1) Then
-                val36 = tdf17.qt1
+            If Not IsDBNull(tdf17.Fields("qt1").Value) Then
+                val36 = tdf17.Fields("qt1").Value
             Else
                 val36 = 0
             End If

@@ -167,8 +167,8 @@ Partial Module Module17
 
             rstemp1.Fields("trans_date").Value = Format(cdt2, "DD/MM/YY")
             rsSratSel = db.OpenRecordset("select sum(quantity) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
-            If IsDBNull(rsSratSel.qt1) = False Then
-                sqty1 = rsSratSel.qt1
+            If IsDBNull(rsSratSel.Fields("qt1").Value) = False Then
+                sqty1 = rsSratSel.Fields("qt1").Value
             Else
                 sqty1 = 0
             End If
@@ -176,8 +176,8 @@ Partial Module Module17
 
 
             rsSratSel = db.OpenRecordset("select sum(freequantity) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
-            If IsDBNull(rsSratSel.qt1) = False Then
-                anstemp = rsSratSel.qt1
+            If IsDBNull(rsSratSel.Fields("qt1").Value) = False Then
+                anstemp = rsSratSel.Fields("qt1").Value
             Else
                 anstemp = 0
             End If
@@ -185,8 +185,8 @@ Partial Module Module17
             rstemp1.Fields("bon_qty").Value = anstemp
 
             rsSratSel = db.OpenRecordset("select max(discountper) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
-            If IsDBNull(rsSratSel.qt1) = False Then
-                Dis_perc = rsSratSel.qt1
+            If IsDBNull(rsSratSel.Fields("qt1").Value) = False Then
+                Dis_perc = rsSratSel.Fields("qt1").Value
             Else
                 Dis_perc = 0
             End If
@@ -194,16 +194,16 @@ Partial Module Module17
             rstemp1.Fields("Dis_perc").Value = Dis_perc
 
             rsSratSel = db.OpenRecordset("select max(discount) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
-            If IsDBNull(rsSratSel.qt1) = False Then
-                Dis_Amt = rsSratSel.qt1
+            If IsDBNull(rsSratSel.Fields("qt1").Value) = False Then
+                Dis_Amt = rsSratSel.Fields("qt1").Value
             Else
                 Dis_Amt = 0
             End If
 
             rstemp1.Fields("Dis_Amt").Value = Dis_Amt
             rsSratSel = db.OpenRecordset("select max(rate) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
-            If IsDBNull(rsSratSel.qt1) = False Then
-                sprate = rsSratSel.qt1
+            If IsDBNull(rsSratSel.Fields("qt1").Value) = False Then
+                sprate = rsSratSel.Fields("qt1").Value
             Else
                 sprate = 0
             End If
@@ -219,8 +219,8 @@ Partial Module Module17
             ' STaxpct holds a quantity here: credit-note units plus sales-return units, free units
             ' included.
             rsSratSel = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".creditdetail where creditno in (select credit.creditno from " & FILE & ".credit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
-            If IsDBNull(rsSratSel.qt1) = False Then
-                STaxpct = rsSratSel.qt1
+            If IsDBNull(rsSratSel.Fields("qt1").Value) = False Then
+                STaxpct = rsSratSel.Fields("qt1").Value
             Else
                 STaxpct = 0
             End If
@@ -228,20 +228,20 @@ Partial Module Module17
             ' Sales-return lines are matched by creditno against the invoice numbers of sales in
             ' the period.
             rsSratSel = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".salesreturndetail where creditno in (select sale.invno from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
-            If IsDBNull(rsSratSel.qt1) = False Then
-                STaxpct = STaxpct + rsSratSel.qt1
+            If IsDBNull(rsSratSel.Fields("qt1").Value) = False Then
+                STaxpct = STaxpct + rsSratSel.Fields("qt1").Value
             End If
             rstemp1.Fields("sret_qty").Value = STaxpct
 
             rsSratSel = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".debitdetail where creditno in (select debit.creditno from " & FILE & ".debit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
-            If IsDBNull(rsSratSel.qt1) = False Then
-                sfqtyop = rsSratSel.qt1
+            If IsDBNull(rsSratSel.Fields("qt1").Value) = False Then
+                sfqtyop = rsSratSel.Fields("qt1").Value
             Else
                 sfqtyop = 0
             End If
             rsSratSel = db.OpenRecordset("select sum(qtybilled+qtyfree) as qt1 from " & FILE & ".purchasedetail where sno in (select purchase.sno from " & FILE & ".purchase where sdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
-            If IsDBNull(rsSratSel.qt1) = False Then
-                compayqty = rsSratSel.qt1
+            If IsDBNull(rsSratSel.Fields("qt1").Value) = False Then
+                compayqty = rsSratSel.Fields("qt1").Value
             Else
                 compayqty = 0
             End If
@@ -249,41 +249,41 @@ Partial Module Module17
             ' The opening figures count only documents dated before cdt1. The day cdt1 itself
             ' falls in the period totals.
             rsSratSel = db.OpenRecordset("select sum(qtybilled+qtyfree) as qt1 from " & FILE & ".purchasedetail where sno in (select purchase.sno from " & FILE & ".purchase where sdate <#" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
-            If IsDBNull(rsSratSel.qt1) = False Then
-                anstemp7 = rsSratSel.qt1
+            If IsDBNull(rsSratSel.Fields("qt1").Value) = False Then
+                anstemp7 = rsSratSel.Fields("qt1").Value
             Else
                 anstemp7 = 0
             End If
 
 
             rsSratSel = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".debitdetail where creditno in (select debit.creditno from " & FILE & ".debit where creditdate <#" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
-            If IsDBNull(rsSratSel.qt1) = False Then
-                anstemp6 = rsSratSel.qt1
+            If IsDBNull(rsSratSel.Fields("qt1").Value) = False Then
+                anstemp6 = rsSratSel.Fields("qt1").Value
             Else
                 anstemp6 = 0
             End If
 
             rsSratSel = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".creditdetail where creditno in (select credit.creditno from " & FILE & ".credit where creditdate <#" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
-            If IsDBNull(rsSratSel.qt1) = False Then
-                anstemp4 = rsSratSel.qt1
+            If IsDBNull(rsSratSel.Fields("qt1").Value) = False Then
+                anstemp4 = rsSratSel.Fields("qt1").Value
             Else
                 anstemp4 = 0
             End If
 
             rsSratSel = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".salesreturndetail where creditno in (select sale.invno from " & FILE & ".sale where invdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
-            If IsDBNull(rsSratSel.qt1) = False Then
-                anstemp4 = anstemp4 + rsSratSel.qt1
+            If IsDBNull(rsSratSel.Fields("qt1").Value) = False Then
+                anstemp4 = anstemp4 + rsSratSel.Fields("qt1").Value
             End If
 
             rsSratSel = db.OpenRecordset("select sum(quantity) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
-            If IsDBNull(rsSratSel.qt1) = False Then
-                sqtyop = rsSratSel.qt1
+            If IsDBNull(rsSratSel.Fields("qt1").Value) = False Then
+                sqtyop = rsSratSel.Fields("qt1").Value
             Else
                 sqtyop = 0
             End If
             rsSratSel = db.OpenRecordset("select sum(freequantity) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
-            If IsDBNull(rsSratSel.qt1) = False Then
-                bqy = rsSratSel.qt1
+            If IsDBNull(rsSratSel.Fields("qt1").Value) = False Then
+                bqy = rsSratSel.Fields("qt1").Value
             Else
                 bqy = 0
             End If
