@@ -203,7 +203,7 @@ Partial Module clsConvert
                 Mytable3_.MoveFirst()
                 ' Each ticked name is looked up in Mytable3_ by pname, and the pcode found there
                 ' is added to both Mytable334_ and acompsel.
-                Mytable3_.Find("pname='" & CustomParty.List1.Items(ib) & "'")
+                Mytable3_.Find("pname='" & Replace(CStr(CustomParty.List1.Items(ib)), "'", "''") & "'")
                 Mytable334_.Fields("dinteger").Value = Mytable3_.Fields("pcode").Value
                 Mytable334_.Update()
 
@@ -420,7 +420,7 @@ Partial Module clsConvert
                       & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(pcode))
             dtoleread7 = mpReturnDatatable(string3, G_DtoleCon)
             If dtoleread7.Rows.Count > 0 Then
-                If IsDBNull(dtoleread7.Rows(0).Item("qt1").ToString()) = False Then
+                If IsDBNull(dtoleread7.Rows(0).Item("qt1")) = False Then
                     sale = dtoleread7.Rows(0).Item("qt1").ToString()
                 Else
                     sale = 0
@@ -440,7 +440,7 @@ Partial Module clsConvert
             dtoleread7 = mpReturnDatatable(string8, G_DtoleCon)
 
             If dtoleread7.Rows.Count > 0 Then
-                If IsDBNull(dtoleread7.Rows(0).Item("qt1").ToString()) = False Then
+                If IsDBNull(dtoleread7.Rows(0).Item("qt1")) = False Then
                     free = dtoleread7.Rows(0).Item("qt1").ToString()
                 Else
                     free = 0
@@ -461,7 +461,7 @@ Partial Module clsConvert
             dtoleread7 = mpReturnDatatable(string2, G_DtoleCon)
 
             If dtoleread7.Rows.Count > 0 Then
-                If IsDBNull(dtoleread7.Rows(0).Item("qt1").ToString()) = False Then
+                If IsDBNull(dtoleread7.Rows(0).Item("qt1")) = False Then
                     dis = dtoleread7.Rows(0).Item("qt1").ToString()
                 Else
                     dis = 0
@@ -481,7 +481,7 @@ Partial Module clsConvert
             dtoleread7 = mpReturnDatatable(string3, G_DtoleCon)
 
             If dtoleread7.Rows.Count > 0 Then
-                If IsDBNull(dtoleread7.Rows(0).Item("qt1").ToString()) = False Then
+                If IsDBNull(dtoleread7.Rows(0).Item("qt1")) = False Then
                     dis = dtoleread7.Rows(0).Item("qt1").ToString()
                 Else
                     dis = 0
@@ -501,7 +501,7 @@ Partial Module clsConvert
             dtoleread7 = mpReturnDatatable(string6, G_DtoleCon)
 
             If dtoleread7.Rows.Count > 0 Then
-                If IsDBNull(dtoleread7.Rows(0).Item("qt1").ToString()) = False Then
+                If IsDBNull(dtoleread7.Rows(0).Item("qt1")) = False Then
                     pty = dtoleread7.Rows(0).Item("qt1").ToString()
                 Else
                     pty = 0
@@ -544,7 +544,7 @@ Partial Module clsConvert
             dtoleread7 = mpReturnDatatable(string1, G_DtoleCon)
 
             If dtoleread7.Rows.Count > 0 Then
-                If IsDBNull(dtoleread7.Rows(0).Item("qt1").ToString()) = False Then
+                If IsDBNull(dtoleread7.Rows(0).Item("qt1")) = False Then
                     wcredit = dtoleread7.Rows(0).Item("qt1").ToString()
                 Else
                     wcredit = 0
@@ -555,8 +555,9 @@ Partial Module clsConvert
 
             dtoleread7 = New DataTable
 
-            ' sret_qty counts returned quantity plus free quantity. salesreturndetail.creditno is
-            ' matched against invoice numbers of sales dated in the period.
+            ' sret_qty counts returned quantity plus free quantity: the credit notes above plus the
+            ' sales returns. salesreturndetail.creditno is matched against invoice numbers of sales
+            ' dated in the period.
             string10 = "Select sum(quantity+quantityfree) As qt1 from salesreturndetail where creditno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" _
                        & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" _
                        & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(pcode))
@@ -564,12 +565,8 @@ Partial Module clsConvert
 
             If dtoleread7.Rows.Count > 0 Then
                 If IsDBNull(dtoleread7.Rows(0).Item("qt1")) = False Then
-                    wcredit = dtoleread7.Rows(0).Item("qt1").ToString()
-                Else
-                    wcredit = 0
+                    wcredit = wcredit + dtoleread7.Rows(0).Item("qt1").ToString()
                 End If
-            Else
-                wcredit = 0
             End If
 
             tbl1.Fields("sret_qty").Value = wcredit
@@ -761,10 +758,12 @@ Partial Module clsConvert
         If zgodv.ToUpper.Contains(".ZIP") = False Then
             zgodv = zgodv + ".zip"
         End If
+        Err.Clear()
         zip1.Save(zgodv)
         zip1.Dispose()
-        ' ei starts at 0, so success is judged only by the zip file existing after the save.
-        If System.IO.File.Exists(zgodv) = True Then
+        ' ei starts at 0. Success is judged by Save raising no error and the zip file existing
+        ' after it, so a zip left from an earlier run with the same name does not count.
+        If Err.Number = 0 AndAlso System.IO.File.Exists(zgodv) = True Then
             ei = 1
         End If
         If ei <> 0 Then

@@ -24,10 +24,10 @@ Public Class DbfJobTests
         ' The sale lines of November: S002 (products 1 and 2), S003 (3), S004 (4, on the 30th).
         ' op_bal is the stock on 1 November, cl_bal the stock on 1 December (after the month):
         ' opening stock, purchases, less sales with free goods and purchase returns, plus fresh
-        ' ('F') credit notes only. sret_qty is 0: the sample has no salesreturndetail rows.
-        Assert.Equal({"20|2|0|0|28|6|0|137|118|4567|01/11/2026|30/11/2026",
-                      "10|0|2|13.2|64.8|6|0|50|40|4567|01/11/2026|30/11/2026",
-                      "10|1|0|0|52|2.5|0|40|54|4567|01/11/2026|30/11/2026",
+        ' ('F') credit notes only. sret_qty is the month's credit notes: C002 (3 and 1), C003 (2).
+        Assert.Equal({"20|2|0|0|28|6|3|137|118|4567|01/11/2026|30/11/2026",
+                      "10|0|2|13.2|64.8|6|1|50|40|4567|01/11/2026|30/11/2026",
+                      "10|1|0|0|52|2.5|2|40|54|4567|01/11/2026|30/11/2026",
                       "10|0|0|0|96|6|0|20|10|4567|01/11/2026|30/11/2026"}, sales)
         Assert.Equal({"Sample Distributors|Pune|Maharashtra|01/11/2026|30/11/2026|4567"},
                      Rows(db.OpenRecordset("DIST_DTL", DAO.RecordsetTypeEnum.dbOpenDynaset), "dist_name", "city_name", "stat_name", "from_date", "to_date", "acode"))
