@@ -469,12 +469,12 @@ Partial Module Module17
                 qr1 = "p" & Batchno & Format(cdt1, "MM") & Format(cdt1, "yyyy")
                 qr2 = "s" & Batchno & Format(cdt1, "MM") & Format(cdt1, "yyyy")
                 qr3 = "c" & Batchno & Format(cdt1, "MM") & Format(cdt1, "yyyy")
+                qr4 = "m" & Batchno & Format(cdt1, "MM") & Format(cdt1, "yyyy")
 
                 Dim strflname As New ZipFile
-                ' The pattern matches all four exports, and also any other .dbf in WArea that ends
-                ' with the same code and period. An empty directory path in AddFile puts each file
-                ' at the archive root.
-                Dim varmyfile() = Directory.GetFiles(WArea, "*" & Batchno & Format(cdt1, "MM") & Format(cdt1, "yyyy") & ".dbf")
+                ' The four exports written above are taken. An empty directory path in AddFile
+                ' puts each file at the archive root.
+                Dim varmyfile() = {WArea & "\" & qr1 & ".dbf", WArea & "\" & qr2 & ".dbf", WArea & "\" & qr3 & ".dbf", WArea & "\" & qr4 & ".dbf"}
 
                 For Each strmyfl As String In varmyfile
                     strflname.AddFile(strmyfl, "")

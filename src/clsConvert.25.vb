@@ -450,18 +450,18 @@ Partial Module clsConvert
 556:              ss10.Append("[")
 557:          End If
 558:          ss10.Append("{")
-559:          ss10.Append("""" & "STK_CODE" & """" & ":" & stockist & ",")
+559:          ss10.Append("""" & "STK_CODE" & """" & ":" & """" & stockist & """" & ",")
 560:          ss10.Append("""" & "CUST_CODE" & """" & ":" & """" & dd1 & """" & ",")
-561:          ss10.Append("""" & "CUST_NAME" & """" & ":" & """" & dd2 & """" & ",")
-562:          ss10.Append("""" & "CUST_ADD" & """" & ":" & """" & dd3 & """" & ",")
-563:          ss10.Append("""" & "CUST_ADD1" & """" & ":" & """" & dd4 & """" & ",")
-564:          ss10.Append("""" & "CUST_ADD2" & """" & ":" & """" & dd5 & """" & ",")
-565:          ss10.Append("""" & "CITY" & """" & ":" & """" & dd6 & """" & ",")
-566:          ss10.Append("""" & "STATE" & """" & ":" & """" & dd7 & """" & ",")
-567:          ss10.Append("""" & "ZIP" & """" & ":" & dd8 & ",")
-568:          ss10.Append("""" & "TEL" & """" & ":" & """" & dd9 & """" & ",")
-569:          ss10.Append("""" & "DL_Number" & """" & ":" & """" & dd10 & """" & ",")
-570:          ss10.Append("""" & "GSTIN" & """" & ":" & """" & dd11 & """")
+561:          ss10.Append("""" & "CUST_NAME" & """" & ":" & """" & JsonText(dd2) & """" & ",")
+562:          ss10.Append("""" & "CUST_ADD" & """" & ":" & """" & JsonText(dd3) & """" & ",")
+563:          ss10.Append("""" & "CUST_ADD1" & """" & ":" & """" & JsonText(dd4) & """" & ",")
+564:          ss10.Append("""" & "CUST_ADD2" & """" & ":" & """" & JsonText(dd5) & """" & ",")
+565:          ss10.Append("""" & "CITY" & """" & ":" & """" & JsonText(dd6) & """" & ",")
+566:          ss10.Append("""" & "STATE" & """" & ":" & """" & JsonText(dd7) & """" & ",")
+567:          ss10.Append("""" & "ZIP" & """" & ":" & Val(dd8) & ",")
+568:          ss10.Append("""" & "TEL" & """" & ":" & """" & JsonText(dd9) & """" & ",")
+569:          ss10.Append("""" & "DL_Number" & """" & ":" & """" & JsonText(dd10) & """" & ",")
+570:          ss10.Append("""" & "GSTIN" & """" & ":" & """" & JsonText(dd11) & """")
 571:          If ipcheck = cp1 Then
 572:              ss10.Append("}")
 573:              ss10.Append("]")
@@ -599,9 +599,9 @@ Partial Module clsConvert
 712:          ss9.Append("{")
 713:          ss9.Append("""" & "STK_CODE" & """" & ":" & """" & d0 & """" & ",")
 714:          ss9.Append("""" & "COMP_CODE" & """" & ":" & """" & d1 & """" & ",")
-715:          ss9.Append("""" & "COMP_NAME" & """" & ":" & """" & d2 & """" & ",")
+715:          ss9.Append("""" & "COMP_NAME" & """" & ":" & """" & JsonText(d2) & """" & ",")
 716:          ss9.Append("""" & "PROD_CODE" & """" & ":" & """" & d3 & """" & ",")
-717:          ss9.Append("""" & "PROD_NAME" & """" & ":" & """" & d4 & """" & ",")
+717:          ss9.Append("""" & "PROD_NAME" & """" & ":" & """" & JsonText(d4) & """" & ",")
 718:          ss9.Append("""" & "PACK_NAME" & """" & ":" & """" & d5 & """" & ",")
 719:          ss9.Append("""" & "PTS" & """" & ":" & Val(d6) & ",")
 720:          ss9.Append("""" & "PTR" & """" & ":" & Val(d7) & ",")
@@ -681,7 +681,8 @@ Partial Module clsConvert
 796:      d24 = rs2.Rows(ipcheck)("invno").ToString
 797:      d25 = rs2.Rows(ipcheck)("batchno").ToString
 798:      Dim fArow() As DataRow
-799:      fArow = dstopening.Select("pno1=" & d22.ToString & " and batchno=" & "'" & d25 & "'" & "")
+      d26 = ""
+799:      fArow = dstopening.Select("pno1=" & d22.ToString & " and batchno=" & "'" & d25.Replace("'", "''") & "'" & "")
 800:      If fArow.Length > 0 Then
 801:          If IsDBNull(fArow(0)("expdate")) Then
 802:              d26 = ""
@@ -804,18 +805,23 @@ Partial Module clsConvert
 922:      Mytable8_.Find("pno1=" & Val(rs3.Rows(ipcheck)("pNO1").ToString), 0, ADODB.SearchDirectionEnum.adSearchForward)
 923:      d20_3 = stockist
 924:      Dim d25_31 As String
-925:      d25_31 = rs3.Rows(ipcheck)("RetInvno").ToString
-926:      If d25_31 <> "" Then
+      ' Customer and date come from the sale invoice named by RetInvno, less a "SALE-" prefix;
+      ' empty when there is none or it is not in the sale table.
+925:      d25_31 = Replace(rs3.Rows(ipcheck)("RetInvno").ToString.ToUpper, "SALE-", "")
+      Mytable5_.MoveFirst()
+      Mytable5_.Find("invno='" & d25_31.Replace("'", "''") & "'", 0, ADODB.SearchDirectionEnum.adSearchForward)
+926:      If d25_31 <> "" And Not Mytable5_.EOF Then
 927:          d21_3 = LTrim(Str(Mytable5_.Fields("pcode").Value))
 928:      Else
 929:          d21_3 = ""
 930:      End If
 931:      d22_3 = LTrim(Str(rs3.Rows(ipcheck)("pNO1").ToString))
-932:      d23_3 = Format(Mytable5_.Fields("invdate").Value, "dd/MM/yyyy")
+932:      d23_3 = If(Mytable5_.EOF OrElse IsDBNull(Mytable5_.Fields("invdate").Value), "", Format(Mytable5_.Fields("invdate").Value, "dd/MM/yy"))
 933:      d24_3 = rs3.Rows(ipcheck)("creditno").ToString
 934:      d25_3 = rs3.Rows(ipcheck)("batchno").ToString
 935:      Dim fArow() As DataRow
-936:      fArow = dstopening.Select("pno1=" & d22_3.ToString & " and batchno=" & "'" & d25_3 & "'" & "")
+      d26_3 = ""
+936:      fArow = dstopening.Select("pno1=" & d22_3.ToString & " and batchno=" & "'" & d25_3.Replace("'", "''") & "'" & "")
 937:      If fArow.Length > 0 Then
 938:          If IsDBNull(fArow(0)("expdate")) Then
 939:              d26_3 = ""
@@ -895,6 +901,7 @@ Partial Module clsConvert
 1026:     My.Computer.FileSystem.WriteAllText(WArea & "\" & jsonfnm2, ss11.ToString(), False)
 1027:     My.Computer.FileSystem.WriteAllText(WArea & "\" & jsonfnm2, ss12.ToString(), True)
 1028: Else
+          If ss11.Length = 0 Then ss11.Append("[")
 1029:     ss11.Append("]")
 1030:     My.Computer.FileSystem.WriteAllText(WArea & "\" & jsonfnm2, ss11.ToString(), False)
 1031: End If
@@ -967,7 +974,8 @@ Partial Module clsConvert
 1091:     s_do7 = Mytable3_.Fields("pcode").Value  '' company code
 1092:     s_do8 = rs2.Rows(ipcheck)("batchno").ToString
 1093:     Dim fArow() As DataRow
-1094:     fArow = dstopening.Select("pno1=" & s_do3.ToString & " and batchno=" & "'" & s_do8 & "'" & "")
+          s_do9 = ""
+1094:     fArow = dstopening.Select("pno1=" & s_do3.ToString & " and batchno=" & "'" & s_do8.Replace("'", "''") & "'" & "")
 1095:     If fArow.Length > 0 Then
 1096:         If IsDBNull(fArow(0)("expdate")) Then
 1097:             s_do9 = ""
@@ -1034,9 +1042,9 @@ Partial Module clsConvert
 1161:         ss14.Append("""" & "STK_CODE" & """" & ":" & """" & s_do1 & """" & ",")
 1162:         ss14.Append("""" & "inv_date" & """" & ":" & """" & s_do2 & """" & ",")
 1163:         ss14.Append("""" & "prod_CODE" & """" & ":" & """" & s_do3 & """" & ",")
-1164:         ss14.Append("""" & "prod_name" & """" & ":" & """" & s_do4 & """" & ",")
+1164:         ss14.Append("""" & "prod_name" & """" & ":" & """" & JsonText(s_do4) & """" & ",")
 1165:         ss14.Append("""" & "pack_size" & """" & ":" & """" & s_do5 & """" & ",")
-1166:         ss14.Append("""" & "comp_name" & """" & ":" & """" & s_do6 & """" & ",")
+1166:         ss14.Append("""" & "comp_name" & """" & ":" & """" & JsonText(s_do6) & """" & ",")
 1167:         ss14.Append("""" & "comp_code" & """" & ":" & """" & s_do7 & """" & ",")
 1168:         ss14.Append("""" & "BatchNum" & """" & ":" & """" & s_do8 & """" & ",")
 1169:         ss14.Append("""" & "EXP_DATE" & """" & ":" & """" & s_do9 & """" & ",")
@@ -1197,7 +1205,8 @@ Partial Module clsConvert
 1328:     s_do14_r13 = Mytable8_.Fields("pname").Value
 1329:     s_do15_r13 = rs28_4.Rows(ipcheck)("batchno").ToString
 1317:     Dim fArow() As DataRow
-1330:     fArow = dstopening.Select("pno1=" & s_do11_r13.ToString & " and batchno=" & "'" & s_do15_r13 & "'" & "")
+          s_do16_r13 = ""
+1330:     fArow = dstopening.Select("pno1=" & s_do11_r13.ToString & " and batchno=" & "'" & s_do15_r13.Replace("'", "''") & "'" & "")
 1331:     If fArow.Length > 0 Then
 1332:         If IsDBNull(fArow(0)("expdate")) Then
 1333:             s_do16_r13 = ""
@@ -1317,7 +1326,7 @@ Partial Module clsConvert
 1453:     Dim s_do24_r29 As String = "0"
 1454:     Dim dt_r131_30 As New DataTable
 1455:     Dim sql_r131_30 As String = String.Empty
-1456:     sql_r131_30 = "Select sum(quantity+freequantity) As qt1 from surplusdetail inner join surplus On surplusdetail.invno = surplus.invno  where surplus.invno In (Select surplus.invno from surplus  where (invdate  between " & ss15_f1 & " and " & ss16_t1 & ")) And pno1 = " & LTrim(Str(prdid))
+1456:     sql_r131_30 = "Select sum(quantity+freequantity) As qt1 from surplusdetail inner join surplus On surplusdetail.invno = surplus.invno  where surplus.invno In (Select surplus.invno from surplus  where (invdate  between " & ss15_f1 & " and " & ss16_t1 & ")) And pno1 = " & LTrim(Str(prdid)) & " and batchno='" & s_do15_r13.Replace("'", "''") & "'"
 1457:     dt_r131_30 = mpReturnDatatable(sql_r131_30, G_DtoleCon)
 1458:     If dt_r131_30.Rows.Count > 0 Then
 1459:         If IsDBNull(dt_r131_30.Rows(0)("qt1")) = False Then
@@ -1343,7 +1352,7 @@ Partial Module clsConvert
 1484:     ss13.Append("""Prod_Code""" & ":" & """" & s_do11_r13 & """" & ",")
 1485:     ss13.Append("""PRODUCT_IUC""" & ":" & """" & s_do12_r13 & """" & ",")
 1486:     ss13.Append("""IMS_COMPANY_CODE""" & ":" & """" & s_do13_r13 & """" & ",")
-1487:     ss13.Append("""PRODUCT_NAME""" & ":" & """" & s_do14_r13 & """" & ",")
+1487:     ss13.Append("""PRODUCT_NAME""" & ":" & """" & JsonText(s_do14_r13) & """" & ",")
 1488:     ss13.Append("""BATCH_NUMBER""" & ":" & """" & s_do15_r13 & """" & ",")
 1489:     ss13.Append("""EXPIRY_DATE""" & ":" & """" & s_do16_r13 & """" & ",")
 1490:     ss13.Append("""OPENING_STOCK""" & ":" & Val(s_do17_r13) & ",")
@@ -1379,8 +1388,8 @@ Partial Module clsConvert
 1527: Dim zipf As New ZipFile()
 1528: Dim zp As String = "IMS_" & stockist & "_" & Format(cdt1, "dd") & Format(cdt2, "dd") & Format(cdt1, "MM") & Format(cdt1, "yy")
 1529: u2 = u1 & "\" & zp
-1530: Dim zparray() As String = Directory.GetFiles(WArea,
-                                             "*" & stockist & Format(cdt2, "dd") & Format(cdt2, "MM") & Format(cdt2, "yy") & ".txt")
+      ' The five text files written above for this stockist and period go into the zip.
+1530: Dim zparray() As String = {WArea & "\" & fnm1, WArea & "\" & fnm2, WArea & "\" & fnm3, WArea & "\" & fnm7, WArea & "\" & fnm8}
 1532: For Each zf In zparray
 1533:     zipf.AddFile(zf, "")
 1534: Next

@@ -375,8 +375,8 @@ Partial Module clsConvert
 
                     oledbCommand2.Parameters.AddWithValue("@prod_CODE", LTrim(Str(dtSaleReturnG.Rows(i)("pNO1").ToString)))
                     ' The transaction date is that of the sale matched above, not the credit note
-                    ' date.
-                    oledbCommand2.Parameters.AddWithValue("@tran_date", Format(Mytable5_.Fields("invdate").Value, "dd/MM/yy"))
+                    ' date. A return with no original invoice gets a blank date.
+                    oledbCommand2.Parameters.AddWithValue("@tran_date", If(mretinv = "", "", Format(Mytable5_.Fields("invdate").Value, "dd/MM/yy")))
                     ' The credit note number stands in the invoice column for returns.
                     oledbCommand2.Parameters.AddWithValue("@Inv_Num", dtSaleReturnG.Rows(i)("creditno").ToString)
                     oledbCommand2.Parameters.AddWithValue("@Batch_Num", dtSaleReturnG.Rows(i)("batchno").ToString)
@@ -479,10 +479,9 @@ Partial Module clsConvert
             msalefile = "s" & mpath & Format(CDate(cdt1), "MM") & Mid(LTrim(Format(CDate(cdt1), "yyyy")), 4, 1)
             mcustfile = "c" & mpath & Format(CDate(cdt1), "MM") & Mid(LTrim(Format(CDate(cdt1), "yyyy")), 4, 1)
             Dim xbest As New Ionic.Zip.ZipFile
-            ' The pattern takes every .dbf in WArea ending with code, month and year digit. For
-            ' example, "*ABC038.dbf" matches all four export files and any other file with that
-            ' ending. Files are stored at the root of the zip.
-            Dim Files() As String = Directory.GetFiles(WArea, "*" & mpath & Format(CDate(cdt1), "MM") & Mid(LTrim(Format(CDate(cdt1), "yyyy")), 4, 1) & ".dbf")
+            ' The four export files written above are taken. Files are stored at the root of the
+            ' zip.
+            Dim Files() As String = {WArea & "\" & mprodfile & ".dbf", WArea & "\" & msalefile & ".dbf", WArea & "\" & mcustfile & ".dbf", WArea & "\" & mmsalefile & ".dbf"}
             For Each ITEM As String In Files
                 xbest.AddFile(ITEM, "")
             Next

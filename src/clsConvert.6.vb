@@ -99,6 +99,7 @@ Partial Module clsConvert
                 cdt1 = aFromDate
                 cdt2 = aToDate
             End If
+            Dim StockistCodeA As String = stockistcode
             If Mytable307_.RecordCount > 0 Then
                 Mytable307_.MoveFirst()
                 stockistcode = IIf(IsDBNull(Mytable307_.Fields("batchno").Value), "", Mytable307_.Fields("batchno").Value)
@@ -158,6 +159,7 @@ Partial Module clsConvert
             sqlstr = "select company.* from company"
             rssPharmacy0.Open(sqlstr, G_con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockPessimistic)
             fn = rssPharmacy0.Fields("name").Value
+            rssPharmacy0.Close()
             Dim stName1(200) As Object
             stName1(1) = "STOCKIST 01"
             stName1(2) = "STOCKIST 02"
@@ -258,18 +260,16 @@ Partial Module clsConvert
                 End If
                 cnt = cnt + 1
             Loop While cnt <= 85
+            stockistcode = StockistCodeA
             If found = False Then
             End If
 
             Dim StrDate1 As String = ""
             Dim StrDate2 As String = ""
-            ' CStr(cdt1) is read by position as dd/MM/yyyy. Characters 1-2 are the day, 4-5 the
-            ' month and 7-10 the year, and they are rebuilt as the Jet literal #MM-dd-yyyy#, which
-            ' Jet reads month first. A system date format that does not put a two-digit day, a
-            ' two-digit month and a four-digit year at those places gives a different date or an
-            ' unreadable literal.
-            StrDate1 = "#" & Mid(CStr(cdt1), 4, 2) & "-" & Mid(CStr(cdt1), 1, 2) & "-" & Mid(CStr(cdt1), 7, 4) & "#"
-            StrDate2 = "#" & Mid(CStr(cdt2), 4, 2) & "-" & Mid(CStr(cdt2), 1, 2) & "-" & Mid(CStr(cdt2), 7, 4) & "#"
+            ' cdt1 and cdt2 are written as the Jet literal #MM-dd-yyyy#, which Jet reads month
+            ' first, whatever the system date format.
+            StrDate1 = "#" & Format(cdt1, "MM-dd-yyyy") & "#"
+            StrDate2 = "#" & Format(cdt2, "MM-dd-yyyy") & "#"
             Dim strSQL = ""
             ' One row per product and stock batch, for products sold in the range. The left join
             ' keeps a sold product that has no stock row as a single row with null batch fields.
@@ -327,7 +327,7 @@ Partial Module clsConvert
                 Mytable5_.Find("invno='" & BillNumber & "'")
                 BuyerCode = Mytable5_.Fields("pcode").Value.ToString()
                 ProductCode = dtsale.Rows(SrNo).Item("pno1").ToString
-                If IsDBNull(Mytable5_.Fields("invdate")) Then
+                If IsDBNull(Mytable5_.Fields("invdate").Value) Then
                     BillDate = ""
                 Else
                     BillDate = Format(Mytable5_.Fields("invdate").Value, "ddMMyyyy")
@@ -434,7 +434,7 @@ Partial Module clsConvert
                 Mytable18_.Find("creditno='" & BillNumber & "'")
                 BuyerCode = Mytable18_.Fields("pcode").Value.ToString()
                 ProductCode = dtsalereturn.Rows(SrNo).Item("pno1").ToString
-                If IsDBNull(Mytable18_.Fields("creditdate")) Then
+                If IsDBNull(Mytable18_.Fields("creditdate").Value) Then
                     BillDate = ""
                 Else
                     BillDate = Format(Mytable18_.Fields("creditdate").Value, "ddMMyyyy")
@@ -445,6 +445,7 @@ Partial Module clsConvert
                 amount = dtsalereturn.Rows(SrNo).Item("amount").ToString
 
                 Batch = dtsalereturn.Rows(SrNo).Item("batchno").ToString
+                ExpiryDate = ""
                 Dim foundrows() As System.Data.DataRow = Nothing
                 foundrows = dtproduct.Select("pno1=" & ProductCode.ToString + " and batchno='" & Batch & "'")
                 If foundrows.Length > 0 Then
@@ -547,6 +548,7 @@ Partial Module clsConvert
                 PinRate = dtsale.Rows(SrNo).Item("rate").ToString
                 PinAmount = dtsale.Rows(SrNo).Item("amount").ToString
                 PinBatch = dtsale.Rows(SrNo).Item("batchno").ToString
+                expdate1 = ""
                 Dim foundrows() As System.Data.DataRow = dtproduct.Select("pno1=" & pno1.ToString & " and batchno='" & PinBatch & "'")
                 If foundrows.Length > 0 Then
                     If IsDBNull(foundrows(0).Item("expdate")) Then
@@ -611,6 +613,7 @@ Partial Module clsConvert
                 PinRate = dtsalereturn.Rows(SrNo).Item("rate1").ToString
                 PinAmount = dtsalereturn.Rows(SrNo).Item("amount").ToString
                 PinBatch = dtsalereturn.Rows(SrNo).Item("batchno").ToString
+                expdate1 = ""
                 Dim foundrows() As System.Data.DataRow = dtproduct.Select("pno1=" & pno1.ToString & " and batchno='" & PinBatch & "'")
                 If foundrows.Length > 0 Then
                     If IsDBNull(foundrows(0).Item("expdate")) Then
@@ -807,10 +810,10 @@ Partial Module clsConvert
             dtproduct = mpReturnDatatable(strSQL, G_DtoleCon)
 
             Dim dtStockMain As New DataTable
-            ' One row per sale line, joined to its stock batch by product and batch. Lines with no
-            ' matching stock batch drop out. A product whose company code has no party row gets a
-            ' null company name.
-            Dim strSqlStockMain As String = "select product.pno1, product.pname, product.pack1, product.pack2, product.pno," & _
+            ' One row per product and stock batch sold, however many sale lines carried it. Lines
+            ' with no matching stock batch drop out. A product whose company code has no party row
+            ' gets a null company name.
+            Dim strSqlStockMain As String = "select distinct product.pno1, product.pname, product.pack1, product.pack2, product.pno," & _
                                   " product.prodpack,product.saletax,party.pname as CompanyName,product.company, " & _
                                   " stock.batchno,stock.salerate as pts, stock.traderate as ptr,stock.mrp as smrp,stock.expdate" & _
                                   " from ((((sale inner join saledetail on sale.invno=saledetail.invno) " & _
@@ -1079,6 +1082,12 @@ Partial Module clsConvert
                     End If
 
                 End If
+                foundAIDR = dtAIDirect.Select("tp='sale'")
+                If foundAIDR.Length > 0 AndAlso Not IsDBNull(foundAIDR(0).Item("Fqt1")) Then
+                    Bonusqty = foundAIDR(0).Item("Fqt1").ToString
+                Else
+                    Bonusqty = "0"
+                End If
 
 
                 Dim GSTRate As String = ""
@@ -1225,7 +1234,7 @@ Partial Module clsConvert
                 PAKING1 = LTrim(Str(dtproduct.Rows(RowCount1).Item("pack1").ToString)) + "x" + LTrim(Str(dtproduct.Rows(RowCount1).Item("pack2").ToString))
                 EANCode11 = dtproduct.Rows(RowCount1).Item("pno").ToString
                 BatchCode11 = dtproduct.Rows(RowCount1).Item("batchno").ToString
-
+                Expirydate11 = ""
 
                 Dim foundExpiry() As System.Data.DataRow = Nothing
                 foundExpiry = dtproduct.Select("pno1=" & dtproduct.Rows(RowCount1).Item("pno1").ToString + " And batchno='" & BatchCode11 & "'")
@@ -1420,7 +1429,6 @@ Partial Module clsConvert
             End If
 
             If (System.IO.File.Exists(compressedFileName)) Then ff = 1
-            ff = 1
             If ff <> 0 Then
                 MsgBox("!! Back Up Completed !!")
             Else

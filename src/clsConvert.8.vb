@@ -132,6 +132,7 @@ Partial Module clsConvert
         ' The company name for the check below is taken from the first row of the company table.
         Mytable1_.Open(S, G_con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockPessimistic)
         zipFName = Mytable1_.Fields("name").Value
+        Mytable1_.Close()
 
         Dim CompList(200) As Object
         CompList(1) = "STOCKIST 01"
@@ -239,12 +240,10 @@ Partial Module clsConvert
         strfrom = ""
         strto = ""
 
-        ' The Mid positions assume cdt1 turns into a dd/MM/yyyy string. Characters 4-5 are the
-        ' month, 1-2 the day and 7-10 the year, giving a month-first #MM-dd-yyyy# SQL date
-        ' literal. For example, "05/11/yyyy" becomes #11-05-yyyy#. Under any other short-date
-        ' format these slices pick the wrong digits.
-        strfrom = "#" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#"
-        strto = "#" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#"
+        ' cdt1 and cdt2 are formatted as a month-first #MM-dd-yyyy# SQL date literal, whatever
+        ' the short-date format. For example, 5 November becomes #11-05-yyyy#.
+        strfrom = "#" & Format(cdt1, "MM-dd-yyyy") & "#"
+        strto = "#" & Format(cdt2, "MM-dd-yyyy") & "#"
         Dim strprod1_p As String
         strprod1_p = ""
         ' The left join keeps products with no stock row, whose batch and expiry are then null.
@@ -299,7 +298,7 @@ Partial Module clsConvert
 
             taxper = Mytable5_.Fields("pcode").Value.ToString
             saidd = dtsaledetail.Rows(invid_p)("pno1").ToString
-            If IsDBNull(Mytable5_.Fields("invdate")) Then
+            If IsDBNull(Mytable5_.Fields("invdate").Value) Then
                 sdate = ""
             Else
                 sdate = Format(Mytable5_.Fields("invdate").Value, "ddMMyyyy")
@@ -391,7 +390,7 @@ Partial Module clsConvert
 
             taxper = Mytable18_.Fields("pcode").Value.ToString
             saidd = dts1.Rows(invid_p)("pno1").ToString
-            If IsDBNull(Mytable18_.Fields("creditdate")) Then
+            If IsDBNull(Mytable18_.Fields("creditdate").Value) Then
                 sdate = ""
             Else
                 sdate = Format(Mytable18_.Fields("creditdate").Value, "ddMMyyyy")
@@ -401,6 +400,7 @@ Partial Module clsConvert
             pts_p = dts1.Rows(invid_p)("rate1").ToString
             amount_p = dts1.Rows(invid_p)("amount").ToString
             batch_p = dts1.Rows(invid_p)("batchno").ToString
+            exp_p = ""
             Dim dRow() As DataRow
             dRow = dtproduct.Select("pno1=" & saidd.ToString & " and batchno='" & batch_p & "'")
             If dRow.Length > 0 Then
@@ -492,6 +492,7 @@ Partial Module clsConvert
             PTS_p_q = dtsaledetail.Rows(invid_p)("rate").ToString
             AMOUNT_p_Q = dtsaledetail.Rows(invid_p)("amount").ToString
             batch_p_q = dtsaledetail.Rows(invid_p)("batchno").ToString
+            exp_p_q = ""
             Dim dRow() As DataRow
             dRow = dtproduct.Select("pno1=" & SAIDD_q.ToString & " and batchno='" & batch_p_q & "'")
             If dRow.Length > 0 Then
@@ -558,6 +559,7 @@ Partial Module clsConvert
             PTS_p_q = dts1.Rows(invid_p)("rate1").ToString
             AMOUNT_p_Q = dts1.Rows(invid_p)("amount").ToString
             batch_p_q = dts1.Rows(invid_p)("batchno").ToString
+            exp_p_q = ""
             Dim dRow() As DataRow
             dRow = dtproduct.Select("pno1=" & SAIDD_q.ToString & " and batchno='" & batch_p_q & "'")
             If dRow.Length > 0 Then
@@ -712,10 +714,10 @@ Partial Module clsConvert
         dtproduct = mpReturnDatatable(strprod1, G_DtoleCon)
         Dim dtstocksale As New DataTable
         Dim strdetail As String
-        ' Produces one row per sale line, joined to stock on both product and batch. A product
-        ' sold on several lines appears several times, and each copy gets its own T1 row with the
-        ' same product-level totals computed below.
-        strdetail = "select product.pno1, product.pname, product.pack1, product.pack2, product.pno, product.prodpack,product.saletax,party.pname as CompanyName,product.company," & _
+        ' Produces one row per product and stock batch sold in the period, however many sale
+        ' lines carried it. A product sold from several batches gets one T1 row per batch, each
+        ' with the same product-level totals computed below.
+        strdetail = "select distinct product.pno1, product.pname, product.pack1, product.pack2, product.pno, product.prodpack,product.saletax,party.pname as CompanyName,product.company," & _
 "  stock.batchno,stock.salerate as pts, stock.traderate as ptr,stock.mrp as smrp,stock.expdate from ((((sale inner join saledetail on sale.invno=saledetail.invno)  inner join stock on saledetail.pno1=stock.pno1 And saledetail.batchno=stock.batchno)  inner join product on saledetail.pno1=product.pno1)  left join party on product.company=party.pcode) where (sale.invdate >= " & strfrom & " And  sale.invdate<" & strto & ")"
 
         dtstocksale = mpReturnDatatable(strdetail, G_DtoleCon)
@@ -1076,6 +1078,7 @@ Partial Module clsConvert
             SCD6 = LTrim(Str(dtproduct.Rows(invid)("pack1").ToString)) & "x" & LTrim(Str(dtproduct.Rows(invid)("pack2").ToString))
             SCD7 = dtproduct.Rows(invid)("pno").ToString
             SCD8 = dtproduct.Rows(invid)("batchno").ToString
+            SCD9 = ""
             Dim dRow() As DataRow
             dRow = dtproduct.Select("pno1=" & dtproduct.Rows(invid)("pno1").ToString & " And batchno='" & SCD8 & "'")
             If dRow.Length > 0 Then
@@ -1263,7 +1266,6 @@ Partial Module clsConvert
         If System.IO.File.Exists(zipFName) Then
             Res = 1
         End If
-        Res = 1
         If Not Res = Nothing Then
             MsgBox("!! Back Up Completed !!", MsgBoxStyle.OkOnly)
         Else

@@ -160,6 +160,7 @@ Partial Module clsConvert
         cmd1 = "select company.* from company"
         Mydb.Open(cmd1, G_con, ADODB.CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockPessimistic)
         DRUG_KEY = Mydb.Fields("name").Value
+        Mydb.Close()
         Dim partyNames(200) As Object
         partyNames(1) = "CLIENT 01"
         partyNames(2) = "CLIENT 02"
@@ -257,11 +258,10 @@ Partial Module clsConvert
         Dim cmd2, cmd3, cmd4, sqlt1, sqlt2 As String
         cmd2 = ""
         cmd3 = ""
-        ' Builds an Access date literal by slicing the text form of cdt1. This assumes that text
-        ' is dd/MM/yyyy: characters 4-5 are the month, 1-2 the day and 7-10 the year. So
-        ' "dd/MM/yyyy" becomes "#MM-dd-yyyy#", the month-first form Jet reads inside # signs.
-        cmd2 = "#" & VB.Mid(cdt1, 4, 2) & "-" & VB.Mid(cdt1, 1, 2) & "-" & VB.Mid(cdt1, 7, 4) & "#"
-        cmd3 = "#" & VB.Mid(cdt2, 4, 2) & "-" & VB.Mid(cdt2, 1, 2) & "-" & VB.Mid(cdt2, 7, 4) & "#"
+        ' Builds an Access date literal "#MM-dd-yyyy#" from cdt1 with a fixed format, the
+        ' month-first form Jet reads inside # signs, whatever the machine's short date format.
+        cmd2 = "#" & VB.Format(cdt1, "MM-dd-yyyy") & "#"
+        cmd3 = "#" & VB.Format(cdt2, "MM-dd-yyyy") & "#"
         Dim dateword11, iffld11 As String
 
         cmd4 = ""
@@ -315,7 +315,7 @@ Partial Module clsConvert
             Mytable5_.Find("invno='" & billnumber & "'", 0, ADODB.SearchDirectionEnum.adSearchForward)
             buyercode = Mytable5_.Fields("pcode").Value.ToString
             productcode = dt.Rows(irow).Item("pno1").ToString
-            billdate = IIf(IsDBNull(Mytable5_.Fields("invdate")) = True, "", Format(Mytable5_.Fields("invdate").Value, "ddMMyyyy"))
+            billdate = If(IsDBNull(Mytable5_.Fields("invdate").Value) = True, "", Format(Mytable5_.Fields("invdate").Value, "ddMMyyyy"))
             qty = dt.Rows(irow).Item("quantity").ToString
             frqty = dt.Rows(irow).Item("freequantity").ToString
             rt = dt.Rows(irow).Item("rate").ToString
@@ -400,7 +400,7 @@ Partial Module clsConvert
             Mytable18_.Find("creditno='" & billnumber & "'", 0, ADODB.SearchDirectionEnum.adSearchForward)
             buyercode = Mytable18_.Fields("pcode").Value.ToString
             productcode = dtcredit.Rows(irow).Item("pno1").ToString
-            billdate = IIf(IsDBNull(Mytable18_.Fields("creditdate")) = True, "", Format(Mytable18_.Fields("creditdate").Value, "ddMMyyyy"))
+            billdate = If(IsDBNull(Mytable18_.Fields("creditdate").Value) = True, "", Format(Mytable18_.Fields("creditdate").Value, "ddMMyyyy"))
             qty = dtcredit.Rows(irow).Item("quantity").ToString
             frqty = dtcredit.Rows(irow).Item("quantityfree").ToString
             rt = dtcredit.Rows(irow).Item("rate1").ToString
@@ -726,10 +726,9 @@ Partial Module clsConvert
         dtproduct = New DataTable
         Dim sqlt6 As String = ""
         sqlt6 = ""
-        ' One row per sale detail line in the range whose product and batch match a stock row.
-        ' Detail lines whose batch has no stock row are not included. A product sold on several
-        ' lines appears once per line.
-        sqlt6 = "select product.pno1, product.pname, product.pack1, product.pack2, product.pno, product.prodpack,product.saletax,party.pname as CompanyName,product.company, " & _
+        ' One row per product and stock batch sold in the range, however many detail lines carried
+        ' it. Detail lines whose batch has no stock row are not included.
+        sqlt6 = "select distinct product.pno1, product.pname, product.pack1, product.pack2, product.pno, product.prodpack,product.saletax,party.pname as CompanyName,product.company, " & _
                 " stock.batchno,stock.salerate as pts, stock.traderate as ptr,stock.mrp as smrp,stock.expdate from ((((sale inner join saledetail on sale.invno=saledetail.invno) " & _
                 " inner join stock on saledetail.pno1=stock.pno1 And saledetail.batchno=stock.batchno) " & _
                 " inner join product on saledetail.pno1=product.pno1) " & _
@@ -1326,7 +1325,6 @@ Partial Module clsConvert
         If System.IO.File.Exists(strdbf) = True Then
             conv = True
         End If
-        conv = True
         If conv = True Then
             MsgBox("!! Back Up Completed !!", MsgBoxStyle.OkOnly)
         Else
