@@ -105,6 +105,31 @@ Public Class AiocdJobTests
     End Sub
 
     ''' <summary>
+    ''' A company name with an apostrophe still finds its stock rows, and a posted replacement-out
+    ''' in October (4 + 1 free of Alphamox A2001) leaves the stock: opening 50 - 5 = 45, closing 35.
+    ''' </summary>
+    <Fact>
+    Public Sub StockCountsForAnApostropheNameAndGoesDownByAReplacementOut()
+        Sample.Reset()
+        Sample.EnsureService()
+        ClearOutput()
+        Sample.OpenCompany()
+        Dim companyDb = Path.Combine(Sample.Folder, "pms01.mdb")
+        Sample.Execute(companyDb, "update party set pname = 'Dr. Reddy''s Labs' where pcode = 101")
+        Sample.Execute(companyDb, "insert into replaceout values ('R1', '2026-10-10 00:00:00', 1)")
+        Sample.Execute(companyDb, "insert into replaceoutdetail values ('R1', 2, 'A2001', 'Main', 4, 1)")
+        Dim messages As New List(Of String)
+        Using New Sample.Answerer(Say("Yes", messages), AddressOf PickNovember, AddressOf TickAlphaAndGamma, Say("OK", messages), Say("OK", messages))
+            clsConvert.OpenTableAIOCD_DtOleDbAll(Nothing, Nothing, 0, "")
+        End Using
+        Dim stock = Lines("S01301126.txt")
+        Assert.Contains("T1|1|101|Dr. Reddy's Labs|1|Alphacet 500 Tab|10x10|8901000000011|25|28|35|137|20|2|3|0|12|30049099|0|0|0|0|118|0", stock)
+        Assert.Contains("T1|2|101|Dr. Reddy's Labs|2|Alphamox 250 Cap|10x10|8901000000028|60|66|82|45|10|0|1|1|12|30041010|0|0|0|0|35|0", stock)
+        Assert.Contains("T2|1|Alphacet 500 Tab|10x10|8901000000011|A1001|31032028|118", stock)
+        Assert.Contains("T2|2|Alphamox 250 Cap|10x10|8901000000028|A2001|31102027|35", stock)
+    End Sub
+
+    ''' <summary>
     ''' The unattended path (issue 10) as the command line leaves it, on the PmsArAi companion:
     ''' monthly, last upload 1 Nov 2026, so every month from November to today's is packed and
     ''' uploaded in turn, the date moves on to today and the process ends. It ends with End, so
@@ -168,14 +193,15 @@ Public Class AiocdJobTests
     ''' <summary>The companies the picker listed (name:code).</summary>
     Private Shared Listed As String()
 
-    ''' <summary>Ticks Alpha Pharma and Gamma Remedies in the company picker (column 1 = 1) and accepts.</summary>
+    ''' <summary>Ticks Alpha Pharma (101) and Gamma Remedies (103) in the company picker (column 1 = 1) and accepts.</summary>
     Private Shared Function TickAlphaAndGamma(ByVal form As Form) As String
         Dim picker = TryCast(form, SK_FrmCusparty)
         If picker Is Nothing Then Return Nothing
         Dim grid = picker.MSHFlexGrid1
         Listed = Enumerable.Range(1, grid.Rows - 1).Select(Function(r) grid.TextMatrix(r, 2) & ":" & grid.TextMatrix(r, 3)).ToArray()
-        grid.TextMatrix(1, 1) = "1"
-        grid.TextMatrix(3, 1) = "1"
+        For r = 1 To grid.Rows - 1
+            If grid.TextMatrix(r, 3) = "101" OrElse grid.TextMatrix(r, 3) = "103" Then grid.TextMatrix(r, 1) = "1"
+        Next
         Return picker.cmdAccept.Text.Replace("&", "")
     End Function
 

@@ -16,37 +16,10 @@ Public Class JsonJobTests
     ''' </summary>
     <Fact>
     Public Sub ArteriaExportWritesAndPostsThePeriodOfTheTickedCompanies()
-        Sample.Reset()
-        Sample.EnsureService()
-        Sample.OpenCompany()
-        ' The settings row of the company database: vendor 1 with its three data sets, at the stand-in service.
         Dim companyDb = System.IO.Path.Combine(Sample.Folder, "pms01.mdb")
-        Sample.Execute(companyDb, "update ExportDetail_AI set Vendor = 1, DataListOfVendor = '1,2,3', SaleUrl = @p0, PurchaseUrl = @p1, StockUrl = @p2",
-                       "http://127.0.0.1:8765/json/sale", "http://127.0.0.1:8765/json/purchase", "http://127.0.0.1:8765/json/stock")
         Dim folder = System.IO.Path.Combine(Sample.Folder, "OPERATION", "PMSPATCH", "ARTERIA")
-        If Directory.Exists(folder) Then Directory.Delete(folder, True)
         Dim postedBefore = Directory.GetFiles(Sample.Received, "json_*")
-
-        Dim messages As New List(Of String)
-        Dim context = SynchronizationContext.Current
-        ' As under Application.Run: what follows each Await comes back to this (the UI) thread.
-        SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
-        Try
-            Using New Sample.Answerer(
-                Function(f) Box(f, messages, "Yes"),
-                Function(f) Period(f),
-                Function(f) Tick(f, "Alpha Pharma", "Beta Labs"),
-                Function(f) Box(f, messages, "OK"))
-                Module17.Json_FileGenerate_Upload(0)
-                Dim until = Date.Now.AddSeconds(90)
-                Do While messages.Count < 2 AndAlso Date.Now < until
-                    Application.DoEvents()
-                    Thread.Sleep(20)
-                Loop
-            End Using
-        Finally
-            SynchronizationContext.SetSynchronizationContext(context)
-        End Try
+        Dim messages = RunArteria("http://127.0.0.1:8765/json/stock")
 
         Assert.Equal({"Do You Want To Write Arteria File?", "Arteria Conversion And Upload Completed Successfully."}, messages)
         Dim suffix = "_20261101_20261130.json"
@@ -73,6 +46,53 @@ Public Class JsonJobTests
             Assert.Equal(sent, arrived)
         Next
     End Sub
+
+    ''' <summary>A data set that can't be posted leaves the last upload date where it was.</summary>
+    <Fact>
+    Public Sub AFailedPostKeepsTheLastUploadDate()
+        Dim messages = RunArteria("http://127.0.0.1:1/json/stock")
+        Assert.Equal({"Do You Want To Write Arteria File?"}, messages)
+        Assert.Equal(New Date(2026, 11, 1), Convert.ToDateTime(Sample.Query(System.IO.Path.Combine(Sample.Folder, "pms01.mdb"), "select LastUploadDateTime from ExportDetail_AI").Rows(0)(0)))
+    End Sub
+
+    ''' <summary>
+    ''' Runs the export for November 2026 with Alpha Pharma and Beta Labs ticked, vendor 1 with
+    ''' its three data sets at the stand-in service (stock at the URL given), until it ends with
+    ''' its message or its logged failure; returns the messages shown.
+    ''' </summary>
+    Private Shared Function RunArteria(ByVal stockUrl As String) As List(Of String)
+        Sample.Reset()
+        Sample.EnsureService()
+        Sample.OpenCompany()
+        Sample.Execute(System.IO.Path.Combine(Sample.Folder, "pms01.mdb"), "update ExportDetail_AI set Vendor = 1, DataListOfVendor = '1,2,3', SaleUrl = @p0, PurchaseUrl = @p1, StockUrl = @p2",
+                       "http://127.0.0.1:8765/json/sale", "http://127.0.0.1:8765/json/purchase", stockUrl)
+        Dim folder = System.IO.Path.Combine(Sample.Folder, "OPERATION", "PMSPATCH", "ARTERIA")
+        If Directory.Exists(folder) Then Directory.Delete(folder, True)
+        Dim log = System.IO.Path.Combine(Sample.Folder, "OPERATION", "PMSPATCH", "PmsPatchLog.txt")
+        Dim logged = Function() If(System.IO.File.Exists(log), System.IO.File.ReadAllText(log), "")
+        Dim logBefore = logged().Length
+        Dim messages As New List(Of String)
+        Dim context = SynchronizationContext.Current
+        ' As under Application.Run: what follows each Await comes back to this (the UI) thread.
+        SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+        Try
+            Using New Sample.Answerer(
+                Function(f) Box(f, messages, "Yes"),
+                Function(f) Period(f),
+                Function(f) Tick(f, "Alpha Pharma", "Beta Labs"),
+                Function(f) Box(f, messages, "OK"))
+                Module17.Json_FileGenerate_Upload(0)
+                Dim until = Date.Now.AddSeconds(90)
+                Do While messages.Count < 2 AndAlso Not logged().Substring(logBefore).Contains("Automatic JSON upload failed") AndAlso Date.Now < until
+                    Application.DoEvents()
+                    Thread.Sleep(20)
+                Loop
+            End Using
+        Finally
+            SynchronizationContext.SetSynchronizationContext(context)
+        End Try
+        Return messages
+    End Function
 
     ''' <summary>The values of a field in the records of a JSON file, in order.</summary>
     Private Shared Function Values(ByVal json As String, ByVal field As String) As List(Of String)
