@@ -68,8 +68,8 @@ Partial Module Module17
         ' This row is what the next run reads back at the top as lastCode.
         Mytable307.AddNew()
         Mytable307.Fields("batchno").Value = accessCode
-        Mytable307.Fields("mfgdate").Value = (Format(cdt1, "DD/MM/YYYY"))
-        Mytable307.Fields("expdate").Value = (Format(cdt2, "DD/MM/YYYY"))
+        Mytable307.Fields("mfgdate").Value = (Format(cdt1, "dd/MM/yyyy"))
+        Mytable307.Fields("expdate").Value = (Format(cdt2, "dd/MM/yyyy"))
         Mytable307.Update()
 
         Dim V1, V2 As Integer

@@ -51,9 +51,9 @@ Partial Module Module17
         Mytable307.AddNew()
         Mytable307.Fields("batchno").Value = acode1
 
-        Mytable307.Fields("mfgdate").Value = Format(cdt1, "DD/MM/YYYY")
+        Mytable307.Fields("mfgdate").Value = Format(cdt1, "dd/MM/yyyy")
 
-        Mytable307.Fields("expdate").Value = Format(cdt2, "DD/MM/YYYY")
+        Mytable307.Fields("expdate").Value = Format(cdt2, "dd/MM/yyyy")
         Mytable307.Update(, )
 
         thispath = "acompsel"
@@ -175,8 +175,8 @@ Partial Module Module17
         tdf3.Fields("dist_name").Value = tdf7.Fields("name").Value
         tdf3.Fields("city_name").Value = tdf7.Fields("city").Value
         tdf3.Fields("stat_name").Value = tdf7.Fields("STATE").Value
-        tdf3.Fields("from_date").Value = Format(cdt1, "DD/MM/YYYY")
-        tdf3.Fields("to_date").Value = Format(cdt2, "DD/MM/YYYY")
+        tdf3.Fields("from_date").Value = Format(cdt1, "dd/MM/yyyy")
+        tdf3.Fields("to_date").Value = Format(cdt2, "dd/MM/yyyy")
         tdf3.Fields("acode").Value = acode1
 
         tdf3.Update()
@@ -414,8 +414,8 @@ Partial Module Module17
             tdf2.Fields("cl_bal").Value = val38
 
             tdf2.Fields("acode").Value = acode1
-            tdf2.Fields("from_date").Value = Format(cdt1, "DD/MM/YYYY")
-            tdf2.Fields("to_date").Value = Format(cdt2, "DD/MM/YYYY")
+            tdf2.Fields("from_date").Value = Format(cdt1, "dd/MM/yyyy")
+            tdf2.Fields("to_date").Value = Format(cdt2, "dd/MM/yyyy")
             tdf2.Update()
             tdf4.MoveNext()
         End While

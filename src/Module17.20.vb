@@ -56,8 +56,8 @@ Partial Module Module17
         End If
         Mytable307.AddNew()
         Mytable307.Fields("batchno").Value = ack
-        Mytable307.Fields("mfgdate").Value = Format(cdt1, "DD/MM/YYYY")
-        Mytable307.Fields("expdate").Value = Format(cdt2, "DD/MM/YYYY")
+        Mytable307.Fields("mfgdate").Value = Format(cdt1, "dd/MM/yyyy")
+        Mytable307.Fields("expdate").Value = Format(cdt2, "dd/MM/yyyy")
         Mytable307.Update()
 
         sql = "acompsel"
@@ -133,8 +133,8 @@ Partial Module Module17
         rsSaleTemp1.Fields("dist_name").Value = mycompany.Fields("name").Value
         rsSaleTemp1.Fields("city_name").Value = mycompany.Fields("city").Value
         rsSaleTemp1.Fields("stat_name").Value = mycompany.Fields("STATE").Value
-        rsSaleTemp1.Fields("from_date").Value = Format(cdt1, "DD/MM/YYYY")
-        rsSaleTemp1.Fields("to_date").Value = Format(cdt2, "DD/MM/YYYY")
+        rsSaleTemp1.Fields("from_date").Value = Format(cdt1, "dd/MM/yyyy")
+        rsSaleTemp1.Fields("to_date").Value = Format(cdt2, "dd/MM/yyyy")
         rsSaleTemp1.Fields("acode").Value = ack
         rsSaleTemp1.Update()
         ' Only products that were sold in the period and belong to a chosen company are exported.
@@ -165,7 +165,7 @@ Partial Module Module17
             rstemp1.Fields("item_name").Value = rsSaleDetailSale.Fields("pname").Value
             rstemp1.Fields("pack_size").Value = LTrim(Str(rsSaleDetailSale.Fields("pack1").Value)) & "x" & LTrim(Str(rsSaleDetailSale.Fields("pack2").Value))
 
-            rstemp1.Fields("trans_date").Value = Format(cdt2, "DD/MM/YY")
+            rstemp1.Fields("trans_date").Value = Format(cdt2, "dd/MM/yy")
             rsSratSel = db.OpenRecordset("select sum(quantity) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
             If IsDBNull(rsSratSel.Fields("qt1").Value) = False Then
                 sqty1 = rsSratSel.Fields("qt1").Value
@@ -302,8 +302,8 @@ Partial Module Module17
             rstemp1.Fields("cl_bal").Value = anstemp9
 
             rstemp1.Fields("acode").Value = ack
-            rstemp1.Fields("from_date").Value = Format(cdt1, "DD/MM/YYYY")
-            rstemp1.Fields("to_date").Value = Format(cdt2, "DD/MM/YYYY")
+            rstemp1.Fields("from_date").Value = Format(cdt1, "dd/MM/yyyy")
+            rstemp1.Fields("to_date").Value = Format(cdt2, "dd/MM/yyyy")
 
             rstemp1.Update()
 
