@@ -504,7 +504,7 @@ Public Class FrmUpload
             Dim DBType As String = ""
             DBType = clsConvert.G_DtoleCon.ConnectionString
             checkColumnNamePresent(DBType)
-            VendorType = IIf(IsDBNull(dt.Rows(0)("Vendor")), 0, CInt(dt.Rows(0)("Vendor")))
+            VendorType = If(IsDBNull(dt.Rows(0)("Vendor")), 0, CInt(dt.Rows(0)("Vendor")))
             ' Vendor holds the index in the BindVendor list. Setting SelectedIndex raises
             ' SelectedIndexChanged, which rebinds the vendor list first.
             cbVendorName.SelectedIndex = VendorType
