@@ -467,12 +467,16 @@ Partial Module Module17
 
             ' ?????DTL.DBF matches names of five characters followed by DTL, so both
             ' SALE_DTL.DBF and DIST_DTL.DBF go into the archive.
-            s1 = WArea & "\pkzip " & WArea & "\" + newdir + " " + WArea + "\?????DTL.DBF"
+            s1 = Chr(34) & WArea & "\" + newdir + Chr(34) & " " & Chr(34) & WArea + "\?????DTL.DBF" & Chr(34)
 
-            ' Shell returns the process id without waiting. A nonzero value only means pkzip
-            ' was started, not that the archive was written.
-            x = Shell(s1, AppWinStyle.MaximizedFocus)
-            If x <> 0 Then
+            ' pkzip is waited for, and only an exit code of zero counts as a written archive.
+            x = -1
+            Dim ZipStart As New System.Diagnostics.ProcessStartInfo(WArea & "\pkzip", s1)
+            ZipStart.UseShellExecute = False
+            Dim ZipProc As System.Diagnostics.Process = System.Diagnostics.Process.Start(ZipStart)
+            ZipProc.WaitForExit()
+            x = ZipProc.ExitCode
+            If x = 0 Then
                 MsgBox("!! Back Up Completed !!")
             Else
                 MsgBox("!! Back Up Not Completed !!")

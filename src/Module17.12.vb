@@ -436,12 +436,16 @@ Partial Module Module17
 
         ' The pattern matches any five characters followed by DTL.DBF, so it picks up both
         ' SALE_DTL and DIST_DTL.
-        QS1 = WArea + "\pkzip " + WArea & "\" + TF1 + " " + WArea + "\?????DTL.DBF"
-        ' Shell returns as soon as pkzip has started. A nonzero process id means the program
-        ' launched, not that the archive was written.
-        DW = Shell(QS1, 3)
+        QS1 = Chr(34) & WArea & "\" + TF1 + Chr(34) & " " & Chr(34) & WArea + "\?????DTL.DBF" & Chr(34)
+        ' pkzip is waited for, and only an exit code of zero counts as a written archive.
+        DW = -1
+        Dim ZipStart As New System.Diagnostics.ProcessStartInfo(WArea & "\pkzip", QS1)
+        ZipStart.UseShellExecute = False
+        Dim ZipProc As System.Diagnostics.Process = System.Diagnostics.Process.Start(ZipStart)
+        ZipProc.WaitForExit()
+        DW = ZipProc.ExitCode
 
-        If DW <> 0 Then
+        If DW = 0 Then
             MsgBox("!! Back Up Completed !!")
         Else
             MsgBox("!! Back Up Not Completed !!")

@@ -232,11 +232,15 @@ Partial Module Module17
         MsgBox("Import Completed", MsgBoxStyle.Information)
         ' The A*.DBF pattern picks up both output tables. It also matches any other DBF in WArea
         ' whose name starts with A, such as the AMASTER and ai templates.
-        shellcmd = WArea + "\pkzip " + WArea + "\AIZIP " + WArea + "\A*.DBF"
-        ' Shell returns a process id as soon as pkzip starts and does not wait for it, so a
-        ' nonzero result means the zip was launched, not that it finished.
-        shell1 = Shell(shellcmd, AppWinStyle.MaximizedFocus)
-        If shell1 <> 0 Then
+        shellcmd = Chr(34) & WArea + "\AIZIP" & Chr(34) & " " & Chr(34) & WArea + "\A*.DBF" & Chr(34)
+        ' pkzip is waited for, and only an exit code of zero counts as a written archive.
+        shell1 = -1
+        Dim ZipStart As New System.Diagnostics.ProcessStartInfo(WArea & "\pkzip", shellcmd)
+        ZipStart.UseShellExecute = False
+        Dim ZipProc As System.Diagnostics.Process = System.Diagnostics.Process.Start(ZipStart)
+        ZipProc.WaitForExit()
+        shell1 = ZipProc.ExitCode
+        If shell1 = 0 Then
             MsgBox("!! Back Up Completed !!")
         Else
             MsgBox("!! Back Up Not Completed !!")

@@ -343,12 +343,16 @@ Partial Module Module17
         ' The ? wildcard matches the p, s, c and m prefixes, so one archive takes all four period
         ' tables. For stockist AB, month 3 and a year ending in 1, pkzip gets AB031 and
         ' ?AB031.dbf.
-        fname = WArea & "\pkzip " + zipname + "  " + WArea + "\?" + LTrim(stkcode) + LTrim(Format(Month(cdt1), "00")) + Mid(LTrim(Str(Year(cdt1))), 4, 1) + ".dbf"
+        fname = Chr(34) & zipname + Chr(34) & "  " & Chr(34) & WArea + "\?" + LTrim(stkcode) + LTrim(Format(Month(cdt1), "00")) + Mid(LTrim(Str(Year(cdt1))), 4, 1) + ".dbf" & Chr(34)
 
-        ' Shell returns the started process id without waiting for pkzip. A nonzero value means
-        ' pkzip was launched, not that the archive was written.
-        ret = Shell(fname, AppWinStyle.MaximizedFocus)
-        If ret <> 0 Then
+        ' pkzip is waited for, and only an exit code of zero counts as a written archive.
+        ret = -1
+        Dim ZipStart As New System.Diagnostics.ProcessStartInfo(WArea & "\pkzip", fname)
+        ZipStart.UseShellExecute = False
+        Dim ZipProc As System.Diagnostics.Process = System.Diagnostics.Process.Start(ZipStart)
+        ZipProc.WaitForExit()
+        ret = ZipProc.ExitCode
+        If ret = 0 Then
             MsgBox("!! Back Up Completed !!")
         Else
             MsgBox("!! Back Up Not Completed !!")

@@ -318,11 +318,15 @@ Partial Module Module17
         sqlf = Right(Format(ack, "0000"), 4) & Format(Microsoft.VisualBasic.Day(cdt1), "00") & Format(Microsoft.VisualBasic.Day(cdt2), "00") & "." & Format(Month(cdt1), "00") & Right(LTrim(Str(Year(cdt1))), 1)
         ' Every A*.DBF file in the work folder goes into the archive, not only the two export
         ' files.
-        r = WArea & "\pkzip " & WArea & "\" + sqlf + " " + WArea + "\A*.DBF"
-        ' Shell returns a task ID as soon as pkzip starts and does not wait for it to finish. A
-        ' nonzero value shows only that the program was launched.
-        e = Shell((r), 3)
-        If e <> 0 Then
+        r = Chr(34) & WArea & "\" + sqlf + Chr(34) & " " & Chr(34) & WArea + "\A*.DBF" & Chr(34)
+        ' pkzip is waited for, and only an exit code of zero counts as a written archive.
+        e = -1
+        Dim ZipStart As New System.Diagnostics.ProcessStartInfo(WArea & "\pkzip", r)
+        ZipStart.UseShellExecute = False
+        Dim ZipProc As System.Diagnostics.Process = System.Diagnostics.Process.Start(ZipStart)
+        ZipProc.WaitForExit()
+        e = ZipProc.ExitCode
+        If e = 0 Then
             MsgBox("!! Back Up Completed !!")
         Else
             MsgBox("!! Back Up Not Completed !!")

@@ -320,10 +320,15 @@ Partial Module Module17
             FileName2 = "s" & fileNo & LTrim(Format(Month(cdt1), "00")) & Mid(LTrim(Str(Year(cdt1))), 4, 1)
 
             FileName = "c" & fileNo & LTrim(Format(Month(cdt1), "00")) & Mid(LTrim(Str(Year(cdt1))), 4, 1)
-            Dim cmdString As String = WArea & "\pkzip " & targetFile1 & "  " & WArea & "\" & "?" & LTrim(fileNo) & LTrim(Format(Month(cdt1), "00")) & Mid(LTrim(Str(Year(cdt1))), 4, 1) & ".dbf"
-            Dim ret As Integer
-            ret = Shell(cmdString, AppWinStyle.MaximizedFocus, False)
-            If ret Then
+            Dim cmdString As String = Chr(34) & targetFile1 & Chr(34) & "  " & Chr(34) & WArea & "\" & "?" & LTrim(fileNo) & LTrim(Format(Month(cdt1), "00")) & Mid(LTrim(Str(Year(cdt1))), 4, 1) & ".dbf" & Chr(34)
+            ' pkzip is waited for, and only an exit code of zero counts as a written archive.
+            Dim ret As Integer = -1
+            Dim ZipStart As New System.Diagnostics.ProcessStartInfo(WArea & "\pkzip", cmdString)
+            ZipStart.UseShellExecute = False
+            Dim ZipProc As System.Diagnostics.Process = System.Diagnostics.Process.Start(ZipStart)
+            ZipProc.WaitForExit()
+            ret = ZipProc.ExitCode
+            If ret = 0 Then
                 MsgBox("!! Back Up Completed !!")
             Else
                 MsgBox("!! Back Up Not Completed !!")
