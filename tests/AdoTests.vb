@@ -1,7 +1,7 @@
 Imports PmsPatch
 
 ''' <summary>
-''' The ADODB stand-in (issue 4): G_con and the module recordsets opened by DbopenAdo on the
+''' The ADODB stand-in: G_con and the module recordsets opened by DbopenAdo on the
 ''' sample company, as MDIForm1_Load opens them.
 ''' </summary>
 Public Class AdoTests

@@ -4,7 +4,7 @@ Imports System.Windows.Forms
 Imports PmsPatch
 
 ''' <summary>
-''' Import > New Patch, vendor AIOCD, behind the licence check (issues 9 and 10):
+''' Import > New Patch, vendor AIOCD, behind the licence check:
 ''' clsConvert.OpenTableAIOCD_DtOleDbAll on the sample company (November 2026).
 ''' </summary>
 Public Class AiocdJobTests
@@ -130,7 +130,7 @@ Public Class AiocdJobTests
     End Sub
 
     ''' <summary>
-    ''' The unattended path (issue 10) as the command line leaves it, on the PmsArAi companion:
+    ''' The unattended path as the command line leaves it, on the PmsArAi companion:
     ''' monthly, last upload 1 Nov 2026, so every month from November to today's is packed and
     ''' uploaded in turn, the date moves on to today and the process ends. It ends with End, so
     ''' the test runs this same method again in a child process, which does the run.

@@ -1,7 +1,7 @@
 Imports PmsPatch
 
 ''' <summary>
-''' The .dbf side of DAO (issue 4) through the program's own steps: what
+''' The .dbf side of DAO through the program's own steps: what
 ''' OpenTableAIOCD_DtOleDbAll_Dbf writes into acompsel.dbf is what its next run reads back.
 ''' </summary>
 Public Class DaoTests

@@ -4,7 +4,7 @@ Imports Ionic.Zip
 Imports PmsPatch
 
 ''' <summary>
-''' Job 5, Import > Insert Data (DBF File) behind the licence check (issue 12):
+''' Import > Insert Data (DBF File) behind the licence check:
 ''' clsConvert.OpenTableAIOCD_DtOleDbAll_Dbf on the sample folder.
 ''' </summary>
 Public Class DbfJobTests

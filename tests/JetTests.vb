@@ -2,7 +2,7 @@ Imports System.Data
 Imports PmsPatch
 
 ''' <summary>
-''' The Jet/ACE OLE DB stand-in (issue 3): the company database opened the way the program opens
+''' The Jet/ACE OLE DB stand-in: the company database opened the way the program opens
 ''' it (OpenOleConnection), queried through the program's own routines.
 ''' </summary>
 Public Class JetTests

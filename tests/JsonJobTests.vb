@@ -5,7 +5,7 @@ Imports System.Windows.Forms
 Imports PmsPatch
 
 ''' <summary>
-''' Job 4 (issue 11), behind the licence check: Import > New Patch for the ARTERIA vendor,
+''' Behind the licence check: Import > New Patch for the ARTERIA vendor,
 ''' Module17.Json_FileGenerate_Upload with its prompts answered.
 ''' </summary>
 Public Class JsonJobTests

@@ -5,7 +5,7 @@ Imports PmsPatch
 ''' <summary>What the jobs rest on in the outside libraries' stand-ins: the auto-report setting.</summary>
 Public Class LibsTests
 
-    ''' <summary>Job 8: Save Setting stores the names, and FrmUpload shows them again when next opened.</summary>
+    ''' <summary>Save Setting stores the names, and FrmUpload shows them again when next opened.</summary>
     <Fact>
     Public Sub SavedAutoReportSettingComesBackInFrmUpload()
         Sample.Reset()

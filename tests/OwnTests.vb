@@ -39,7 +39,7 @@ Public Class OwnTests
     End Sub
 
     ''' <summary>
-    ''' Job 3 from the menu (issue 9): Import > New Patch with no licence shows the registration
+    ''' From the menu: Import > New Patch with no licence shows the registration
     ''' message on the main window.
     ''' </summary>
     <Fact>
@@ -58,7 +58,7 @@ Public Class OwnTests
     End Sub
 
     ''' <summary>
-    ''' Job 2 (issue 10): the command line "&lt;folder&gt;\pms01|PMS|&lt;password&gt;" runs the
+    ''' The command line "&lt;folder&gt;\pms01|PMS|&lt;password&gt;" runs the
     ''' patch on the PmsArAi companion unattended; with no licence the program ends by itself,
     ''' writes no export file, and its log shows it stopped at the registration check.
     ''' </summary>
