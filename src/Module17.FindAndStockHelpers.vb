@@ -223,6 +223,19 @@ Partial Module Module17
     End Sub
 
     ''' <summary>
+    ''' Runs WArea\pkzip with the arguments given and waits for it. Returns its exit code: zero means
+    ''' the archive was written.
+    ''' </summary>
+    Private Function RunPkzip(ByVal arguments As String) As Integer
+        Dim zipInfo As New System.Diagnostics.ProcessStartInfo(WArea & "\pkzip", arguments)
+        zipInfo.UseShellExecute = False
+        Using zipProc As System.Diagnostics.Process = System.Diagnostics.Process.Start(zipInfo)
+            zipProc.WaitForExit()
+            Return zipProc.ExitCode
+        End Using
+    End Function
+
+    ''' <summary>
     ''' Only an HTTP 200 within 5 seconds counts as available. Any exception, including a timeout or
     ''' a lookup failure, returns False.
     ''' </summary>

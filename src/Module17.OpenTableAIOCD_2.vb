@@ -321,11 +321,7 @@ Partial Module Module17
         r = Chr(34) & WArea & "\" + sqlf + Chr(34) & " " & Chr(34) & WArea + "\A*.DBF" & Chr(34)
         ' pkzip is waited for, and only an exit code of zero counts as a written archive.
         e = -1
-        Dim ZipStart As New System.Diagnostics.ProcessStartInfo(WArea & "\pkzip", r)
-        ZipStart.UseShellExecute = False
-        Dim ZipProc As System.Diagnostics.Process = System.Diagnostics.Process.Start(ZipStart)
-        ZipProc.WaitForExit()
-        e = ZipProc.ExitCode
+        e = RunPkzip(r)
         If e = 0 Then
             MsgBox("!! Back Up Completed !!")
         Else

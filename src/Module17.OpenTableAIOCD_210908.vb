@@ -439,11 +439,7 @@ Partial Module Module17
         QS1 = Chr(34) & WArea & "\" + TF1 + Chr(34) & " " & Chr(34) & WArea + "\?????DTL.DBF" & Chr(34)
         ' pkzip is waited for, and only an exit code of zero counts as a written archive.
         DW = -1
-        Dim ZipStart As New System.Diagnostics.ProcessStartInfo(WArea & "\pkzip", QS1)
-        ZipStart.UseShellExecute = False
-        Dim ZipProc As System.Diagnostics.Process = System.Diagnostics.Process.Start(ZipStart)
-        ZipProc.WaitForExit()
-        DW = ZipProc.ExitCode
+        DW = RunPkzip(QS1)
 
         If DW = 0 Then
             MsgBox("!! Back Up Completed !!")

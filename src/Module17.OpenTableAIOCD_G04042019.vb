@@ -471,11 +471,7 @@ Partial Module Module17
 
             ' pkzip is waited for, and only an exit code of zero counts as a written archive.
             x = -1
-            Dim ZipStart As New System.Diagnostics.ProcessStartInfo(WArea & "\pkzip", s1)
-            ZipStart.UseShellExecute = False
-            Dim ZipProc As System.Diagnostics.Process = System.Diagnostics.Process.Start(ZipStart)
-            ZipProc.WaitForExit()
-            x = ZipProc.ExitCode
+            x = RunPkzip(s1)
             If x = 0 Then
                 MsgBox("!! Back Up Completed !!")
             Else

@@ -235,11 +235,7 @@ Partial Module Module17
         shellcmd = Chr(34) & WArea + "\AIZIP" & Chr(34) & " " & Chr(34) & WArea + "\A*.DBF" & Chr(34)
         ' pkzip is waited for, and only an exit code of zero counts as a written archive.
         shell1 = -1
-        Dim ZipStart As New System.Diagnostics.ProcessStartInfo(WArea & "\pkzip", shellcmd)
-        ZipStart.UseShellExecute = False
-        Dim ZipProc As System.Diagnostics.Process = System.Diagnostics.Process.Start(ZipStart)
-        ZipProc.WaitForExit()
-        shell1 = ZipProc.ExitCode
+        shell1 = RunPkzip(shellcmd)
         If shell1 = 0 Then
             MsgBox("!! Back Up Completed !!")
         Else

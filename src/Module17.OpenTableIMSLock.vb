@@ -347,11 +347,7 @@ Partial Module Module17
 
         ' pkzip is waited for, and only an exit code of zero counts as a written archive.
         ret = -1
-        Dim ZipStart As New System.Diagnostics.ProcessStartInfo(WArea & "\pkzip", fname)
-        ZipStart.UseShellExecute = False
-        Dim ZipProc As System.Diagnostics.Process = System.Diagnostics.Process.Start(ZipStart)
-        ZipProc.WaitForExit()
-        ret = ZipProc.ExitCode
+        ret = RunPkzip(fname)
         If ret = 0 Then
             MsgBox("!! Back Up Completed !!")
         Else
