@@ -1766,8 +1766,6 @@ AioCdRetryLoop:
             tn17 = nm + 1
             tn18 = Mytable18.Rows(nm)("pcode").ToString
             tn19 = Mytable18.Rows(nm)("pname").ToString
-            Mytable5_.MoveFirst()
-            Mytable5_.Find("invno='" & tn20 & "'")
             tn21 = If(IsDBNull(Mytable18.Rows(nm)("invdate")), "", Format(Mytable18.Rows(nm)("invdate"), "ddMMyyyy"))
             tn22 = Mytable18.Rows(nm)("gross").ToString
 
