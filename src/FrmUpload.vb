@@ -24,22 +24,23 @@ Public Class FrmUpload
     End Sub
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
-        'Turn first parameter into Byte() 
-        Dim fileParamInfo As FileInfo = New System.IO.FileInfo(TextBox4.Text)
-        Dim numBytes As Long = fileParamInfo.Length
-        Dim fileStream As FileStream = New FileStream(TextBox4.Text, FileMode.Open, FileAccess.Read)
-        Dim binaryReader As BinaryReader = New BinaryReader(fileStream)
-        ' numBytes is narrowed to Integer for ReadBytes, so a file of 2 GB or more overflows here.
-        Dim fileParam As Byte() = binaryReader.ReadBytes(numBytes)
-        ' Label5 is hidden and only keeps the byte count read.
-        Label5.Text = Convert.ToString(fileParam.Length)
-        binaryReader.Close()
-        fileStream.Close()
-
-        ' Only the Developer ID, User ID and Password boxes go to the service. The stockist code
-        ' is not sent.
-        Dim i As New com.caldatra.fileuploads.MTDFileUploads()
+        ' A path that is empty or can't be read shows its error like a failed upload.
         Try
+            'Turn first parameter into Byte() 
+            Dim fileParamInfo As FileInfo = New System.IO.FileInfo(TextBox4.Text)
+            Dim numBytes As Long = fileParamInfo.Length
+            Dim fileStream As FileStream = New FileStream(TextBox4.Text, FileMode.Open, FileAccess.Read)
+            Dim binaryReader As BinaryReader = New BinaryReader(fileStream)
+            ' numBytes is narrowed to Integer for ReadBytes, so a file of 2 GB or more overflows here.
+            Dim fileParam As Byte() = binaryReader.ReadBytes(numBytes)
+            ' Label5 is hidden and only keeps the byte count read.
+            Label5.Text = Convert.ToString(fileParam.Length)
+            binaryReader.Close()
+            fileStream.Close()
+
+            ' Only the Developer ID, User ID and Password boxes go to the service. The stockist code
+            ' is not sent.
+            Dim i As New com.caldatra.fileuploads.MTDFileUploads()
             i.FileUploadDDP(TextBox1.Text, TextBox2.Text, TextBox3.Text, fileParam)
             Dim SB As String = "OK"
             MsgBox("File Uploaded Successfully.!", MsgBoxStyle.Information, "File Upload")

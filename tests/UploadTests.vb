@@ -45,6 +45,12 @@ Public Class UploadTests
         Application.DoEvents()
         Dim messages As New List(Of String)
         Dim before = Stored()
+        ' With no file picked yet, the empty path shows its error and nothing is sent.
+        Dim noFile As New List(Of String)
+        Using New Sample.Answerer(Function(m) Box(m, noFile))
+            Sample.Click(form, "Upload File")
+        End Using
+        Assert.Single(noFile)
         Using New Sample.Answerer(Function(dialog) PickFile(form.OFD, zip))
             Sample.Click(form, "...")
         End Using
