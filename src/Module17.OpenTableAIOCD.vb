@@ -270,12 +270,11 @@ Partial Module Module17
         MODTABLE = ""
         MODTABLE = "select product.* from product where company in (select dinteger from temp)"
         mr.Open(MODTABLE, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
-        ' Date literals are built by slicing the string form of cdt1 and cdt2 with Mid. Characters
-        ' 4-5, then 1-2, then 7-10 are joined as MM-dd-yyyy for the # literal, so the string form
-        ' must be dd/MM/yyyy. For example, 31/03/2018 becomes #03-31-2018#.
-        Mv = "select saledetail.* from saledetail where ((invno in (select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#)) and (pno1 in (select pno1 from product where company in (select dinteger from temp))))"
+        ' Date literals are built from the month, day and year of cdt1 and cdt2, joined as
+        ' MM-dd-yyyy for the # literal. For example, 31/03/2018 becomes #03-31-2018#.
+        Mv = "select saledetail.* from saledetail where ((invno in (select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#)) and (pno1 in (select pno1 from product where company in (select dinteger from temp))))"
         mY_.Open(Mv, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
-        MW = "select creditdetail.* from creditdetail where ((creditno in (select credit.creditno from credit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#)) and (pno1 in (select pno1 from product where company in (select dinteger from temp))))"
+        MW = "select creditdetail.* from creditdetail where ((creditno in (select credit.creditno from credit where creditdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#)) and (pno1 in (select pno1 from product where company in (select dinteger from temp))))"
         mZ.Open(MW, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
         If mr.RecordCount > 0 Then mr.MoveFirst()
         If mY_.RecordCount > 0 Then mY_.MoveFirst()
@@ -302,7 +301,7 @@ Partial Module Module17
             RsImport.Fields("pack_size").Value = LTrim(Str(mr.Fields("pack1").Value)) & "x" & LTrim(Str(mr.Fields("pack2").Value))
             ' Each figure is a separate aggregate query. SUM or MAX over no rows returns NULL, and
             ' that case, like an empty recordset, is written as 0.
-            mym = "select sum(quantity) as qt1 from saledetail where invno in (select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(R))
+            mym = "select sum(quantity) as qt1 from saledetail where invno in (select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) and pno1 = " & LTrim(Str(R))
             Mck1.Open(mym, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
             If Mck1.RecordCount > 0 Then
                 Mck1.MoveFirst()
@@ -317,7 +316,7 @@ Partial Module Module17
             RsImport.Fields("sale_Qty").Value = m1
             If Mck1.State = 1 Then Mck1.Close()
             Mck1 = New ADODB.Recordset
-            MyTable = "Select sum(freequantity) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(R))
+            MyTable = "Select sum(freequantity) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(R))
             Mck1.Open(MyTable, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
             If Mck1.RecordCount > 0 Then
                 Mck1.MoveFirst()
@@ -334,7 +333,7 @@ Partial Module Module17
             Mck1 = New ADODB.Recordset
             ' Dis_perc, Dis_Amt and Spr_ptr hold the largest value seen in the period, not an
             ' average.
-            MyTable = "Select max(discountper) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(R))
+            MyTable = "Select max(discountper) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(R))
             Mck1.Open(MyTable, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
             If Mck1.RecordCount > 0 Then
                 Mck1.MoveFirst()
@@ -349,7 +348,7 @@ Partial Module Module17
             RsImport.Fields("Dis_perc").Value = m4
             If Mck1.State = 1 Then Mck1.Close()
             Mck1 = New ADODB.Recordset
-            MyTable = "Select max(discount) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(R))
+            MyTable = "Select max(discount) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(R))
             Mck1.Open(MyTable, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
             If Mck1.RecordCount > 0 Then
                 Mck1.MoveFirst()
@@ -364,7 +363,7 @@ Partial Module Module17
             RsImport.Fields("Dis_Amt").Value = m5
             If Mck1.State = 1 Then Mck1.Close()
             Mck1 = New ADODB.Recordset
-            MyTable = "Select max(rate) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(R))
+            MyTable = "Select max(rate) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(R))
             Mck1.Open(MyTable, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
             If Mck1.RecordCount > 0 Then
                 Mck1.MoveFirst()
@@ -382,7 +381,7 @@ Partial Module Module17
             ' Only the first row of the distinct tax names is used. It is mapped to a percent
             ' through Mytable70_ by taxname, so a product sold under several tax names gets
             ' whichever name comes back first.
-            MyTable = "Select distinct taxper from saledetail where invno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(R))
+            MyTable = "Select distinct taxper from saledetail where invno In (Select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(R))
             Mck1.Open(MyTable, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
             If Mck1.RecordCount > 0 Then
                 Mck1.MoveFirst()
@@ -399,7 +398,7 @@ Partial Module Module17
             RsImport.Fields("Stax_perc").Value = Mytable70_.Fields("percent").Value
             If Mck1.State = 1 Then Mck1.Close()
             Mck1 = New ADODB.Recordset
-            MyTable = "Select sum(quantity+quantityfree) As qt1 from creditdetail where creditno In (Select credit.creditno from credit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(R))
+            MyTable = "Select sum(quantity+quantityfree) As qt1 from creditdetail where creditno In (Select credit.creditno from credit where creditdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(R))
             Mck1.Open(MyTable, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
             If Mck1.RecordCount > 0 Then
                 Mck1.MoveFirst()
@@ -413,7 +412,7 @@ Partial Module Module17
             End If
             If Mck1.State = 1 Then Mck1.Close()
             Mck1 = New ADODB.Recordset
-            MyTable = "Select sum(quantity+quantityfree) As qt1 from salesreturndetail where creditno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(R))
+            MyTable = "Select sum(quantity+quantityfree) As qt1 from salesreturndetail where creditno In (Select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(R))
             Mck1.Open(MyTable, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
             If Mck1.RecordCount > 0 Then
                 Mck1.MoveFirst()
@@ -428,7 +427,7 @@ Partial Module Module17
             RsImport.Fields("sret_qty").Value = m9 + m10
             If Mck1.State = 1 Then Mck1.Close()
             Mck1 = New ADODB.Recordset
-            MyTable = "Select sum(quantity+quantityfree) As qt1 from debitdetail where creditno In (Select debit.creditno from debit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(R))
+            MyTable = "Select sum(quantity+quantityfree) As qt1 from debitdetail where creditno In (Select debit.creditno from debit where creditdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(R))
             Mck1.Open(MyTable, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
             If Mck1.RecordCount > 0 Then
                 Mck1.MoveFirst()
@@ -442,7 +441,7 @@ Partial Module Module17
             End If
             If Mck1.State = 1 Then Mck1.Close()
             Mck1 = New ADODB.Recordset
-            MyTable = "Select sum(qtybilled+qtyfree) As qt1 from purchasedetail where sno In (Select purchase.sno from purchase where sdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(R))
+            MyTable = "Select sum(qtybilled+qtyfree) As qt1 from purchasedetail where sno In (Select purchase.sno from purchase where sdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(R))
             Mck1.Open(MyTable, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
             If Mck1.RecordCount > 0 Then
                 Mck1.MoveFirst()
@@ -470,7 +469,7 @@ Partial Module Module17
             End If
             If Mck1.State = 1 Then Mck1.Close()
             Mck1 = New ADODB.Recordset
-            MyTable = "Select sum(qtybilled+qtyfree) As qt1 from purchasedetail where sno In (Select purchase.sno from  purchase where sdate <#" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(R))
+            MyTable = "Select sum(qtybilled+qtyfree) As qt1 from purchasedetail where sno In (Select purchase.sno from  purchase where sdate <#" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(R))
             Mck1.Open(MyTable, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
             If Mck1.RecordCount > 0 Then
                 Mck1.MoveFirst()
@@ -484,7 +483,7 @@ Partial Module Module17
             End If
             If Mck1.State = 1 Then Mck1.Close()
             Mck1 = New ADODB.Recordset
-            MyTable = "Select sum(quantity+quantityfree) As qt1 from debitdetail where creditno In (Select debit.creditno from debit where creditdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(R))
+            MyTable = "Select sum(quantity+quantityfree) As qt1 from debitdetail where creditno In (Select debit.creditno from debit where creditdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(R))
             Mck1.Open(MyTable, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
             If Mck1.RecordCount > 0 Then
                 Mck1.MoveFirst()
@@ -498,7 +497,7 @@ Partial Module Module17
             End If
             If Mck1.State = 1 Then Mck1.Close()
             Mck1 = New ADODB.Recordset
-            MyTable = "Select sum(quantity+quantityfree) As qt1 from creditdetail where creditno In (Select credit.creditno from credit where creditdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(R))
+            MyTable = "Select sum(quantity+quantityfree) As qt1 from creditdetail where creditno In (Select credit.creditno from credit where creditdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(R))
             Mck1.Open(MyTable, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
             If Mck1.RecordCount > 0 Then
                 Mck1.MoveFirst()
@@ -512,7 +511,7 @@ Partial Module Module17
             End If
             If Mck1.State = 1 Then Mck1.Close()
             Mck1 = New ADODB.Recordset
-            MyTable = "Select sum(quantity+quantityfree) As qt1 from salesreturndetail where creditno In (Select sale.invno from sale where invdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(R))
+            MyTable = "Select sum(quantity+quantityfree) As qt1 from salesreturndetail where creditno In (Select sale.invno from sale where invdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(R))
             Mck1.Open(MyTable, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
             If Mck1.RecordCount > 0 Then
                 Mck1.MoveFirst()
@@ -526,7 +525,7 @@ Partial Module Module17
             End If
             If Mck1.State = 1 Then Mck1.Close()
             Mck1 = New ADODB.Recordset
-            MyTable = "Select sum(quantity) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(R))
+            MyTable = "Select sum(quantity) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(R))
             Mck1.Open(MyTable, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
             If Mck1.RecordCount > 0 Then
                 Mck1.MoveFirst()
@@ -540,7 +539,7 @@ Partial Module Module17
             End If
             If Mck1.State = 1 Then Mck1.Close()
             Mck1 = New ADODB.Recordset
-            MyTable = "Select sum(freequantity) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(R))
+            MyTable = "Select sum(freequantity) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(R))
             Mck1.Open(MyTable, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
             If Mck1.RecordCount > 0 Then
                 Mck1.MoveFirst()

@@ -83,9 +83,9 @@ Partial Module Module17
         ' All three names share the date stamp of the run day, not of the period, and end in
         ' "1.Txt". A second run on the same day overwrites them. The rar mask below relies on this
         ' single letter prefix plus stamp plus "1.Txt" layout.
-        custFile = "C" & Format(Today, "DDMMYY") & "1.Txt"
-        prodFile = "P" & Format(Today, "DDMMYY") & "1.Txt"
-        tranFile = "T" & Format(Today, "DDMMYY") & "1.Txt"
+        custFile = "C" & Format(Today, "ddMMyy") & "1.Txt"
+        prodFile = "P" & Format(Today, "ddMMyy") & "1.Txt"
+        tranFile = "T" & Format(Today, "ddMMyy") & "1.Txt"
 
         Dim rscompany As Object
         Dim rscustomer As Recordset
@@ -289,8 +289,8 @@ Partial Module Module17
                 Print(1, (q) & "|")
                 ' Every row repeats the export period in ddmmyyyy form, matching the From_Date and
                 ' To_Date columns.
-                Print(1, Format(cdt1, "DDMMYYYY") & "|")
-                PrintLine(1, Format(cdt2, "DDMMYYYY"))
+                Print(1, Format(cdt1, "ddMMyyyy") & "|")
+                PrintLine(1, Format(cdt2, "ddMMyyyy"))
 
                 rscustomer.MoveNext()
             Loop
@@ -357,8 +357,8 @@ Partial Module Module17
             ' adds.
             Print(2, LTrim(Str(rsproduct1.Fields("pack1").Value)) & "X" & LTrim(Str(rsproduct1.Fields("pack2").Value)) & "|")
 
-            Print(2, Format(cdt1, "DDMMYYYY") & "|")
-            PrintLine(2, Format(cdt2, "DDMMYYYY"))
+            Print(2, Format(cdt1, "ddMMyyyy") & "|")
+            PrintLine(2, Format(cdt2, "ddMMyyyy"))
 
             rsproduct1.MoveNext()
         Loop
@@ -374,11 +374,11 @@ Partial Module Module17
         PrintLine(3, "Acode|Cust_Code|Item_Code|Item_Name|Pack_Size|Trans_Date|Inv_Num|Batch_Num|Exp_Date|Units|Free_Units|Discounts|Price|Sale_Tax|Tran_Type|From_Date|To_Date")
         Dim rssale, rssaleret, rscredit, rscreditret, rspur, rspurret As Recordset
         accr = 0
-        ' Expiry comes from the stock row with the same product and batch. The Mid calls assume
-        ' cdt1 and cdt2 turn into dd/mm/yyyy text and rebuild them as #mm-dd-yyyy#, the order Jet
-        ' date literals use: 07/11/yyyy becomes #11-07-yyyy#. The date filter is on the joined
-        ' sale table, so detail rows without a sale header fail BETWEEN and are dropped.
-        rssale = db.OpenRecordset("Select sale.pcode As Custcode,sale.invdate As Invdate,sale.invno As Invno,product.pack1,product.pack2,product.pname As Product, saledetail.pno1 As pno1,saledetail.batchno As batchno,saledetail.quantity As Qty,saledetail.freequantity As Free,saledetail.discountper As Dis,saledetail.Rate As Rate,saledetail.taxper As taxper,stock.expdate   from ((((saledetail left join sale On saledetail.invno=sale.invno)left join product On saledetail.pno1 = product.pno1) left join stock On saledetail.pno1 = stock.pno1 And saledetail.batchno = stock.batchno)) where sale.invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "# order by sale.invdate,sale.invno", RecordsetTypeEnum.dbOpenDynaset)
+        ' Expiry comes from the stock row with the same product and batch. cdt1 and cdt2 are
+        ' written as #mm-dd-yyyy#, the order Jet date literals use: 07/11/yyyy becomes
+        ' #11-07-yyyy#. The date filter is on the joined sale table, so detail rows without a
+        ' sale header fail BETWEEN and are dropped.
+        rssale = db.OpenRecordset("Select sale.pcode As Custcode,sale.invdate As Invdate,sale.invno As Invno,product.pack1,product.pack2,product.pname As Product, saledetail.pno1 As pno1,saledetail.batchno As batchno,saledetail.quantity As Qty,saledetail.freequantity As Free,saledetail.discountper As Dis,saledetail.Rate As Rate,saledetail.taxper As taxper,stock.expdate   from ((((saledetail left join sale On saledetail.invno=sale.invno)left join product On saledetail.pno1 = product.pno1) left join stock On saledetail.pno1 = stock.pno1 And saledetail.batchno = stock.batchno)) where sale.invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "# order by sale.invdate,sale.invno", RecordsetTypeEnum.dbOpenDynaset)
         accr = rssale.RecordCount
 
         If accr > 0 Then
@@ -402,7 +402,7 @@ Partial Module Module17
                 End If
                 Print(3, LTrim(Str(rssale.Fields("pack1").Value)) & "X" & LTrim(Str(rssale.Fields("pack2").Value)) & "|")
                 If rssale.Fields("invdate").Value <> "" Then
-                    Print(3, Format(rssale.Fields("invdate").Value, "DDMMYYYY") & "|")
+                    Print(3, Format(rssale.Fields("invdate").Value, "ddMMyyyy") & "|")
                 Else
                     Print(3, "0" & "|")
                 End If
@@ -419,7 +419,7 @@ Partial Module Module17
                 End If
                 If rssale.Fields("expdate").Value <> "" Then
                     ' Only month and year of expiry are written, as MMYYYY.
-                    Print(3, Format(rssale.Fields("expdate").Value, "MMYYYY") & "|")
+                    Print(3, Format(rssale.Fields("expdate").Value, "MMyyyy") & "|")
                 Else
                     Print(3, "0" & "|")
                 End If
@@ -453,8 +453,8 @@ Partial Module Module17
                     Print(3, "0" & "|")
                 End If
                 Print(3, "S" & "|")
-                Print(3, (Format(cdt1, "DDMMYYYY") & "|"))
-                PrintLine(3, Format(cdt2, "DDMMYYYY"))
+                Print(3, (Format(cdt1, "ddMMyyyy") & "|"))
+                PrintLine(3, Format(cdt2, "ddMMyyyy"))
                 rssale.MoveNext()
             Loop
         End If
@@ -464,7 +464,7 @@ Partial Module Module17
 
         ' Customer, date and number come from the sale whose invno equals the return's creditno,
         ' and the period filter uses that sale's date, not a return date.
-        rssaleret = db.OpenRecordset("Select sale.pcode As Custcode,sale.invdate As Invdate,sale.invno As Invno,product.pack1,product.pack2,product.pname As Product, salesreturndetail.pno1 As pno1,salesreturndetail.batchno As batchno,salesreturndetail.quantity As Qty,salesreturndetail.quantityfree As Free,salesreturndetail.discountper As Dis,salesreturndetail.Rate1 As Rate,salesreturndetail.taxtype As taxper,salesreturndetail.expdate,salesreturndetail.Status from (((salesreturndetail left join sale On salesreturndetail.creditno=sale.invno)left join product On salesreturndetail.pno1 = product.pno1) ) where sale.invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "# order by sale.invdate,sale.invno", RecordsetTypeEnum.dbOpenDynaset)
+        rssaleret = db.OpenRecordset("Select sale.pcode As Custcode,sale.invdate As Invdate,sale.invno As Invno,product.pack1,product.pack2,product.pname As Product, salesreturndetail.pno1 As pno1,salesreturndetail.batchno As batchno,salesreturndetail.quantity As Qty,salesreturndetail.quantityfree As Free,salesreturndetail.discountper As Dis,salesreturndetail.Rate1 As Rate,salesreturndetail.taxtype As taxper,salesreturndetail.expdate,salesreturndetail.Status from (((salesreturndetail left join sale On salesreturndetail.creditno=sale.invno)left join product On salesreturndetail.pno1 = product.pno1) ) where sale.invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "# order by sale.invdate,sale.invno", RecordsetTypeEnum.dbOpenDynaset)
         accr = rssaleret.RecordCount
 
         If accr > 0 Then
@@ -492,7 +492,7 @@ Partial Module Module17
                     End If
                     Print(3, LTrim(Str(rssaleret.Fields("pack1").Value)) & "X" & LTrim(Str(rssaleret.Fields("pack2").Value)) & "|")
                     If rssaleret.Fields("invdate").Value <> "" Then
-                        Print(3, Format(rssaleret.Fields("invdate").Value, "DDMMYYYY") & "|")
+                        Print(3, Format(rssaleret.Fields("invdate").Value, "ddMMyyyy") & "|")
                     Else
                         Print(3, "0" & "|")
                     End If
@@ -509,7 +509,7 @@ Partial Module Module17
                     End If
 
                     If rssaleret.Fields("expdate").Value <> "" Then
-                        Print(3, Format(rssaleret.Fields("expdate").Value, "MMYYYY") & "|")
+                        Print(3, Format(rssaleret.Fields("expdate").Value, "MMyyyy") & "|")
                     Else
                         Print(3, "0" & "|")
                     End If
@@ -545,8 +545,8 @@ Partial Module Module17
                     Else
                         Print(3, "E" & "|")
                     End If
-                    Print(3, (Format(cdt1, "DDMMYYYY") & "|"))
-                    PrintLine(3, Format(cdt2, "DDMMYYYY"))
+                    Print(3, (Format(cdt1, "ddMMyyyy") & "|"))
+                    PrintLine(3, Format(cdt2, "ddMMyyyy"))
                 End If
                 rssaleret.MoveNext()
             Loop
@@ -556,7 +556,7 @@ Partial Module Module17
         rssaleret = Nothing
         accr = 0
         ' Credit notes are filtered and ordered on their own credit date and number.
-        rscredit = db.OpenRecordset("Select credit.pcode As Custcode,credit.creditdate As Invdate,credit.creditno As Invno,product.pack1,product.pack2,product.pname As Product, creditdetail.pno1 As pno1,creditdetail.batchno As batchno,creditdetail.quantity As Qty,creditdetail.quantityfree As Free,creditdetail.discountper As Dis,creditdetail.Rate1 As Rate,creditdetail.taxtype As taxper,creditdetail.expdate,creditdetail.Status from (((creditdetail left join credit On creditdetail.creditno=credit.creditno)left join product On creditdetail.pno1 = product.pno1) ) where credit.creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "# order by credit.creditdate,credit.creditno", RecordsetTypeEnum.dbOpenDynaset)
+        rscredit = db.OpenRecordset("Select credit.pcode As Custcode,credit.creditdate As Invdate,credit.creditno As Invno,product.pack1,product.pack2,product.pname As Product, creditdetail.pno1 As pno1,creditdetail.batchno As batchno,creditdetail.quantity As Qty,creditdetail.quantityfree As Free,creditdetail.discountper As Dis,creditdetail.Rate1 As Rate,creditdetail.taxtype As taxper,creditdetail.expdate,creditdetail.Status from (((creditdetail left join credit On creditdetail.creditno=credit.creditno)left join product On creditdetail.pno1 = product.pno1) ) where credit.creditdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "# order by credit.creditdate,credit.creditno", RecordsetTypeEnum.dbOpenDynaset)
         accr = rscredit.RecordCount
 
         If accr > 0 Then
@@ -582,7 +582,7 @@ Partial Module Module17
                     End If
                     Print(3, LTrim(Str(rscredit.Fields("pack1").Value)) & "X" & LTrim(Str(rscredit.Fields("pack2").Value)) & "|")
                     If rscredit.Fields("invdate").Value <> "" Then
-                        Print(3, Format(rscredit.Fields("invdate").Value, "DDMMYYYY") & "|")
+                        Print(3, Format(rscredit.Fields("invdate").Value, "ddMMyyyy") & "|")
                     Else
                         Print(3, "0" & "|")
                     End If
@@ -597,7 +597,7 @@ Partial Module Module17
                         Print(3, "0" & "|")
                     End If
                     If rscredit.Fields("expdate").Value <> "" Then
-                        Print(3, Format(rscredit.Fields("expdate").Value, "MMYYYY") & "|")
+                        Print(3, Format(rscredit.Fields("expdate").Value, "MMyyyy") & "|")
                     Else
                         Print(3, "0" & "|")
                     End If
@@ -630,8 +630,8 @@ Partial Module Module17
                     Else
                         Print(3, "E" & "|")
                     End If
-                    Print(3, (Format(cdt1, "DDMMYYYY") & "|"))
-                    PrintLine(3, Format(cdt2, "DDMMYYYY"))
+                    Print(3, (Format(cdt1, "ddMMyyyy") & "|"))
+                    PrintLine(3, Format(cdt2, "ddMMyyyy"))
                 End If
                 rscredit.MoveNext()
             Loop
@@ -641,7 +641,7 @@ Partial Module Module17
         accr = 0
         ' Purchase details join their header on sno. Cust_Code here carries the purchase header's
         ' party code.
-        rspur = db.OpenRecordset("Select purchase.pcode As Custcode,purchase.invdate As Invdate,purchase.invno As Invno,product.pack1,product.pack2,product.pname As Product, purchasedetail.pno1 As pno1,purchasedetail.batchno As batchno,purchasedetail.qtybilled As Qty,purchasedetail.qtyfree As Free,purchasedetail.discountper As Dis,purchasedetail.Purchaserate As Rate,purchasedetail.taxper As taxper,purchasedetail.expdate from (((purchasedetail left join purchase On purchasedetail.sno=purchase.sno)left join product On purchasedetail.pno1 = product.pno1) ) where purchase.invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "# order by purchase.invdate,purchase.invno", RecordsetTypeEnum.dbOpenDynaset)
+        rspur = db.OpenRecordset("Select purchase.pcode As Custcode,purchase.invdate As Invdate,purchase.invno As Invno,product.pack1,product.pack2,product.pname As Product, purchasedetail.pno1 As pno1,purchasedetail.batchno As batchno,purchasedetail.qtybilled As Qty,purchasedetail.qtyfree As Free,purchasedetail.discountper As Dis,purchasedetail.Purchaserate As Rate,purchasedetail.taxper As taxper,purchasedetail.expdate from (((purchasedetail left join purchase On purchasedetail.sno=purchase.sno)left join product On purchasedetail.pno1 = product.pno1) ) where purchase.invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "# order by purchase.invdate,purchase.invno", RecordsetTypeEnum.dbOpenDynaset)
         '#mm-dd-yyyy#
         accr = rspur.RecordCount
 
@@ -666,7 +666,7 @@ Partial Module Module17
                 End If
                 Print(3, LTrim(Str(rspur.Fields("pack1").Value)) & "X" & LTrim(Str(rspur.Fields("pack2").Value)) & "|")
                 If rspur.Fields("invdate").Value <> "" Then
-                    Print(3, Format(rspur.Fields("invdate").Value, "DDMMYYYY") & "|")
+                    Print(3, Format(rspur.Fields("invdate").Value, "ddMMyyyy") & "|")
                 Else
                     Print(3, "0" & "|")
                 End If
@@ -681,7 +681,7 @@ Partial Module Module17
                     Print(3, "0" & "|")
                 End If
                 If rspur.Fields("expdate").Value <> "" Then
-                    Print(3, Format(rspur.Fields("expdate").Value, "MMYYYY") & "|")
+                    Print(3, Format(rspur.Fields("expdate").Value, "MMyyyy") & "|")
                 Else
                     Print(3, "0" & "|")
                 End If
@@ -709,8 +709,8 @@ Partial Module Module17
                     Print(3, "0" & "|")
                 End If
                 Print(3, "P" & "|")
-                Print(3, (Format(cdt1, "DDMMYYYY") & "|"))
-                PrintLine(3, Format(cdt2, "DDMMYYYY"))
+                Print(3, (Format(cdt1, "ddMMyyyy") & "|"))
+                PrintLine(3, Format(cdt2, "ddMMyyyy"))
                 rspur.MoveNext()
             Loop
         End If
@@ -719,7 +719,7 @@ Partial Module Module17
         accr = 0
         ' Supplier returns come from the debit tables and use the debit note's own date and
         ' number.
-        rscreditret = db.OpenRecordset("Select debit.pcode As Custcode,debit.creditdate As Invdate,debit.creditno As Invno,product.pack1,product.pack2,product.pname As Product, debitdetail.pno1 As pno1,debitdetail.batchno As batchno,debitdetail.quantity As Qty,debitdetail.quantityfree As Free,debitdetail.discountper As Dis,debitdetail.Rate1 As Rate,debitdetail.taxtype As taxper,debitdetail.expdate,debitdetail.Status from (((debitdetail left join debit On debitdetail.creditno=debit.creditno)left join product On debitdetail.pno1 = product.pno1) ) where debit.creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "# order by debit.creditdate,debit.creditno", RecordsetTypeEnum.dbOpenDynaset)
+        rscreditret = db.OpenRecordset("Select debit.pcode As Custcode,debit.creditdate As Invdate,debit.creditno As Invno,product.pack1,product.pack2,product.pname As Product, debitdetail.pno1 As pno1,debitdetail.batchno As batchno,debitdetail.quantity As Qty,debitdetail.quantityfree As Free,debitdetail.discountper As Dis,debitdetail.Rate1 As Rate,debitdetail.taxtype As taxper,debitdetail.expdate,debitdetail.Status from (((debitdetail left join debit On debitdetail.creditno=debit.creditno)left join product On debitdetail.pno1 = product.pno1) ) where debit.creditdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "# order by debit.creditdate,debit.creditno", RecordsetTypeEnum.dbOpenDynaset)
         accr = rscreditret.RecordCount
 
         If accr > 0 Then
@@ -745,7 +745,7 @@ Partial Module Module17
 
                     Print(3, LTrim(Str(rscreditret.Fields("pack1").Value)) & "X" & LTrim(Str(rscreditret.Fields("pack2").Value)) & "|")
                     If rscreditret.Fields("invdate").Value <> "" Then
-                        Print(3, Format(rscreditret.Fields("invdate").Value, "DDMMYYYY") & "|")
+                        Print(3, Format(rscreditret.Fields("invdate").Value, "ddMMyyyy") & "|")
                     Else
                         Print(3, "0" & "|")
                     End If
@@ -760,7 +760,7 @@ Partial Module Module17
                         Print(3, "0" & "|")
                     End If
                     If rscreditret.Fields("expdate").Value <> "" Then
-                        Print(3, Format(rscreditret.Fields("expdate").Value, "MMYYYY") & "|")
+                        Print(3, Format(rscreditret.Fields("expdate").Value, "MMyyyy") & "|")
                     Else
                         Print(3, "0" & "|")
                     End If
@@ -797,8 +797,8 @@ Partial Module Module17
                     Else
                         Print(3, "O" & "|")
                     End If
-                    Print(3, (Format(cdt1, "DDMMYYYY") & "|"))
-                    PrintLine(3, Format(cdt2, "DDMMYYYY"))
+                    Print(3, (Format(cdt1, "ddMMyyyy") & "|"))
+                    PrintLine(3, Format(cdt2, "ddMMyyyy"))
                 End If
                 rscreditret.MoveNext()
             Loop
@@ -808,7 +808,7 @@ Partial Module Module17
         accr = 0
         ' Each purchase return joins the purchase whose sno equals its creditno, so date, number
         ' and party come from that purchase and the period filter uses the purchase date.
-        rspurret = db.OpenRecordset("select purchase.pcode as Custcode,purchase.invdate as Invdate,purchase.invno as Invno,product.pack1,product.pack2,product.pname as Product,purreturndetail.pno1 as pno1,purreturndetail.batchno as batchno,purreturndetail.quantity as Qty,purreturndetail.quantityfree as Free,purreturndetail.discountper as Dis,purreturndetail.Rate1 as Rate,purreturndetail.taxtype as taxper,purreturndetail.expdate,purreturndetail.Status from (((purreturndetail left join purchase on purreturndetail.creditno=purchase.sno)left join product on purreturndetail.pno1 = product.pno1) ) where purchase.invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "# order by purchase.invdate,purchase.invno", RecordsetTypeEnum.dbOpenDynaset)
+        rspurret = db.OpenRecordset("select purchase.pcode as Custcode,purchase.invdate as Invdate,purchase.invno as Invno,product.pack1,product.pack2,product.pname as Product,purreturndetail.pno1 as pno1,purreturndetail.batchno as batchno,purreturndetail.quantity as Qty,purreturndetail.quantityfree as Free,purreturndetail.discountper as Dis,purreturndetail.Rate1 as Rate,purreturndetail.taxtype as taxper,purreturndetail.expdate,purreturndetail.Status from (((purreturndetail left join purchase on purreturndetail.creditno=purchase.sno)left join product on purreturndetail.pno1 = product.pno1) ) where purchase.invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "# order by purchase.invdate,purchase.invno", RecordsetTypeEnum.dbOpenDynaset)
         accr = rspurret.RecordCount
 
         If accr > 0 Then
@@ -835,7 +835,7 @@ Partial Module Module17
 
                     Print(3, LTrim(Str(rspurret.Fields("pack1").Value)) & "X" & LTrim(Str(rspurret.Fields("pack2").Value)) & "|")
                     If rspurret.Fields("invdate").Value <> "" Then
-                        Print(3, Format(rspurret.Fields("invdate").Value, "DDMMYYYY") & "|")
+                        Print(3, Format(rspurret.Fields("invdate").Value, "ddMMyyyy") & "|")
                     Else
                         Print(3, "0" & "|")
                     End If
@@ -850,7 +850,7 @@ Partial Module Module17
                         Print(3, "0" & "|")
                     End If
                     If rspurret.Fields("expdate").Value <> "" Then
-                        Print(3, Format(rspurret.Fields("expdate").Value, "MMYYYY") & "|")
+                        Print(3, Format(rspurret.Fields("expdate").Value, "MMyyyy") & "|")
                     Else
                         Print(3, "0" & "|")
                     End If
@@ -883,8 +883,8 @@ Partial Module Module17
                     Else
                         Print(3, "O" & "|")
                     End If
-                    Print(3, (Format(cdt1, "DDMMYYYY") & "|"))
-                    PrintLine(3, Format(cdt2, "DDMMYYYY"))
+                    Print(3, (Format(cdt1, "ddMMyyyy") & "|"))
+                    PrintLine(3, Format(cdt2, "ddMMyyyy"))
                 End If
                 rspurret.MoveNext()
             Loop
@@ -911,12 +911,14 @@ Partial Module Module17
         yr = "R" & Format(Microsoft.VisualBasic.Day(cdt1), "00") & Format(Microsoft.VisualBasic.Day(cdt2), "00") & Format(Month(cdt1), "00") & Right(LTrim(Str(Year(cdt1))), 1)
         ' The rar program is started from WArea. The ? in the mask matches exactly one character,
         ' so it picks up today's C, P and T files.
-        Backup = WArea & ("\rar a -y-std-av " + yr + "  " + WArea + "\?" + Format(Today, "DDMMYY") + "1" + ".Txt")
-        ' Shell returns the new process ID without waiting for it to finish.
-        Pp = Shell(Backup, AppWinStyle.Hide)
+        Backup = "a -y-std-av " + yr + "  " + WArea + "\?" + Format(Today, "ddMMyy") + "1" + ".Txt"
+        ' rar is waited for, and only an exit code of zero counts as a written archive.
+        Pp = -1
+        Dim rar As System.Diagnostics.Process = System.Diagnostics.Process.Start(WArea & "\rar", Backup)
+        rar.WaitForExit()
+        Pp = rar.ExitCode
 
-        ' A non-zero ID only shows that rar started, not that the archive was written.
-        If Pp <> 0 Then
+        If Pp = 0 Then
             MsgBox("!! Back Up Completed !!")
         Else
             MsgBox("!! Back Up Not Completed !!")

@@ -138,13 +138,12 @@ Partial Module Module17
         rsSaleTemp1.Fields("acode").Value = ack
         rsSaleTemp1.Update()
         ' Only products that were sold in the period and belong to a chosen company are exported.
-        ' The Mid calls turn a dd/mm/yyyy date into a Jet month-day-year literal, for example
-        ' 05/03/2007 to #03-05-2007#. This depends on cdt1 and cdt2 rendering with two-digit day
-        ' and month.
-        rsSaleDetailSale = db.OpenRecordset("select product.* from " & FILE & ".product where ((pno1 in (select saledetail.pno1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#))) and (company in (select dinteger from " & FILE & ".temp)))", DAO.RecordsetTypeEnum.dbOpenDynaset)
+        ' cdt1 and cdt2 are written as Jet month-day-year literals, for example 05/03/2007 as
+        ' #03-05-2007#.
+        rsSaleDetailSale = db.OpenRecordset("select product.* from " & FILE & ".product where ((pno1 in (select saledetail.pno1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#))) and (company in (select dinteger from " & FILE & ".temp)))", DAO.RecordsetTypeEnum.dbOpenDynaset)
 
-        rsSaleDetailSale1 = db.OpenRecordset("select saledetail.* from " & FILE & ".saledetail where ((invno in (select sale.invno from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#)) and (pno1 in (select pno1 from " & FILE & ".product where company in (select dinteger from " & FILE & ".temp))))", DAO.RecordsetTypeEnum.dbOpenDynaset)
-        rsPurChaseDet = db.OpenRecordset("select creditdetail.* from " & FILE & ".creditdetail where ((creditno in (select credit.creditno from " & FILE & ".credit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#)) and (pno1 in (select pno1 from " & FILE & ".product where company in (select dinteger from " & FILE & ".temp))))", DAO.RecordsetTypeEnum.dbOpenDynaset)
+        rsSaleDetailSale1 = db.OpenRecordset("select saledetail.* from " & FILE & ".saledetail where ((invno in (select sale.invno from " & FILE & ".sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#)) and (pno1 in (select pno1 from " & FILE & ".product where company in (select dinteger from " & FILE & ".temp))))", DAO.RecordsetTypeEnum.dbOpenDynaset)
+        rsPurChaseDet = db.OpenRecordset("select creditdetail.* from " & FILE & ".creditdetail where ((creditno in (select credit.creditno from " & FILE & ".credit where creditdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#)) and (pno1 in (select pno1 from " & FILE & ".product where company in (select dinteger from " & FILE & ".temp))))", DAO.RecordsetTypeEnum.dbOpenDynaset)
         If rsSaleDetailSale.RecordCount > 0 Then rsSaleDetailSale.MoveFirst()
         If rsSaleDetailSale1.RecordCount > 0 Then rsSaleDetailSale1.MoveFirst()
         Wait.ProgressBar1.Maximum = rsSaleDetailSale.RecordCount + 1
@@ -166,7 +165,7 @@ Partial Module Module17
             rstemp1.Fields("pack_size").Value = LTrim(Str(rsSaleDetailSale.Fields("pack1").Value)) & "x" & LTrim(Str(rsSaleDetailSale.Fields("pack2").Value))
 
             rstemp1.Fields("trans_date").Value = Format(cdt2, "dd/MM/yy")
-            rsSratSel = db.OpenRecordset("select sum(quantity) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
+            rsSratSel = db.OpenRecordset("select sum(quantity) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
             If IsDBNull(rsSratSel.Fields("qt1").Value) = False Then
                 sqty1 = rsSratSel.Fields("qt1").Value
             Else
@@ -175,7 +174,7 @@ Partial Module Module17
             rstemp1.Fields("sale_Qty").Value = sqty1
 
 
-            rsSratSel = db.OpenRecordset("select sum(freequantity) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
+            rsSratSel = db.OpenRecordset("select sum(freequantity) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
             If IsDBNull(rsSratSel.Fields("qt1").Value) = False Then
                 anstemp = rsSratSel.Fields("qt1").Value
             Else
@@ -184,7 +183,7 @@ Partial Module Module17
 
             rstemp1.Fields("bon_qty").Value = anstemp
 
-            rsSratSel = db.OpenRecordset("select max(discountper) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
+            rsSratSel = db.OpenRecordset("select max(discountper) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
             If IsDBNull(rsSratSel.Fields("qt1").Value) = False Then
                 Dis_perc = rsSratSel.Fields("qt1").Value
             Else
@@ -193,7 +192,7 @@ Partial Module Module17
 
             rstemp1.Fields("Dis_perc").Value = Dis_perc
 
-            rsSratSel = db.OpenRecordset("select max(discount) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
+            rsSratSel = db.OpenRecordset("select max(discount) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
             If IsDBNull(rsSratSel.Fields("qt1").Value) = False Then
                 Dis_Amt = rsSratSel.Fields("qt1").Value
             Else
@@ -201,7 +200,7 @@ Partial Module Module17
             End If
 
             rstemp1.Fields("Dis_Amt").Value = Dis_Amt
-            rsSratSel = db.OpenRecordset("select max(rate) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
+            rsSratSel = db.OpenRecordset("select max(rate) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
             If IsDBNull(rsSratSel.Fields("qt1").Value) = False Then
                 sprate = rsSratSel.Fields("qt1").Value
             Else
@@ -212,13 +211,13 @@ Partial Module Module17
 
             ' Only the first distinct tax plan is used. Its percent is looked up through
             ' Mytable70's taxplan1 index.
-            rsSratSel = db.OpenRecordset("select distinct taxper from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
+            rsSratSel = db.OpenRecordset("select distinct taxper from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
             TaxPer = rsSratSel.Fields("taxper").Value
             Mytable70.Seek("=", TaxPer)
             rstemp1.Fields("Stax_perc").Value = Mytable70.Fields("percent").Value
             ' STaxpct holds a quantity here: credit-note units plus sales-return units, free units
             ' included.
-            rsSratSel = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".creditdetail where creditno in (select credit.creditno from " & FILE & ".credit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
+            rsSratSel = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".creditdetail where creditno in (select credit.creditno from " & FILE & ".credit where creditdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
             If IsDBNull(rsSratSel.Fields("qt1").Value) = False Then
                 STaxpct = rsSratSel.Fields("qt1").Value
             Else
@@ -227,19 +226,19 @@ Partial Module Module17
 
             ' Sales-return lines are matched by creditno against the invoice numbers of sales in
             ' the period.
-            rsSratSel = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".salesreturndetail where creditno in (select sale.invno from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
+            rsSratSel = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".salesreturndetail where creditno in (select sale.invno from " & FILE & ".sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
             If IsDBNull(rsSratSel.Fields("qt1").Value) = False Then
                 STaxpct = STaxpct + rsSratSel.Fields("qt1").Value
             End If
             rstemp1.Fields("sret_qty").Value = STaxpct
 
-            rsSratSel = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".debitdetail where creditno in (select debit.creditno from " & FILE & ".debit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
+            rsSratSel = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".debitdetail where creditno in (select debit.creditno from " & FILE & ".debit where creditdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
             If IsDBNull(rsSratSel.Fields("qt1").Value) = False Then
                 sfqtyop = rsSratSel.Fields("qt1").Value
             Else
                 sfqtyop = 0
             End If
-            rsSratSel = db.OpenRecordset("select sum(qtybilled+qtyfree) as qt1 from " & FILE & ".purchasedetail where sno in (select purchase.sno from " & FILE & ".purchase where sdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
+            rsSratSel = db.OpenRecordset("select sum(qtybilled+qtyfree) as qt1 from " & FILE & ".purchasedetail where sno in (select purchase.sno from " & FILE & ".purchase where sdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
             If IsDBNull(rsSratSel.Fields("qt1").Value) = False Then
                 compayqty = rsSratSel.Fields("qt1").Value
             Else
@@ -248,7 +247,7 @@ Partial Module Module17
 
             ' The opening figures count only documents dated before cdt1. The day cdt1 itself
             ' falls in the period totals.
-            rsSratSel = db.OpenRecordset("select sum(qtybilled+qtyfree) as qt1 from " & FILE & ".purchasedetail where sno in (select purchase.sno from " & FILE & ".purchase where sdate <#" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
+            rsSratSel = db.OpenRecordset("select sum(qtybilled+qtyfree) as qt1 from " & FILE & ".purchasedetail where sno in (select purchase.sno from " & FILE & ".purchase where sdate <#" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
             If IsDBNull(rsSratSel.Fields("qt1").Value) = False Then
                 anstemp7 = rsSratSel.Fields("qt1").Value
             Else
@@ -256,32 +255,32 @@ Partial Module Module17
             End If
 
 
-            rsSratSel = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".debitdetail where creditno in (select debit.creditno from " & FILE & ".debit where creditdate <#" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
+            rsSratSel = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".debitdetail where creditno in (select debit.creditno from " & FILE & ".debit where creditdate <#" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
             If IsDBNull(rsSratSel.Fields("qt1").Value) = False Then
                 anstemp6 = rsSratSel.Fields("qt1").Value
             Else
                 anstemp6 = 0
             End If
 
-            rsSratSel = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".creditdetail where creditno in (select credit.creditno from " & FILE & ".credit where creditdate <#" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
+            rsSratSel = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".creditdetail where creditno in (select credit.creditno from " & FILE & ".credit where creditdate <#" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
             If IsDBNull(rsSratSel.Fields("qt1").Value) = False Then
                 anstemp4 = rsSratSel.Fields("qt1").Value
             Else
                 anstemp4 = 0
             End If
 
-            rsSratSel = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".salesreturndetail where creditno in (select sale.invno from " & FILE & ".sale where invdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
+            rsSratSel = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".salesreturndetail where creditno in (select sale.invno from " & FILE & ".sale where invdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
             If IsDBNull(rsSratSel.Fields("qt1").Value) = False Then
                 anstemp4 = anstemp4 + rsSratSel.Fields("qt1").Value
             End If
 
-            rsSratSel = db.OpenRecordset("select sum(quantity) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
+            rsSratSel = db.OpenRecordset("select sum(quantity) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
             If IsDBNull(rsSratSel.Fields("qt1").Value) = False Then
                 sqtyop = rsSratSel.Fields("qt1").Value
             Else
                 sqtyop = 0
             End If
-            rsSratSel = db.OpenRecordset("select sum(freequantity) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
+            rsSratSel = db.OpenRecordset("select sum(freequantity) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) and pno1 = " & LTrim(Str(itemname)), DAO.RecordsetTypeEnum.dbOpenDynaset)
             If IsDBNull(rsSratSel.Fields("qt1").Value) = False Then
                 bqy = rsSratSel.Fields("qt1").Value
             Else

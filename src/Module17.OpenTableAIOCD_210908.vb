@@ -181,22 +181,21 @@ Partial Module Module17
 
         tdf3.Update()
 
-        ' Mid rearranges the dd/mm/yyyy text of each date into the month-first order that Jet date
-        ' literals use. For example, 05/04/2008 becomes #04-05-2008#. This works only if dates
-        ' convert to text as two-digit day and month followed by a four-digit year.
+        ' Each date is written in the month-first order that Jet date literals use. For example,
+        ' 05/04/2008 becomes #04-05-2008#.
         tdf4 = db.OpenRecordset(("select product.* from " & FILE & ".product where ((pno1 in (select saledetail.pno1 from " & FILE & _
-                                 ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#))) and (company in (select dinteger from " & FILE & ".temp)))"))
+                                 ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#))) and (company in (select dinteger from " & FILE & ".temp)))"))
 
         ' Only products that have a sale in the period and belong to a selected manufacturer get a
         ' row. Stock held only through purchases or returns is not exported.
         tdf5 = db.OpenRecordset(("select saledetail.* from " & FILE & ".saledetail where ((invno in (select sale.invno from " & FILE & _
-                                 ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & _
-                                  "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#)) and (pno1 in (select pno1 from " & FILE & _
+                                 ".sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & _
+                                  "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#)) and (pno1 in (select pno1 from " & FILE & _
                                   ".product where company in (select dinteger from " & FILE & ".temp))))"))
 
         tdf6 = db.OpenRecordset(("select creditdetail.* from " & FILE & ".creditdetail where ((creditno in (select credit.creditno from " & FILE & _
-                                 ".credit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & _
-                                 "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#)) and (pno1 in (select pno1 from " & FILE & _
+                                 ".credit where creditdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & _
+                                 "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#)) and (pno1 in (select pno1 from " & FILE & _
                                  ".product where company in (select dinteger from " & FILE & ".temp))))"))
 
         If tdf4.RecordCount > 0 Then tdf4.MoveFirst()
@@ -231,8 +230,8 @@ Partial Module Module17
             tdf2.Fields("pack_size").Value = LTrim(Str(tdf4.Fields("pack1").Value)) + "x" + LTrim(Str(tdf4.Fields("pack2").Value))
 
             tdf17 = db.OpenRecordset(("select sum(quantity) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & _
-                            ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & _
-                              "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(pk)) & "" _
+                            ".sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & _
+                              "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) and pno1 = " & LTrim(Str(pk)) & "" _
                             ), , )
             ' A sum over no rows returns Null, which is stored as 0.
             If Not IsDBNull(tdf17.Fields("qt1").Value) Then
@@ -243,8 +242,8 @@ Partial Module Module17
             tdf2.Fields("sale_Qty").Value = val1
 
             tdf17 = db.OpenRecordset(("select sum(freequantity) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & _
-                           ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & _
-                             "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(pk)) & "" _
+                           ".sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & _
+                             "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) and pno1 = " & LTrim(Str(pk)) & "" _
                            ), , )
             If Not IsDBNull(tdf17.Fields("qt1").Value) Then
                 val2 = tdf17.Fields("qt1").Value
@@ -256,8 +255,8 @@ Partial Module Module17
             ' Discount percent, discount amount and rate are each the maximum over the period, not
             ' an average.
             tdf17 = db.OpenRecordset(("select max(discountper) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & _
-                         ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & _
-                           "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(pk)) & "" _
+                         ".sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & _
+                           "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) and pno1 = " & LTrim(Str(pk)) & "" _
                          ), , )
             If Not IsDBNull(tdf17.Fields("qt1").Value) Then
                 val3 = tdf17.Fields("qt1").Value
@@ -267,8 +266,8 @@ Partial Module Module17
             tdf2.Fields("Dis_perc").Value = val3
 
             tdf17 = db.OpenRecordset(("select max(discount) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & _
-                         ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & _
-                           "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(pk)) & "" _
+                         ".sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & _
+                           "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) and pno1 = " & LTrim(Str(pk)) & "" _
                          ), , )
             If Not IsDBNull(tdf17.Fields("qt1").Value) Then
                 val4 = tdf17.Fields("qt1").Value
@@ -278,8 +277,8 @@ Partial Module Module17
             tdf2.Fields("Dis_Amt").Value = val4
 
             tdf17 = db.OpenRecordset(("select max(rate) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & _
-                         ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & _
-                           "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(pk)) & "" _
+                         ".sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & _
+                           "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) and pno1 = " & LTrim(Str(pk)) & "" _
                          ), , )
             If Not IsDBNull(tdf17.Fields("qt1").Value) Then
                 val5 = tdf17.Fields("qt1").Value
@@ -289,8 +288,8 @@ Partial Module Module17
             tdf2.Fields("Spr_ptr").Value = val5
 
             tdf17 = db.OpenRecordset(("select distinct taxper from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & _
-                       ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & _
-                         "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(pk)) & "" _
+                       ".sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & _
+                         "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) and pno1 = " & LTrim(Str(pk)) & "" _
                        ), , )
             ' Only the first distinct tax code found for the product is looked up in the tax plan.
             ' Any other codes are ignored.
@@ -299,8 +298,8 @@ Partial Module Module17
             tdf2.Fields("Stax_perc").Value = Mytable70.Fields("percent").Value
 
             tdf17 = db.OpenRecordset(("select sum(quantity+quantityfree) as qt1 from " & FILE & ".creditdetail where creditno in (select credit.creditno from " & FILE & _
-                         ".credit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & _
-                           "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(pk)) & "" _
+                         ".credit where creditdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & _
+                           "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) and pno1 = " & LTrim(Str(pk)) & "" _
                          ), , )
             If Not IsDBNull(tdf17.Fields("qt1").Value) Then
                 val14 = tdf17.Fields("qt1").Value
@@ -311,8 +310,8 @@ Partial Module Module17
             ' Sales returns are matched by creditno against sale invoice numbers dated in the
             ' period. Their quantities are added to the credit-note total.
             tdf17 = db.OpenRecordset(("select sum(quantity+quantityfree) as qt1 from " & FILE & ".salesreturndetail where creditno in (select sale.invno from " & FILE & _
-                         ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & _
-                           "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(pk)) & "" _
+                         ".sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & _
+                           "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) and pno1 = " & LTrim(Str(pk)) & "" _
                          ), , )
             If Not IsDBNull(tdf17.Fields("qt1").Value) Then
                 val14 = val14 + tdf17.Fields("qt1").Value
@@ -322,8 +321,8 @@ Partial Module Module17
 
 
             tdf17 = db.OpenRecordset(("select sum(quantity+quantityfree) as qt1 from " & FILE & ".debitdetail where creditno in (select debit.creditno from " & FILE & _
-                         ".debit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & _
-                           "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(pk)) & "" _
+                         ".debit where creditdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & _
+                           "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) and pno1 = " & LTrim(Str(pk)) & "" _
                          ), , )
             If Not IsDBNull(tdf17.Fields("qt1").Value) Then
                 val21 = tdf17.Fields("qt1").Value
@@ -333,8 +332,8 @@ Partial Module Module17
 
 
             tdf17 = db.OpenRecordset(("select sum(qtybilled+qtyfree) as qt1 from " & FILE & ".purchasedetail where sno in (select purchase.sno from " & FILE & _
-                         ".purchase where sdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & _
-                           "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(pk)) & "" _
+                         ".purchase where sdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & _
+                           "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) and pno1 = " & LTrim(Str(pk)) & "" _
                          ), , )
             If Not IsDBNull(tdf17.Fields("qt1").Value) Then
                 val28 = tdf17.Fields("qt1").Value
@@ -343,7 +342,7 @@ Partial Module Module17
             End If
 
             tdf17 = db.OpenRecordset(("select sum(qtybilled+qtyfree) as qt1 from " & FILE & ".purchasedetail where sno in (select purchase.sno from " & FILE & _
-                         ".purchase where sdate <#" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(pk)) & "" _
+                         ".purchase where sdate <#" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(pk)) & "" _
                          ), , )
             If Not IsDBNull(tdf17.Fields("qt1").Value) Then
                 val30 = tdf17.Fields("qt1").Value
@@ -352,7 +351,7 @@ Partial Module Module17
             End If
 
             tdf17 = db.OpenRecordset(("select sum(quantity+quantityfree) as qt1 from " & FILE & ".debitdetail where creditno in (select debit.creditno from " & FILE & _
-                         ".debit where creditdate <#" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) and pno1 = " & LTrim(Str(pk)) & "" _
+                         ".debit where creditdate <#" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) and pno1 = " & LTrim(Str(pk)) & "" _
                          ), , )
 
             If Not IsDBNull(tdf17.Fields("qt1").Value) Then
@@ -363,7 +362,7 @@ Partial Module Module17
 
 
             tdf17 = db.OpenRecordset(("select sum(quantity+quantityfree) as qt1 from " & FILE & ".creditdetail where creditno in (select credit.creditno from " & FILE & _
-                         ".credit where creditdate <#" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) and pno1 = " & LTrim(Str(pk)) & "" _
+                         ".credit where creditdate <#" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) and pno1 = " & LTrim(Str(pk)) & "" _
                          ), , )
 
             If Not IsDBNull(tdf17.Fields("qt1").Value) Then
@@ -373,7 +372,7 @@ Partial Module Module17
             End If
 
             tdf17 = db.OpenRecordset(("select sum(quantity+quantityfree) as qt1 from " & FILE & ".salesreturndetail where creditno in (select sale.invno from " & FILE & _
-                         ".sale where invdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) and pno1 = " & LTrim(Str(pk)) & "" _
+                         ".sale where invdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) and pno1 = " & LTrim(Str(pk)) & "" _
                          ), , )
 
             If Not IsDBNull(tdf17.Fields("qt1").Value) Then
@@ -381,7 +380,7 @@ Partial Module Module17
             End If
 
             tdf17 = db.OpenRecordset(("select sum(quantity) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & _
-                                ".sale where invdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) and pno1 = " & LTrim(Str(pk)) & "" _
+                                ".sale where invdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) and pno1 = " & LTrim(Str(pk)) & "" _
                               ), , )
 
             If Not IsDBNull(tdf17.Fields("qt1").Value) Then
@@ -391,7 +390,7 @@ Partial Module Module17
             End If
 
             tdf17 = db.OpenRecordset(("select sum(freequantity) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & _
-                             ".sale where invdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) and pno1 = " & LTrim(Str(pk)) & "" _
+                             ".sale where invdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) and pno1 = " & LTrim(Str(pk)) & "" _
                            ), , )
 
             If Not IsDBNull(tdf17.Fields("qt1").Value) Then

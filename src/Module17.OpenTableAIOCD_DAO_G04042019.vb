@@ -281,15 +281,15 @@ Partial Module Module17
             tsale.Fields.Item("acode").Value = mcode
             tsale.Update()
             TableOpen_1 = db.OpenRecordset("select product.* from product where company in (select dinteger from temp)", Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
-            ' Jet reads a #...# literal as month-day-year. The Mid slices expect cdt1 and cdt2 to
-            ' render as dd/MM/yyyy and rebuild them as MM-dd-yyyy: day 25 and month 04 come out as
-            ' 04-25-yyyy. Every date filter below depends on this layout.
+            ' Jet reads a #...# literal as month-day-year, so cdt1 and cdt2 are written as
+            ' MM-dd-yyyy: day 25 and month 04 come out as 04-25-yyyy. Every date filter below uses
+            ' this layout.
             TableOpeningdetail_2 = db.OpenRecordset("select saledetail.* from saledetail where ((invno in (select sale.invno from sale" & _
-        " where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#)) and" & _
+        " where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#)) and" & _
         " (pno1 in (select pno1 from product where company in (select dinteger from temp))))", Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
 
             TableCustDetail = db.OpenRecordset("select creditdetail.* from creditdetail where ((creditno in (select credit.creditno from credit" & _
-                   " where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#)) and" & _
+                   " where creditdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#)) and" & _
                    " (pno1 in (select pno1 from product where company in (select dinteger from temp))))", Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
 
             If TableOpen_1.RecordCount > 0 Then
@@ -328,7 +328,7 @@ Partial Module Module17
 
                 Dim Rs2 As DAO.Recordset
 
-                Rs2 = db.OpenRecordset("select sum(quantity) as qt1 from saledetail where invno in (select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(PCode)), Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
+                Rs2 = db.OpenRecordset("select sum(quantity) as qt1 from saledetail where invno in (select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) and pno1 = " & LTrim(Str(PCode)), Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
                 ' SUM returns NULL when there are no matching rows. A product with no sales still
                 ' gets a row, with zero here.
                 If Not IsDBNull(Rs2.Fields.Item("qt1").Value) Then
@@ -340,7 +340,7 @@ Partial Module Module17
 
                 ' Sale quantity excludes free goods, which go to bon_qty.
                 tablesale.Fields.Item("sale_Qty").Value = x_Qty
-                Rs2 = db.OpenRecordset("Select sum(freequantity) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(PCode)), Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
+                Rs2 = db.OpenRecordset("Select sum(freequantity) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(PCode)), Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
                 If Not IsDBNull(Rs2.Fields.Item("qt1").Value) Then
                     Schemeqty = Rs2.Fields.Item("qt1").Value
                 Else
@@ -350,14 +350,14 @@ Partial Module Module17
 
                 ' Discount percent, discount amount and rate are the highest values in the period,
                 ' not averages.
-                Rs2 = db.OpenRecordset("Select max(discountper) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(PCode)), Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
+                Rs2 = db.OpenRecordset("Select max(discountper) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(PCode)), Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
                 If Not IsDBNull(Rs2.Fields.Item("qt1").Value) Then
                     DiscountPer = Rs2.Fields.Item("qt1").Value
                 Else
                     DiscountPer = 0
                 End If
                 tablesale.Fields.Item("Dis_perc").Value = DiscountPer
-                Rs2 = db.OpenRecordset("Select max(discount) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(PCode)), Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
+                Rs2 = db.OpenRecordset("Select max(discount) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(PCode)), Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
                 If Not IsDBNull(Rs2.Fields.Item("qt1").Value) Then
                     DiscountAmount = Rs2.Fields.Item("qt1").Value
                 Else
@@ -365,7 +365,7 @@ Partial Module Module17
                 End If
                 tablesale.Fields.Item("Dis_Amt").Value = DiscountAmount
 
-                Rs2 = db.OpenRecordset("Select max(rate) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(PCode)), Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
+                Rs2 = db.OpenRecordset("Select max(rate) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(PCode)), Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
                 If Not IsDBNull(Rs2.Fields.Item("qt1").Value) Then
                     SalePharmaRate = Rs2.Fields.Item("qt1").Value
                 Else
@@ -375,13 +375,13 @@ Partial Module Module17
                 tablesale.Fields.Item("Spr_ptr").Value = SalePharmaRate
                 ' Only the first distinct tax rate is used. A product sold at several rates in the
                 ' period is exported with one of them.
-                Rs2 = db.OpenRecordset("Select distinct taxper from saledetail where invno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(PCode)), Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
+                Rs2 = db.OpenRecordset("Select distinct taxper from saledetail where invno In (Select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(PCode)), Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
 
                 itp = Rs2.Fields.Item("taxper").Value
                 Mytable70.Seek("=", itp)
                 tablesale.Fields.Item("Stax_perc").Value = Mytable70.Fields.Item("percent").Value
 
-                Rs2 = db.OpenRecordset("Select sum(quantity+quantityfree) As qt1 from creditdetail where creditno In (Select credit.creditno from credit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(PCode)), Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
+                Rs2 = db.OpenRecordset("Select sum(quantity+quantityfree) As qt1 from creditdetail where creditno In (Select credit.creditno from credit where creditdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(PCode)), Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
                 If Not IsDBNull(Rs2.Fields.Item("qt1").Value) Then
                     SalesReturnQty = Rs2.Fields.Item("qt1").Value
                 Else
@@ -393,21 +393,21 @@ Partial Module Module17
                 ' Returns are the credit notes dated in the range plus salesreturndetail rows
                 ' whose creditno matches a sale invoice in the range. Both sources count free
                 ' quantity.
-                Rs2 = db.OpenRecordset("Select sum(quantity+quantityfree) As qt1 from salesreturndetail where creditno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(PCode)), Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
+                Rs2 = db.OpenRecordset("Select sum(quantity+quantityfree) As qt1 from salesreturndetail where creditno In (Select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(PCode)), Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
 
                 If Not IsDBNull(Rs2.Fields.Item("qt1").Value) Then
                     SalesReturnQty = SalesReturnQty + Rs2.Fields.Item("qt1").Value
                 End If
                 tablesale.Fields.Item("sret_qty").Value = SalesReturnQty
 
-                Rs2 = db.OpenRecordset("Select sum(quantity+quantityfree) As qt1 from debitdetail where creditno In (Select debit.creditno from debit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(PCode)), Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
+                Rs2 = db.OpenRecordset("Select sum(quantity+quantityfree) As qt1 from debitdetail where creditno In (Select debit.creditno from debit where creditdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(PCode)), Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
                 If Not IsDBNull(Rs2.Fields.Item("qt1").Value) Then
                     debitqty = Rs2.Fields.Item("qt1").Value
                 Else
                     debitqty = 0
                 End If
 
-                Rs2 = db.OpenRecordset("Select sum(qtybilled+qtyfree) As qt1 from purchasedetail where sno In (Select purchase.sno from purchase where sdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(PCode)), Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
+                Rs2 = db.OpenRecordset("Select sum(qtybilled+qtyfree) As qt1 from purchasedetail where sno In (Select purchase.sno from purchase where sdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(PCode)), Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
                 If Not IsDBNull(Rs2.Fields.Item("qt1").Value) Then
                     PurchaseQty = Rs2.Fields.Item("qt1").Value
                 Else
@@ -422,7 +422,7 @@ Partial Module Module17
                     OpeningQty = 0
                 End If
 
-                Rs2 = db.OpenRecordset("Select sum(qtybilled+qtyfree) As qt1 from purchasedetail where sno In (Select purchase.sno from  purchase where sdate <#" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(PCode)), Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
+                Rs2 = db.OpenRecordset("Select sum(qtybilled+qtyfree) As qt1 from purchasedetail where sno In (Select purchase.sno from  purchase where sdate <#" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(PCode)), Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
                 If Not IsDBNull(Rs2.Fields.Item("qt1").Value) Then
                     oppurchaseqty = Rs2.Fields.Item("qt1").Value
                 Else
@@ -430,14 +430,14 @@ Partial Module Module17
                 End If
 
 
-                Rs2 = db.OpenRecordset("Select sum(quantity+quantityfree) As qt1 from debitdetail where creditno In (Select debit.creditno from debit where creditdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(PCode)), Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
+                Rs2 = db.OpenRecordset("Select sum(quantity+quantityfree) As qt1 from debitdetail where creditno In (Select debit.creditno from debit where creditdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(PCode)), Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
                 If Not IsDBNull(Rs2.Fields.Item("qt1").Value) Then
                     opdebitqty = Rs2.Fields.Item("qt1").Value
                 Else
                     opdebitqty = 0
                 End If
 
-                Rs2 = db.OpenRecordset("Select sum(quantity+quantityfree) As qt1 from creditdetail where creditno In (Select credit.creditno from credit where creditdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(PCode)), Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
+                Rs2 = db.OpenRecordset("Select sum(quantity+quantityfree) As qt1 from creditdetail where creditno In (Select credit.creditno from credit where creditdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(PCode)), Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
                 If Not IsDBNull(Rs2.Fields.Item("qt1").Value) Then
                     sttlqty = Rs2.Fields.Item("qt1").Value
                 Else
@@ -445,11 +445,11 @@ Partial Module Module17
                 End If
 
 
-                Rs2 = db.OpenRecordset("Select sum(quantity+quantityfree) As qt1 from salesreturndetail where creditno In (Select sale.invno from sale where invdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(PCode)), Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
+                Rs2 = db.OpenRecordset("Select sum(quantity+quantityfree) As qt1 from salesreturndetail where creditno In (Select sale.invno from sale where invdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(PCode)), Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
                 If Not IsDBNull(Rs2.Fields.Item("qt1").Value) Then
                     sttlqty = sttlqty + Rs2.Fields.Item("qt1").Value
                 End If
-                Rs2 = db.OpenRecordset("Select sum(quantity) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(PCode)), Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
+                Rs2 = db.OpenRecordset("Select sum(quantity) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(PCode)), Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
 
                 If Not IsDBNull(Rs2.Fields.Item("qt1").Value) Then
                     sale = Rs2.Fields.Item("qt1").Value
@@ -457,7 +457,7 @@ Partial Module Module17
                     sale = 0
                 End If
 
-                Rs2 = db.OpenRecordset("Select sum(freequantity) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(PCode)), Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
+                Rs2 = db.OpenRecordset("Select sum(freequantity) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(PCode)), Type:=DAO.RecordsetTypeEnum.dbOpenDynaset)
 
 
                 If Not IsDBNull(Rs2.Fields.Item("qt1").Value) Then

@@ -281,8 +281,8 @@ Partial Module Module17
             ' Jet reads #...# literals month first, so each date is cut from its dd/MM/yyyy
             ' text and rebuilt as MM-dd-yyyy. For example, 01/04/2018 becomes #04-01-2018#.
             ' The cut depends on the date converting to text as dd/MM/yyyy.
-            myrs1234 = db.OpenRecordset("Select saledetail.* from " & FILE & ".saledetail where ((invno In (Select sale.invno from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#)) And (pno1 In (Select pno1 from " & FILE & ".product where company In (Select dinteger from " & FILE & ".temp))))", RecordsetTypeEnum.dbOpenDynaset)
-            myrs123 = db.OpenRecordset("Select creditdetail.* from " & FILE & ".creditdetail where ((creditno In (Select credit.creditno from " & FILE & ".credit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#)) And (pno1 In (Select pno1 from " & FILE & ".product where company In (Select dinteger from " & FILE & ".temp))))", RecordsetTypeEnum.dbOpenDynaset)
+            myrs1234 = db.OpenRecordset("Select saledetail.* from " & FILE & ".saledetail where ((invno In (Select sale.invno from " & FILE & ".sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#)) And (pno1 In (Select pno1 from " & FILE & ".product where company In (Select dinteger from " & FILE & ".temp))))", RecordsetTypeEnum.dbOpenDynaset)
+            myrs123 = db.OpenRecordset("Select creditdetail.* from " & FILE & ".creditdetail where ((creditno In (Select credit.creditno from " & FILE & ".credit where creditdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#)) And (pno1 In (Select pno1 from " & FILE & ".product where company In (Select dinteger from " & FILE & ".temp))))", RecordsetTypeEnum.dbOpenDynaset)
             If myrs12.RecordCount > 0 Then
                 myrs12.MoveFirst()
             End If
@@ -314,7 +314,7 @@ Partial Module Module17
                 ' Pack size is written as pack1 x pack2, for example 10 and 15 give "10x15".
                 myrs13.Fields("pack_size").Value = LTrim(Str(myrs12.Fields("pack1").Value)) & "x" & LTrim(Str(myrs12.Fields("pack2").Value))
 
-                rs1 = db.OpenRecordset("Select sum(quantity) As qt1 from " & FILE & ".saledetail where invno In (Select sale.invno from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
+                rs1 = db.OpenRecordset("Select sum(quantity) As qt1 from " & FILE & ".saledetail where invno In (Select sale.invno from " & FILE & ".sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
                 ' A sum over no rows is Null, so a product with no sales in the period exports
                 ' 0.
                 If IsDBNull(rs1.Fields("qt1").Value) = False Then
@@ -323,7 +323,7 @@ Partial Module Module17
                     x = 0
                 End If
                 myrs13.Fields("sale_Qty").Value = x
-                rs1 = db.OpenRecordset("Select sum(freequantity) As qt1 from " & FILE & ".saledetail where invno In (Select sale.invno from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
+                rs1 = db.OpenRecordset("Select sum(freequantity) As qt1 from " & FILE & ".saledetail where invno In (Select sale.invno from " & FILE & ".sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
                 If IsDBNull(rs1.Fields("qt1").Value) = False Then
                     y = rs1.Fields("qt1").Value
                 Else
@@ -333,7 +333,7 @@ Partial Module Module17
 
                 ' Discount percent, discount amount and rate are the highest values on the
                 ' period's sale lines, not averages.
-                rs1 = db.OpenRecordset("Select max(discountper) As qt1 from " & FILE & ".saledetail where invno In (Select sale.invno from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
+                rs1 = db.OpenRecordset("Select max(discountper) As qt1 from " & FILE & ".saledetail where invno In (Select sale.invno from " & FILE & ".sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
                 If IsDBNull(rs1.Fields("qt1").Value) = False Then
                     z = rs1.Fields("qt1").Value
                 Else
@@ -341,7 +341,7 @@ Partial Module Module17
                 End If
                 myrs13.Fields("Dis_perc").Value = z
 
-                rs1 = db.OpenRecordset("Select max(discount) As qt1 from " & FILE & ".saledetail where invno In (Select sale.invno from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
+                rs1 = db.OpenRecordset("Select max(discount) As qt1 from " & FILE & ".saledetail where invno In (Select sale.invno from " & FILE & ".sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
                 If IsDBNull(rs1.Fields("qt1").Value) = False Then
                     k = rs1.Fields("qt1").Value
                 Else
@@ -349,7 +349,7 @@ Partial Module Module17
                 End If
                 myrs13.Fields("Dis_Amt").Value = k
 
-                rs1 = db.OpenRecordset("Select max(rate) As qt1 from " & FILE & ".saledetail where invno In (Select sale.invno from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
+                rs1 = db.OpenRecordset("Select max(rate) As qt1 from " & FILE & ".saledetail where invno In (Select sale.invno from " & FILE & ".sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
                 If IsDBNull(rs1.Fields("qt1").Value) = False Then
                     l = rs1.Fields("qt1").Value
                 Else
@@ -357,7 +357,7 @@ Partial Module Module17
                 End If
                 myrs13.Fields("Spr_ptr").Value = l
 
-                rs1 = db.OpenRecordset("Select distinct taxper from " & FILE & ".saledetail where invno In (Select sale.invno from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
+                rs1 = db.OpenRecordset("Select distinct taxper from " & FILE & ".saledetail where invno In (Select sale.invno from " & FILE & ".sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
                 ' Only the first distinct taxper row is used. If a product was sold at several
                 ' tax rates in the period, only one rate is exported.
                 k1 = rs1.Fields("taxper").Value
@@ -366,27 +366,27 @@ Partial Module Module17
 
                 ' sret_qty counts credit note lines and sales return lines in the period, each
                 ' including free quantity. dgstkst is reused here as the running total.
-                rs1 = db.OpenRecordset("Select sum(quantity+quantityfree) As qt1 from " & FILE & ".creditdetail where creditno In (Select credit.creditno from " & FILE & ".credit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
+                rs1 = db.OpenRecordset("Select sum(quantity+quantityfree) As qt1 from " & FILE & ".creditdetail where creditno In (Select credit.creditno from " & FILE & ".credit where creditdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
                 If IsDBNull(rs1.Fields("qt1").Value) = False Then
                     dgstkst = rs1.Fields("qt1").Value
                 Else
                     dgstkst = 0
                 End If
 
-                rs1 = db.OpenRecordset("Select sum(quantity+quantityfree) As qt1 from " & FILE & ".salesreturndetail where creditno In (Select sale.invno from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
+                rs1 = db.OpenRecordset("Select sum(quantity+quantityfree) As qt1 from " & FILE & ".salesreturndetail where creditno In (Select sale.invno from " & FILE & ".sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
                 If IsDBNull(rs1.Fields("qt1").Value) = False Then
                     dgstkst = dgstkst + rs1.Fields("qt1").Value
                 End If
                 myrs13.Fields("sret_qty").Value = dgstkst
 
-                rs1 = db.OpenRecordset("Select sum(quantity+quantityfree) As qt1 from " & FILE & ".debitdetail where creditno In (Select debit.creditno from " & FILE & ".debit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
+                rs1 = db.OpenRecordset("Select sum(quantity+quantityfree) As qt1 from " & FILE & ".debitdetail where creditno In (Select debit.creditno from " & FILE & ".debit where creditdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
                 If IsDBNull(rs1.Fields("qt1").Value) = False Then
                     x = rs1.Fields("qt1").Value
                 Else
                     x = 0
                 End If
 
-                rs1 = db.OpenRecordset("Select sum(qtybilled+qtyfree) As qt1 from " & FILE & ".purchasedetail where sno In (Select purchase.sno from " & FILE & ".purchase where sdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
+                rs1 = db.OpenRecordset("Select sum(qtybilled+qtyfree) As qt1 from " & FILE & ".purchasedetail where sno In (Select purchase.sno from " & FILE & ".purchase where sdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
                 If IsDBNull(rs1.Fields("qt1").Value) = False Then
                     y = rs1.Fields("qt1").Value
                 Else
@@ -400,7 +400,7 @@ Partial Module Module17
                     y = 0
                 End If
 
-                rs1 = db.OpenRecordset("Select sum(qtybilled+qtyfree) As qt1 from " & FILE & ".purchasedetail where sno In (Select purchase.sno from " & FILE & ".purchase where sdate <#" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
+                rs1 = db.OpenRecordset("Select sum(qtybilled+qtyfree) As qt1 from " & FILE & ".purchasedetail where sno In (Select purchase.sno from " & FILE & ".purchase where sdate <#" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
                 If IsDBNull(rs1.Fields("qt1").Value) = False Then
                     l = rs1.Fields("qt1").Value
                 Else
@@ -408,32 +408,32 @@ Partial Module Module17
 
                 End If
 
-                rs1 = db.OpenRecordset("Select sum(quantity+quantityfree) As qt1 from " & FILE & ".debitdetail where creditno In (Select debit.creditno from " & FILE & ".debit where creditdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
+                rs1 = db.OpenRecordset("Select sum(quantity+quantityfree) As qt1 from " & FILE & ".debitdetail where creditno In (Select debit.creditno from " & FILE & ".debit where creditdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
                 If IsDBNull(rs1.Fields("qt1").Value) = False Then
                     z = rs1.Fields("qt1").Value
                 Else
                     z = 0
                 End If
 
-                rs1 = db.OpenRecordset("Select sum(quantity+quantityfree) As qt1 from " & FILE & ".creditdetail where creditno In (Select credit.creditno from " & FILE & ".credit where creditdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
+                rs1 = db.OpenRecordset("Select sum(quantity+quantityfree) As qt1 from " & FILE & ".creditdetail where creditno In (Select credit.creditno from " & FILE & ".credit where creditdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
                 If IsDBNull(rs1.Fields("qt1").Value) = False Then
                     k = rs1.Fields("qt1").Value
                 Else
                     k = 0
                 End If
 
-                rs1 = db.OpenRecordset("Select sum(quantity+quantityfree) As qt1 from " & FILE & ".salesreturndetail where creditno In (Select sale.invno from " & FILE & ".sale where invdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
+                rs1 = db.OpenRecordset("Select sum(quantity+quantityfree) As qt1 from " & FILE & ".salesreturndetail where creditno In (Select sale.invno from " & FILE & ".sale where invdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
                 If IsDBNull(rs1.Fields("qt1").Value) = False Then
                     k = k + rs1.Fields("qt1").Value
                 End If
 
-                rs1 = db.OpenRecordset("Select sum(quantity) As qt1 from " & FILE & ".saledetail where invno In (Select sale.invno from " & FILE & ".sale where invdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
+                rs1 = db.OpenRecordset("Select sum(quantity) As qt1 from " & FILE & ".saledetail where invno In (Select sale.invno from " & FILE & ".sale where invdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
                 If IsDBNull(rs1.Fields("qt1").Value) = False Then
                     sq = rs1.Fields("qt1").Value
                 Else
                     sq = 0
                 End If
-                rs1 = db.OpenRecordset("Select sum(freequantity) As qt1 from " & FILE & ".saledetail where invno In (Select sale.invno from " & FILE & ".sale where invdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
+                rs1 = db.OpenRecordset("Select sum(freequantity) As qt1 from " & FILE & ".saledetail where invno In (Select sale.invno from " & FILE & ".sale where invdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(mpno)), RecordsetTypeEnum.dbOpenDynaset)
                 If IsDBNull(rs1.Fields("qt1").Value) = False Then
                     cp = rs1.Fields("qt1").Value
                 Else

@@ -110,11 +110,10 @@ Partial Module Module17
         mytable11.Fields("to_date").Value = Format(cdt2, "dd/MM/yyyy") 'VB 2005
         mytable11.Fields("acode").Value = acode
         mytable11.Update()
-        ' The Mid slices assume the date's text form is DD/MM/YYYY. Jet date literals are read
-        ' month first, so 05/04/2007 becomes #04-05-2007#.
-        products = db.OpenRecordset("select product.* from " & FILE & ".product where ((pno1 in (select saledetail.pno1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "# and #" + Mid(cdt2, 4, 2) + "-" + Mid(cdt2, 1, 2) + "-" + Mid(cdt2, 7, 4) + "#))) and (company in (select dinteger from " & FILE & ".temp)))", RecordsetTypeEnum.dbOpenDynaset)
-        opdate = db.OpenRecordset("select saledetail.* from " & FILE & ".saledetail where ((invno in (select sale.invno from " & FILE & ".sale where invdate between #" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "# and #" + Mid(cdt2, 4, 2) + "-" + Mid(cdt2, 1, 2) + "-" + Mid(cdt2, 7, 4) + "#)) and (pno1 in (select pno1 from " & FILE & ".product where company in (select dinteger from " & FILE & ".temp))))", RecordsetTypeEnum.dbOpenDynaset)
-        dcr = db.OpenRecordset("select creditdetail.* from " & FILE & ".creditdetail where ((creditno in (select credit.creditno from " & FILE & ".credit where creditdate between #" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "# and #" + Mid(cdt2, 4, 2) + "-" + Mid(cdt2, 1, 2) + "-" + Mid(cdt2, 7, 4) + "#)) and (pno1 in (select pno1 from " & FILE & ".product where company in (select dinteger from " & FILE & ".temp))))", RecordsetTypeEnum.dbOpenDynaset)
+        ' Jet date literals are read month first, so 05/04/2007 is written as #04-05-2007#.
+        products = db.OpenRecordset("select product.* from " & FILE & ".product where ((pno1 in (select saledetail.pno1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" + Format(cdt1, "MM") + "-" + Format(cdt1, "dd") + "-" + Format(cdt1, "yyyy") + "# and #" + Format(cdt2, "MM") + "-" + Format(cdt2, "dd") + "-" + Format(cdt2, "yyyy") + "#))) and (company in (select dinteger from " & FILE & ".temp)))", RecordsetTypeEnum.dbOpenDynaset)
+        opdate = db.OpenRecordset("select saledetail.* from " & FILE & ".saledetail where ((invno in (select sale.invno from " & FILE & ".sale where invdate between #" + Format(cdt1, "MM") + "-" + Format(cdt1, "dd") + "-" + Format(cdt1, "yyyy") + "# and #" + Format(cdt2, "MM") + "-" + Format(cdt2, "dd") + "-" + Format(cdt2, "yyyy") + "#)) and (pno1 in (select pno1 from " & FILE & ".product where company in (select dinteger from " & FILE & ".temp))))", RecordsetTypeEnum.dbOpenDynaset)
+        dcr = db.OpenRecordset("select creditdetail.* from " & FILE & ".creditdetail where ((creditno in (select credit.creditno from " & FILE & ".credit where creditdate between #" + Format(cdt1, "MM") + "-" + Format(cdt1, "dd") + "-" + Format(cdt1, "yyyy") + "# and #" + Format(cdt2, "MM") + "-" + Format(cdt2, "dd") + "-" + Format(cdt2, "yyyy") + "#)) and (pno1 in (select pno1 from " & FILE & ".product where company in (select dinteger from " & FILE & ".temp))))", RecordsetTypeEnum.dbOpenDynaset)
         If products.RecordCount > 0 Then products.MoveFirst()
         If opdate.RecordCount > 0 Then opdate.MoveFirst()
         Wait.ProgressBar1.Maximum = products.RecordCount + 1
@@ -137,31 +136,31 @@ Partial Module Module17
             mytable1.Fields("pack_size").Value = LTrim(Str(products.Fields("pack1").Value)) + "x" + LTrim(Str(products.Fields("pack2").Value)) 'VB 2005
             ' trans_date uses a two-digit year, while from_date and to_date use four digits.
             mytable1.Fields("trans_date").Value = Format(cdt2, "dd/MM/yy") 'VB 2005
-            r = db.OpenRecordset("select sum(quantity) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "# and #" + Mid(cdt2, 4, 2) + "-" + Mid(cdt2, 1, 2) + "-" + Mid(cdt2, 7, 4) + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
+            r = db.OpenRecordset("select sum(quantity) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" + Format(cdt1, "MM") + "-" + Format(cdt1, "dd") + "-" + Format(cdt1, "yyyy") + "# and #" + Format(cdt2, "MM") + "-" + Format(cdt2, "dd") + "-" + Format(cdt2, "yyyy") + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
             ' SUM over no matching rows gives Null, so a product with no sales in the range gets
             ' 0.
             If IsDBNull(r.Fields("qt1").Value) <> True Then ContStock = r.Fields("qt1").Value Else ContStock = 0
             r.Close()
             mytable1.Fields("sale_Qty").Value = ContStock
-            r = db.OpenRecordset("select sum(freequantity) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "# and #" + Mid(cdt2, 4, 2) + "-" + Mid(cdt2, 1, 2) + "-" + Mid(cdt2, 7, 4) + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
+            r = db.OpenRecordset("select sum(freequantity) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" + Format(cdt1, "MM") + "-" + Format(cdt1, "dd") + "-" + Format(cdt1, "yyyy") + "# and #" + Format(cdt2, "MM") + "-" + Format(cdt2, "dd") + "-" + Format(cdt2, "yyyy") + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
             If IsDBNull(r.Fields("qt1").Value) <> True Then retqty = r.Fields("qt1").Value Else retqty = 0
             r.Close()
             mytable1.Fields("bon_qty").Value = retqty
             ' The highest discount percent, discount amount and rate in the period are reported,
             ' not totals.
-            r = db.OpenRecordset("select max(discountper) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "# and #" + Mid(cdt2, 4, 2) + "-" + Mid(cdt2, 1, 2) + "-" + Mid(cdt2, 7, 4) + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
+            r = db.OpenRecordset("select max(discountper) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" + Format(cdt1, "MM") + "-" + Format(cdt1, "dd") + "-" + Format(cdt1, "yyyy") + "# and #" + Format(cdt2, "MM") + "-" + Format(cdt2, "dd") + "-" + Format(cdt2, "yyyy") + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
             If IsDBNull(r.Fields("qt1").Value) <> True Then bonqty = r.Fields("qt1").Value Else bonqty = 0
             r.Close()
             mytable1.Fields("Dis_perc").Value = bonqty
-            r = db.OpenRecordset("select max(discount) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "# and #" + Mid(cdt2, 4, 2) + "-" + Mid(cdt2, 1, 2) + "-" + Mid(cdt2, 7, 4) + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
+            r = db.OpenRecordset("select max(discount) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" + Format(cdt1, "MM") + "-" + Format(cdt1, "dd") + "-" + Format(cdt1, "yyyy") + "# and #" + Format(cdt2, "MM") + "-" + Format(cdt2, "dd") + "-" + Format(cdt2, "yyyy") + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
             If IsDBNull(r.Fields("qt1").Value) <> True Then salerate = r.Fields("qt1").Value Else salerate = 0
             r.Close()
             mytable1.Fields("Dis_Amt").Value = salerate
-            r = db.OpenRecordset("select max(rate) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "# and #" + Mid(cdt2, 4, 2) + "-" + Mid(cdt2, 1, 2) + "-" + Mid(cdt2, 7, 4) + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
+            r = db.OpenRecordset("select max(rate) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" + Format(cdt1, "MM") + "-" + Format(cdt1, "dd") + "-" + Format(cdt1, "yyyy") + "# and #" + Format(cdt2, "MM") + "-" + Format(cdt2, "dd") + "-" + Format(cdt2, "yyyy") + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
             If IsDBNull(r.Fields("qt1").Value) <> True Then dcp = r.Fields("qt1").Value Else dcp = 0
             r.Close()
             mytable1.Fields("Spr_ptr").Value = dcp
-            r = db.OpenRecordset("select distinct taxper from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "# and #" + Mid(cdt2, 4, 2) + "-" + Mid(cdt2, 1, 2) + "-" + Mid(cdt2, 7, 4) + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
+            r = db.OpenRecordset("select distinct taxper from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" + Format(cdt1, "MM") + "-" + Format(cdt1, "dd") + "-" + Format(cdt1, "yyyy") + "# and #" + Format(cdt2, "MM") + "-" + Format(cdt2, "dd") + "-" + Format(cdt2, "yyyy") + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
             ' Only the first distinct tax code found for the product is used to look up the
             ' percentage.
             taxp = r.Fields("taxper").Value
@@ -170,39 +169,39 @@ Partial Module Module17
             If Not Mytable70.NoMatch Then mytable1.Fields("Stax_perc").Value = Mytable70.Fields("percent").Value 'VB 2005
 
 
-            r = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".creditdetail where creditno in (select credit.creditno from " & FILE & ".credit where creditdate between #" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "# and #" + Mid(cdt2, 4, 2) + "-" + Mid(cdt2, 1, 2) + "-" + Mid(cdt2, 7, 4) + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
+            r = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".creditdetail where creditno in (select credit.creditno from " & FILE & ".credit where creditdate between #" + Format(cdt1, "MM") + "-" + Format(cdt1, "dd") + "-" + Format(cdt1, "yyyy") + "# and #" + Format(cdt2, "MM") + "-" + Format(cdt2, "dd") + "-" + Format(cdt2, "yyyy") + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
             If IsDBNull(r.Fields("qt1").Value) <> True Then stx = r.Fields("qt1").Value Else stx = 0
             r.Close()
-            r = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".salesreturndetail where creditno in (select sale.invno from " & FILE & ".sale where invdate between #" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "# and #" + Mid(cdt2, 4, 2) + "-" + Mid(cdt2, 1, 2) + "-" + Mid(cdt2, 7, 4) + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
+            r = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".salesreturndetail where creditno in (select sale.invno from " & FILE & ".sale where invdate between #" + Format(cdt1, "MM") + "-" + Format(cdt1, "dd") + "-" + Format(cdt1, "yyyy") + "# and #" + Format(cdt2, "MM") + "-" + Format(cdt2, "dd") + "-" + Format(cdt2, "yyyy") + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
             ' Sales returns are added to the credit-note returns only when the sum is not Null, so
             ' stx keeps the credit total alone otherwise.
             If IsDBNull(r.Fields("qt1").Value) <> True Then stx = stx + r.Fields("qt1").Value
             r.Close()
             mytable1.Fields("sret_qty").Value = stx
-            r = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".debitdetail where creditno in (select debit.creditno from " & FILE & ".debit where creditdate between #" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "# and #" + Mid(cdt2, 4, 2) + "-" + Mid(cdt2, 1, 2) + "-" + Mid(cdt2, 7, 4) + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
+            r = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".debitdetail where creditno in (select debit.creditno from " & FILE & ".debit where creditdate between #" + Format(cdt1, "MM") + "-" + Format(cdt1, "dd") + "-" + Format(cdt1, "yyyy") + "# and #" + Format(cdt2, "MM") + "-" + Format(cdt2, "dd") + "-" + Format(cdt2, "yyyy") + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
             If IsDBNull(r.Fields("qt1").Value) <> True Then stx1 = r.Fields("qt1").Value Else stx1 = 0
             r.Close()
-            r = db.OpenRecordset("select sum(qtybilled+qtyfree) as qt1 from " & FILE & ".purchasedetail where sno in (select purchase.sno from " & FILE & ".purchase where sdate between #" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "# and #" + Mid(cdt2, 4, 2) + "-" + Mid(cdt2, 1, 2) + "-" + Mid(cdt2, 7, 4) + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
+            r = db.OpenRecordset("select sum(qtybilled+qtyfree) as qt1 from " & FILE & ".purchasedetail where sno in (select purchase.sno from " & FILE & ".purchase where sdate between #" + Format(cdt1, "MM") + "-" + Format(cdt1, "dd") + "-" + Format(cdt1, "yyyy") + "# and #" + Format(cdt2, "MM") + "-" + Format(cdt2, "dd") + "-" + Format(cdt2, "yyyy") + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
             If IsDBNull(r.Fields("qt1").Value) <> True Then stx2 = r.Fields("qt1").Value Else stx2 = 0
             r.Close()
             ' The queries from here to freeqty cover only dates before cdt1 and feed the opening
             ' balance.
-            r = db.OpenRecordset("select sum(qtybilled+qtyfree) as qt1 from " & FILE & ".purchasedetail where sno in (select purchase.sno from " & FILE & ".purchase where sdate <#" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "#) And pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
+            r = db.OpenRecordset("select sum(qtybilled+qtyfree) as qt1 from " & FILE & ".purchasedetail where sno in (select purchase.sno from " & FILE & ".purchase where sdate <#" + Format(cdt1, "MM") + "-" + Format(cdt1, "dd") + "-" + Format(cdt1, "yyyy") + "#) And pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
             If IsDBNull(r.Fields("qt1").Value) <> True Then stxp = r.Fields("qt1").Value Else stxp = 0
             r.Close()
-            r = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".debitdetail where creditno in (select debit.creditno from " & FILE & ".debit where creditdate <#" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
+            r = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".debitdetail where creditno in (select debit.creditno from " & FILE & ".debit where creditdate <#" + Format(cdt1, "MM") + "-" + Format(cdt1, "dd") + "-" + Format(cdt1, "yyyy") + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
             If IsDBNull(r.Fields("qt1").Value) <> True Then debitop = r.Fields("qt1").Value Else debitop = 0
             r.Close()
-            r = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".creditdetail where creditno in (select credit.creditno from " & FILE & ".credit where creditdate <#" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
+            r = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".creditdetail where creditno in (select credit.creditno from " & FILE & ".credit where creditdate <#" + Format(cdt1, "MM") + "-" + Format(cdt1, "dd") + "-" + Format(cdt1, "yyyy") + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
             If IsDBNull(r.Fields("qt1").Value) <> True Then dtc = r.Fields("qt1").Value Else dtc = 0
             r.Close()
-            r = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".salesreturndetail where creditno in (select sale.invno from " & FILE & ".sale where invdate < #" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
+            r = db.OpenRecordset("select sum(quantity+quantityfree) as qt1 from " & FILE & ".salesreturndetail where creditno in (select sale.invno from " & FILE & ".sale where invdate < #" + Format(cdt1, "MM") + "-" + Format(cdt1, "dd") + "-" + Format(cdt1, "yyyy") + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
             If IsDBNull(r.Fields("qt1").Value) <> True Then dtc = dtc + r.Fields("qt1").Value
             r.Close()
-            r = db.OpenRecordset("select sum(quantity) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate < #" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
+            r = db.OpenRecordset("select sum(quantity) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate < #" + Format(cdt1, "MM") + "-" + Format(cdt1, "dd") + "-" + Format(cdt1, "yyyy") + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
             If IsDBNull(r.Fields("qt1").Value) <> True Then cldate = r.Fields("qt1").Value Else cldate = 0
             r.Close()
-            r = db.OpenRecordset("select sum(freequantity) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate < #" + Mid(cdt1, 4, 2) + "-" + Mid(cdt1, 1, 2) + "-" + Mid(cdt1, 7, 4) + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
+            r = db.OpenRecordset("select sum(freequantity) as qt1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate < #" + Format(cdt1, "MM") + "-" + Format(cdt1, "dd") + "-" + Format(cdt1, "yyyy") + "#) and pno1 = " + LTrim(Str(pno)), RecordsetTypeEnum.dbOpenDynaset)
             If IsDBNull(r.Fields("qt1").Value) <> True Then freeqty = r.Fields("qt1").Value Else freeqty = 0
             r.Close()
             op = 0

@@ -52,7 +52,10 @@ Partial Module Module17
 		End If
 		' A folder opened with the dBASE IV connect string acts as a database whose tables are the
 		' .dbf files in it.
+		' A folder that can't be opened stops the import at Err1.
+		On Error GoTo Err1
 		db = DAODBEngine_definst.Workspaces(0).OpenDatabase(ACT, False, False, "dbase IV;")
+		On Error Resume Next
 		item = "item"
 		stock99 = "stock99"
 		head = "head"
@@ -333,7 +336,8 @@ DAO2:
         ' This restores the index that was switched to group2 at the start.
         mytable7.Index = "group1"
         Exit Sub
+Err1:
         MsgBox(Err.Description)
-        Resume Next
+        mytable7.Index = "group1"
     End Sub
 End Module

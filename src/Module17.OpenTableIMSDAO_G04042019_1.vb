@@ -147,11 +147,11 @@ Partial Module Module17
         If PostSynch Then
             Dim mytable3000, mytable3001, mytable3003 As Recordset
             Dim mytable50 As Recordset
-            mytable3000 = db.OpenRecordset("select party.* from party where pcode in (select sale.pcode from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#)", RecordsetTypeEnum.dbOpenDynaset)
+            mytable3000 = db.OpenRecordset("select party.* from party where pcode in (select sale.pcode from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#)", RecordsetTypeEnum.dbOpenDynaset)
 
-            mytable3001 = db.OpenRecordset("select product.* from product where pno1 in (select saledetail.pno1 from saledetail where invno in (select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#))", RecordsetTypeEnum.dbOpenDynaset)
-            mytable3003 = db.OpenRecordset("select saledetail.* from saledetail where invno in (select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#)", RecordsetTypeEnum.dbOpenDynaset)
-            mytable50 = db.OpenRecordset("select creditdetail.* from creditdetail where creditno in (select credit.creditno from credit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#)", RecordsetTypeEnum.dbOpenDynaset)
+            mytable3001 = db.OpenRecordset("select product.* from product where pno1 in (select saledetail.pno1 from saledetail where invno in (select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#))", RecordsetTypeEnum.dbOpenDynaset)
+            mytable3003 = db.OpenRecordset("select saledetail.* from saledetail where invno in (select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#)", RecordsetTypeEnum.dbOpenDynaset)
+            mytable50 = db.OpenRecordset("select creditdetail.* from creditdetail where creditno in (select credit.creditno from credit where creditdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#)", RecordsetTypeEnum.dbOpenDynaset)
 
             If mytable3000.RecordCount > 0 Then mytable3000.MoveFirst()
             If mytable3001.RecordCount > 0 Then mytable3001.MoveFirst()
@@ -242,7 +242,7 @@ Partial Module Module17
                 Wait.ProgressBar1.Value = mytable50.AbsolutePosition
                 mytable301.AddNew()
                 mytable301.Fields("STK_CODE").Value = fileNo
-                Mytable5.Seek("=", mytable50.Fields("creditno").Value)
+                Mytable5.Seek("=", Replace(UCase(mytable50.Fields("RetInvno").Value & ""), "SALE-", ""))
                 mytable301.Fields("cust_CODE").Value = LTrim(Str((Mytable5.Fields("pcode").Value)))
                 mytable301.Fields("prod_CODE").Value = LTrim(Str((mytable50.Fields("pNO1").Value)))
                 mytable301.Fields("tran_date").Value = Format(Mytable5.Fields("invdate").Value, "dd/MM/yy")

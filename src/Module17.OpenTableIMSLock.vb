@@ -94,11 +94,11 @@ Partial Module Module17
 
         ' The bounds are cut out of the text of cdt1 and cdt2 by position. This assumes that text
         ' reads dd/mm/yyyy, and it is reordered to #mm-dd-yyyy# for the Jet literal.
-        mytable210 = db.OpenRecordset("select party.* from " & FILE & ".party where pcode in (select sale.pcode from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#)", RecordsetTypeEnum.dbOpenDynaset)
-        mytable211 = db.OpenRecordset("select product.* from " & FILE & ".product where pno1 in (select saledetail.pno1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#))", RecordsetTypeEnum.dbOpenDynaset)
-        mytable212 = db.OpenRecordset("select saledetail.* from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#)", RecordsetTypeEnum.dbOpenDynaset)
+        mytable210 = db.OpenRecordset("select party.* from " & FILE & ".party where pcode in (select sale.pcode from " & FILE & ".sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#)", RecordsetTypeEnum.dbOpenDynaset)
+        mytable211 = db.OpenRecordset("select product.* from " & FILE & ".product where pno1 in (select saledetail.pno1 from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#))", RecordsetTypeEnum.dbOpenDynaset)
+        mytable212 = db.OpenRecordset("select saledetail.* from " & FILE & ".saledetail where invno in (select sale.invno from " & FILE & ".sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#)", RecordsetTypeEnum.dbOpenDynaset)
 
-        mytable10 = db.OpenRecordset("select creditdetail.* from " & FILE & ".creditdetail where creditno in (select credit.creditno from " & FILE & ".credit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#)", RecordsetTypeEnum.dbOpenDynaset)
+        mytable10 = db.OpenRecordset("select creditdetail.* from " & FILE & ".creditdetail where creditno in (select credit.creditno from " & FILE & ".credit where creditdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#)", RecordsetTypeEnum.dbOpenDynaset)
 
         If mytable210.RecordCount > 0 Then mytable210.MoveFirst()
         If mytable211.RecordCount > 0 Then mytable211.MoveFirst()
@@ -223,8 +223,8 @@ Partial Module Module17
             mytable202.AddNew()
             mytable202.Fields("STK_CODE").Value = stkcode
             ' Customer and date for a return come from the Mytable5 row whose sale1 key matches
-            ' the credit number.
-            Mytable5.Seek("=", mytable10.Fields("creditno").Value)
+            ' the invoice the return names in RetInvno, less a "SALE-" prefix.
+            Mytable5.Seek("=", Replace(UCase(mytable10.Fields("RetInvno").Value & ""), "SALE-", ""))
 
             mytable202.Fields("cust_CODE").Value = LTrim(Str(Mytable5.Fields("pcode").Value))
 

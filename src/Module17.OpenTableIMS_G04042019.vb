@@ -213,28 +213,28 @@ Partial Module Module17
             ' turning into dd/MM/yyyy text. Example: 31/03/2018 becomes #03-31-2018#.
             MdbPartySale = db.OpenRecordset("select party.* from " & FILE & ".party " & _
            "where pcode in (select sale.pcode from " & FILE & ".sale " & _
-           "where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and " & _
-           "#" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#)", RecordsetTypeEnum.dbOpenDynaset)
+           "where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and " & _
+           "#" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#)", RecordsetTypeEnum.dbOpenDynaset)
 
 
             Dim MdbZone As Recordset
             MdbZone = db.OpenRecordset("select product.* from " & FILE & ".product " & _
            "where pno1 in (select saledetail.pno1 from " & FILE & ".saledetail " & _
            "where invno in (select sale.invno from " & FILE & ".sale " & _
-           "where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and " & _
-           "#" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#))", RecordsetTypeEnum.dbOpenDynaset)
+           "where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and " & _
+           "#" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#))", RecordsetTypeEnum.dbOpenDynaset)
 
             Dim MdbBrand As Recordset
             MdbBrand = db.OpenRecordset("select saledetail.* from " & FILE & ".saledetail " & _
             "where invno in (select sale.invno from " & FILE & ".sale " & _
-            "where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and " & _
-            "#" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#)", RecordsetTypeEnum.dbOpenDynaset)
+            "where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and " & _
+            "#" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#)", RecordsetTypeEnum.dbOpenDynaset)
 
             Dim MdbBrandcreditDetail As Recordset
             MdbBrandcreditDetail = db.OpenRecordset("select creditdetail.* from " & FILE & ".creditdetail " & _
             "where creditno in (select credit.creditno from " & FILE & ".credit " & _
-            "where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and " & _
-            "#" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#)", RecordsetTypeEnum.dbOpenDynaset)
+            "where creditdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and " & _
+            "#" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#)", RecordsetTypeEnum.dbOpenDynaset)
 
             If MdbPartySale.RecordCount > 0 Then MdbPartySale.MoveFirst()
             If MdbZone.RecordCount > 0 Then MdbZone.MoveFirst()
@@ -352,9 +352,9 @@ Partial Module Module17
 
                 StkSer.AddNew()
                 StkSer.Fields("STK_CODE").Value = StkCode
-                ' The return is looked up by creditno through the same sale1 index. Customer and
-                ' date come from whichever sale row that finds.
-                Mytable5.Seek("=", MdbBrandcreditDetail.Fields("creditno").Value)
+                ' Customer and date come from the sale invoice that the return names in RetInvno,
+                ' less a "SALE-" prefix, looked up through the sale1 index.
+                Mytable5.Seek("=", Replace(UCase(MdbBrandcreditDetail.Fields("RetInvno").Value & ""), "SALE-", ""))
                 StkSer.Fields("cust_CODE").Value = LTrim(Str(Mytable5.Fields("pcode").Value))
                 StkSer.Fields("prod_CODE").Value = LTrim(Str(MdbBrandcreditDetail.Fields("pNO1").Value))
                 StkSer.Fields("tran_date").Value = Format(Mytable5.Fields("invdate").Value, "dd/MM/yy")

@@ -164,45 +164,45 @@ Partial Module Module17
         Next
         If found = False Then Exit Sub
 
-        ' Mid assumes cdt1 and cdt2 turn into dd/MM/yyyy text and reorders them into the
-        ' month-first #MM-dd-yyyy# literal. For example, 31/03/2019 becomes #03-31-2019#.
+        ' cdt1 and cdt2 are written as the month-first #MM-dd-yyyy# literal. For example,
+        ' 31/03/2019 becomes #03-31-2019#.
         comm_11Text = "select party.* from party where pcode in (select sale.pcode from sale where invdate between #" & _
-            Mid(cdt1, 4, 2) & "-" & _
-            Mid(cdt1, 1, 2) & "-" & _
-            Mid(cdt1, 7, 4) & _
+            Format(cdt1, "MM") & "-" & _
+            Format(cdt1, "dd") & "-" & _
+            Format(cdt1, "yyyy") & _
             "# and #" & _
-            Mid(cdt2, 4, 2) & "-" & _
-        Mid(cdt2, 1, 2) & "-" & _
-        Mid(cdt2, 7, 4) & _
+            Format(cdt2, "MM") & "-" & _
+        Format(cdt2, "dd") & "-" & _
+        Format(cdt2, "yyyy") & _
             "#)"
         ' Only parties with at least one sale in the period are exported.
         Mytable31.Open(comm_11Text, G_con, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockPessimistic)
         ' Only products that appear on a sale line in the period are exported.
         comm_1_Text = "select product.* from product where pno1 in " & _
             "(select saledetail.pno1 from saledetail" & _
-            " where invno in (select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#))"
+            " where invno in (select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#))"
         Mytable30.Open(comm_1_Text, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
 
         comm_11Text = "select saledetail.* from saledetail" & _
             " where invno in (select sale.invno from sale where invdate between #" & _
-        Mid(cdt1, 4, 2) & "-" & _
-        Mid(cdt1, 1, 2) & "-" & _
-        Mid(cdt1, 7, 4) & "# and #" & _
-            Mid(cdt2, 4, 2) & "-" & _
-        Mid(cdt2, 1, 2) & "-" & _
-        Mid(cdt2, 7, 4) & _
+        Format(cdt1, "MM") & "-" & _
+        Format(cdt1, "dd") & "-" & _
+        Format(cdt1, "yyyy") & "# and #" & _
+            Format(cdt2, "MM") & "-" & _
+        Format(cdt2, "dd") & "-" & _
+        Format(cdt2, "yyyy") & _
         "#)"
         Mytable20.Open(comm_11Text, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
 
         ' Returns are picked by credit date, not by the date of the invoice they reverse.
         comm_111Text = "select creditdetail.* from creditdetail" & _
             " where creditno in (select credit.creditno from credit where creditdate between #" & _
-        Mid(cdt1, 4, 2) & "-" & _
-        Mid(cdt1, 1, 2) & "-" & _
-        Mid(cdt1, 7, 4) & "# and #" & _
-            Mid(cdt2, 4, 2) & "-" & _
-        Mid(cdt2, 1, 2) & "-" & _
-        Mid(cdt2, 7, 4) & _
+        Format(cdt1, "MM") & "-" & _
+        Format(cdt1, "dd") & "-" & _
+        Format(cdt1, "yyyy") & "# and #" & _
+            Format(cdt2, "MM") & "-" & _
+        Format(cdt2, "dd") & "-" & _
+        Format(cdt2, "yyyy") & _
         "#)"
         Mytable11.Open(comm_111Text, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
         If Mytable31.RecordCount > 0 Then Mytable31.MoveFirst()

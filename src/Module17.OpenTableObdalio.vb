@@ -54,7 +54,10 @@ Partial Module Module17
 
         ' The chosen directory is opened as a FoxPro 2.5 database, so each table file in it is
         ' read as a table of the same name.
+        ' A directory that can't be opened stops the import at lbl.
+        On Error GoTo lbl
         olddb = DAODBEngine_definst.Workspaces(0).OpenDatabase(temp_name, False, False, "foxpro 2.5;")
+        On Error Resume Next
         groups = "adcomp"
         party = "acmast"
         stock = "pb1"
@@ -357,6 +360,6 @@ Lbl1:
         Exit Sub
 lbl:
         MsgBox(Err.Description)
-        Resume Next
+        Resume Lbl1
     End Sub
 End Module

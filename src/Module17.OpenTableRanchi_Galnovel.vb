@@ -26,7 +26,10 @@ Partial Module Module17
         Dir = InputBox("Enter Directory Name")
         ' With the FoxPro driver the folder is the database, and each table file in it opens as a
         ' table.
+        ' A directory that can't be opened, or none given, stops the import at err_.
+        On Error GoTo err_
         Dim dbo As Database = DAODBEngine_definst.Workspaces(0).OpenDatabase(Dir, False, False, "foxpro 2.5;")
+        On Error Resume Next
         Dim TPRIMARY, TSINGLE, TSTK2, TSTK
         TPRIMARY = "hdp"
         TSINGLE = "batch_fl"
@@ -270,6 +273,6 @@ Partial Module Module17
         Exit Sub
 err_:
         MsgBox(Err.Description)
-        Resume Next
+        Mytable7.Index = "group1"
     End Sub
 End Module

@@ -353,12 +353,11 @@ Partial Module clsConvert
 
         string1 = ""
 
-        ' The Jet date literals are cut out of cdt1's text form, which must read dd/MM/yyyy.
-        ' Mid(…,4,2) is the month, Mid(…,1,2) the day and Mid(…,7,4) the year, so dd/MM/yyyy
-        ' becomes #MM-dd-yyyy#. The text form follows the machine's short date setting.
-        string1 = "select saledetail.* from saledetail where invno in (select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" _
-        & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" _
-        & Mid(cdt2, 7, 4) & "#)"
+        ' The Jet date literals are the month, the day and the year of cdt1 and cdt2, so
+        ' dd/MM/yyyy becomes #MM-dd-yyyy# whatever the machine's short date setting.
+        string1 = "select saledetail.* from saledetail where invno in (select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" _
+        & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" _
+        & Format(cdt2, "yyyy") & "#)"
 
         ' There is one row per sale line in the period. A product sold on several lines is handled
         ' once per line, and its period totals are recomputed each time.
@@ -415,9 +414,9 @@ Partial Module clsConvert
 
             ' None of the per-product queries filter by the parties chosen above; each one covers
             ' every sale of pno1 in the period.
-            string3 = "select sum(quantity) as qt1 from saledetail where invno in (select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" _
-                      & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" _
-                      & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(pcode))
+            string3 = "select sum(quantity) as qt1 from saledetail where invno in (select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" _
+                      & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" _
+                      & Format(cdt2, "yyyy") & "#) and pno1 = " & LTrim(Str(pcode))
             dtoleread7 = mpReturnDatatable(string3, G_DtoleCon)
             If dtoleread7.Rows.Count > 0 Then
                 If IsDBNull(dtoleread7.Rows(0).Item("qt1")) = False Then
@@ -434,9 +433,9 @@ Partial Module clsConvert
             dtoleread7 = New DataTable
 
             ' bon_qty receives the total free quantity for the product in the period.
-            string8 = "Select sum(freequantity) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" _
-                      & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" _
-                      & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(pcode))
+            string8 = "Select sum(freequantity) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" _
+                      & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" _
+                      & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(pcode))
             dtoleread7 = mpReturnDatatable(string8, G_DtoleCon)
 
             If dtoleread7.Rows.Count > 0 Then
@@ -454,9 +453,9 @@ Partial Module clsConvert
             dtoleread7 = New DataTable
             ' Dis_perc receives the largest discountper on any line for the product, not an
             ' average or a sum.
-            string2 = "Select max(discountper) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" _
-                      & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" _
-                      & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(pcode))
+            string2 = "Select max(discountper) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" _
+                      & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" _
+                      & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(pcode))
 
             dtoleread7 = mpReturnDatatable(string2, G_DtoleCon)
 
@@ -474,9 +473,9 @@ Partial Module clsConvert
 
             dtoleread7 = New DataTable
             ' Dis_Amt is likewise the largest single discount value, not the period total.
-            string3 = "Select max(discount) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" _
-                      & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" _
-                      & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(pcode))
+            string3 = "Select max(discount) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" _
+                      & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" _
+                      & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(pcode))
 
             dtoleread7 = mpReturnDatatable(string3, G_DtoleCon)
 
@@ -494,9 +493,9 @@ Partial Module clsConvert
 
             dtoleread7 = New DataTable
             ' Spr_ptr receives the highest rate the product was sold at in the period.
-            string6 = "Select max(rate) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" _
-                      & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" _
-                      & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(pcode))
+            string6 = "Select max(rate) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" _
+                      & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" _
+                      & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(pcode))
 
             dtoleread7 = mpReturnDatatable(string6, G_DtoleCon)
 
@@ -516,9 +515,9 @@ Partial Module clsConvert
             ' When a product was sold under several tax entries, only the first distinct taxper
             ' returned is used. taxper holds a tax name, which is mapped to its percent through
             ' Mytable70_.taxname.
-            string4 = "Select distinct taxper from saledetail where invno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" _
-                      & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" _
-                      & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(pcode))
+            string4 = "Select distinct taxper from saledetail where invno In (Select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" _
+                      & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" _
+                      & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(pcode))
 
             dtoleread7 = mpReturnDatatable(string4, G_DtoleCon)
 
@@ -538,9 +537,9 @@ Partial Module clsConvert
             tbl1.Fields("Stax_perc").Value = Mytable70_.Fields("percent").Value
 
             dtoleread7 = New DataTable
-            string1 = "Select sum(quantity+quantityfree) As qt1 from creditdetail where creditno In (Select credit.creditno from credit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" _
-                      & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" _
-                      & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(pcode))
+            string1 = "Select sum(quantity+quantityfree) As qt1 from creditdetail where creditno In (Select credit.creditno from credit where creditdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" _
+                      & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" _
+                      & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(pcode))
             dtoleread7 = mpReturnDatatable(string1, G_DtoleCon)
 
             If dtoleread7.Rows.Count > 0 Then
@@ -558,9 +557,9 @@ Partial Module clsConvert
             ' sret_qty counts returned quantity plus free quantity: the credit notes above plus the
             ' sales returns. salesreturndetail.creditno is matched against invoice numbers of sales
             ' dated in the period.
-            string10 = "Select sum(quantity+quantityfree) As qt1 from salesreturndetail where creditno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" _
-                       & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" _
-                       & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(pcode))
+            string10 = "Select sum(quantity+quantityfree) As qt1 from salesreturndetail where creditno In (Select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" _
+                       & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" _
+                       & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(pcode))
             dtoleread7 = mpReturnDatatable(string10, G_DtoleCon)
 
             If dtoleread7.Rows.Count > 0 Then
@@ -572,9 +571,9 @@ Partial Module clsConvert
             tbl1.Fields("sret_qty").Value = wcredit
 
             dtoleread7 = New DataTable
-            string5 = "Select sum(quantity+quantityfree) As qt1 from debitdetail where creditno In (Select debit.creditno from debit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" _
-                      & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" _
-                      & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(pcode))
+            string5 = "Select sum(quantity+quantityfree) As qt1 from debitdetail where creditno In (Select debit.creditno from debit where creditdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" _
+                      & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" _
+                      & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(pcode))
 
             dtoleread7 = mpReturnDatatable(string5, G_DtoleCon)
 
@@ -590,9 +589,9 @@ Partial Module clsConvert
 
             dtoleread7 = New DataTable
 
-            string11 = "Select sum(qtybilled+qtyfree) As qt1 from purchasedetail where sno In (Select purchase.sno from purchase where sdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" _
-                       & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" _
-                       & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(pcode))
+            string11 = "Select sum(qtybilled+qtyfree) As qt1 from purchasedetail where sno In (Select purchase.sno from purchase where sdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" _
+                       & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" _
+                       & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(pcode))
             dtoleread7 = mpReturnDatatable(string11, G_DtoleCon)
 
             If dtoleread7.Rows.Count > 0 Then
@@ -619,8 +618,8 @@ Partial Module clsConvert
             End If
 
             dtoleread7 = New DataTable
-            string11 = "Select sum(qtybilled+qtyfree) As qt1 from purchasedetail where sno In (Select purchase.sno from  purchase where sdate <#" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" _
-                       & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(pcode))
+            string11 = "Select sum(qtybilled+qtyfree) As qt1 from purchasedetail where sno In (Select purchase.sno from  purchase where sdate <#" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" _
+                       & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(pcode))
             dtoleread7 = mpReturnDatatable(string11, G_DtoleCon)
 
             If dtoleread7.Rows.Count > 0 Then
@@ -635,8 +634,8 @@ Partial Module clsConvert
 
             dtoleread7 = New DataTable
 
-            string5 = "Select sum(quantity+quantityfree) As qt1 from debitdetail where creditno In (Select debit.creditno from debit where creditdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" _
-                      & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(pcode))
+            string5 = "Select sum(quantity+quantityfree) As qt1 from debitdetail where creditno In (Select debit.creditno from debit where creditdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" _
+                      & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(pcode))
 
             dtoleread7 = mpReturnDatatable(string5, G_DtoleCon)
 
@@ -651,8 +650,8 @@ Partial Module clsConvert
             End If
 
             dtoleread7 = New DataTable
-            string1 = "Select sum(quantity+quantityfree) As qt1 from creditdetail where creditno In (Select credit.creditno from credit where creditdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" _
-                      & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(pcode))
+            string1 = "Select sum(quantity+quantityfree) As qt1 from creditdetail where creditno In (Select credit.creditno from credit where creditdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" _
+                      & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(pcode))
             dtoleread7 = mpReturnDatatable(string1, G_DtoleCon)
 
             If dtoleread7.Rows.Count > 0 Then
@@ -667,8 +666,8 @@ Partial Module clsConvert
 
             dtoleread7 = New DataTable
 
-            string10 = "Select sum(quantity+quantityfree) As qt1 from salesreturndetail where creditno In (Select sale.invno from sale where invdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" _
-                       & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(pcode))
+            string10 = "Select sum(quantity+quantityfree) As qt1 from salesreturndetail where creditno In (Select sale.invno from sale where invdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" _
+                       & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(pcode))
 
             dtoleread7 = mpReturnDatatable(string10, G_DtoleCon)
 
@@ -683,8 +682,8 @@ Partial Module clsConvert
             End If
 
             dtoleread7 = New DataTable
-            string9 = "Select sum(quantity) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" _
-                      & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(pcode))
+            string9 = "Select sum(quantity) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" _
+                      & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(pcode))
 
             dtoleread7 = mpReturnDatatable(string9, G_DtoleCon)
 
@@ -700,8 +699,8 @@ Partial Module clsConvert
 
             dtoleread7 = New DataTable
 
-            string12 = "Select sum(freequantity) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" _
-                       & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(pcode))
+            string12 = "Select sum(freequantity) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" _
+                       & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(pcode))
 
             dtoleread7 = mpReturnDatatable(string12, G_DtoleCon)
 

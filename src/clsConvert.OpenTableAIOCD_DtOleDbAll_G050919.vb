@@ -42,7 +42,7 @@ Partial Module clsConvert
         daOledb.Fill(dtstockistc)
         daOledb.Dispose()
         If dtstockistc.Rows.Count > 0 Then
-            JoinStr = dtstockistc.Rows(0)("stockistcode").ToString
+            JoinStr = dtstockistc.Rows(0)("stockistscode").ToString
         End If
 
         dtstockistc.Dispose()

@@ -7,12 +7,11 @@ Partial Module clsConvert
     ''' <summary>
     ''' Builds four pipe-separated files in WArea for the period from cdt1 to cdt2, then zips them:
     ''' the S file holds stock and sales, the P file sales lines, the C file customers, and the PC
-    ''' file pin-code sales. On Error Resume Next is active for the whole routine, so a statement
-    ''' that throws is skipped and the next one runs with whatever values the variables already
-    ''' hold.
+    ''' file pin-code sales. A statement that throws goes to Err1, which shows the error and stops
+    ''' the run.
     ''' </summary>
     Public Sub OpenTableAIOCD_DtOleDbAll_G19082019()
-        On Error Resume Next
+        On Error GoTo Err1
         Dim zipFName As String
         Dim S As String = String.Empty
         Dim CmpnName As String
@@ -787,7 +786,7 @@ Partial Module clsConvert
             SCD7 = LTrim(Str(dtstocksale.Rows(invid)("pts").ToString))        '********************************PTS:
             SCD8 = dtstocksale.Rows(invid)("ptr").ToString
             SCD9 = LTrim(Str(dtstocksale.Rows(invid)("smrp").ToString))
-            SCD10 = (ReturnOpeningStock_Oledb(Val(dtstocksale.Rows(invid)("pNO1").ToString), cdt1, G_con.ConnectionString, "", "'" & SCD3 & "'"))
+            SCD10 = (ReturnOpeningStock_Oledb(Val(dtstocksale.Rows(invid)("pNO1").ToString), cdt1, G_con.ConnectionString, "", ""))
 
             Dim dtsaleqty As New DataTable
             Dim exsql_saleqty As String = String.Empty
@@ -996,8 +995,8 @@ Partial Module clsConvert
             ' surplus minus shortage and can be negative: "2" - "7" gives "-5".
             SCD21 = SCD3_in - SCD3_out
             ' Closing stock is asked for at cdt2 plus one day, while opening stock above uses
-            ' cdt1. Both pass the product number in quotes as the last argument.
-            SCD22 = (ReturnOpeningStock_Oledb(Val(dtstocksale.Rows(invid)("pNO1").ToString), cdt2.AddDays(1), G_con.ConnectionString, "", "'" & SCD3 & "'"))
+            ' cdt1. Both are the product's stock over all its batches, as the row's other totals.
+            SCD22 = (ReturnOpeningStock_Oledb(Val(dtstocksale.Rows(invid)("pNO1").ToString), cdt2.AddDays(1), G_con.ConnectionString, "", ""))
             SCD23 = "0"
             '*******************************
             If ctrl = 1 Then
@@ -1092,8 +1091,8 @@ Partial Module clsConvert
                     SCD9 = Format(tdt, "ddMMyyyy")
                 End If
             End If
-            ' Per-batch closing stock passes the batch number in quotes, where T1 passes the
-            ' product number. The same helper therefore gives batch-level figures here.
+            ' Per-batch closing stock passes the batch number in quotes, where T1 passes none. The
+            ' same helper therefore gives batch-level figures here.
             SCD10 = (ReturnOpeningStock_Oledb(Val(dtproduct.Rows(invid)("pNO1").ToString), cdt2.AddDays(1), G_con.ConnectionString, "", "'" & SCD8 & "'"))
 
             SDT10 = ctrlrun.PadRight(2) & "|" & CFN2.PadRight(6) & "|" & SCD4.PadRight(40) & "|" & SCD6.PadRight(10) & "|" & SCD7.PadRight(16) & "|" & SCD8.PadRight(10) & "|" & SCD9.PadRight(8) & "|" & SCD10.PadRight(6)
@@ -1274,8 +1273,9 @@ Partial Module clsConvert
 
         Wait.Close()
         Exit Sub
+Err1:
         MsgBox(Err.Description)
-        Resume Next
+        Wait.Close()
     End Sub
 
 End Module

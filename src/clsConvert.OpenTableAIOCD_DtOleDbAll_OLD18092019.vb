@@ -69,7 +69,7 @@ Partial Module clsConvert
         ' Only the first row of ExportDetail_AI is read. An empty table or an empty stockistcode
         ' value stops the export below.
         If DtStockist.Rows.Count > 0 Then
-            stockistcode = DtStockist.Rows(0).Item("stockistcode").ToString
+            stockistcode = DtStockist.Rows(0).Item("stockistscode").ToString
         End If
         DtStockist.Dispose()
         oledbDAadpStock.Dispose()

@@ -35,7 +35,7 @@ Partial Module clsConvert
         oDA.Fill(dtStockist)
         oDA.Dispose()
         If dtStockist.Rows.Count > 0 Then
-            stockistcode = dtStockist.Rows(0).Item("stockistcode").ToString
+            stockistcode = dtStockist.Rows(0).Item("stockistscode").ToString
         End If
         dtStockist.Dispose()
         oDA.Dispose()
@@ -874,9 +874,8 @@ Partial Module clsConvert
                 ptsP = LTrim(Str(Dtinvoiceh.Rows(rowindex).Item("pts").ToString))
                 ptrP = Dtinvoiceh.Rows(rowindex).Item("ptr").ToString
                 mrpP = LTrim(Str(Dtinvoiceh.Rows(rowindex).Item("smrp").ToString))
-                ' Opening stock is taken as of cdt1 for this product. The last argument passes
-                ' the item code in quotes.
-                openstockP = ReturnOpeningStock_Oledb(CLng(Val(Dtinvoiceh.Rows(rowindex).Item("pNO1").ToString)), ModuleGlobalMain.cdt1, ModuleGlobalMain.G_con.ConnectionString, "", "'" & itemcodeP & "'")
+                ' Opening stock is taken as of cdt1 for this product, over all its batches.
+                openstockP = ReturnOpeningStock_Oledb(CLng(Val(Dtinvoiceh.Rows(rowindex).Item("pNO1").ToString)), ModuleGlobalMain.cdt1, ModuleGlobalMain.G_con.ConnectionString, "", "")
 
                 Dim tbqty As System.Data.DataTable
                 ' Each UNION branch returns a single row tagged by tp, so the branches never
@@ -1079,7 +1078,7 @@ Partial Module clsConvert
                 Adjustqty = CDbl(surplusqty) - CDbl(shortqty)
                 ' Closing stock is requested as the opening stock of the day after cdt2, which
                 ' matches the < d2 bound of the period.
-                Clsionstockqty = ReturnOpeningStock_Oledb(CLng(Val(Dtinvoiceh.Rows(rowindex).Item("pNO1").ToString)), ModuleGlobalMain.cdt2.AddDays(1), ModuleGlobalMain.G_con.ConnectionString, "", "'" & itemcodeP & "'")
+                Clsionstockqty = ReturnOpeningStock_Oledb(CLng(Val(Dtinvoiceh.Rows(rowindex).Item("pNO1").ToString)), ModuleGlobalMain.cdt2.AddDays(1), ModuleGlobalMain.G_con.ConnectionString, "", "")
                 ' Institutional sales are always written as 0.
                 instsaleqty = "0"
 

@@ -818,7 +818,7 @@ Partial Module clsConvert
             H1str12 = "" & LTrim(Str(dtproduct.Rows(irow1).Item("smrp").ToString)) & ""
             ' Opening stock is taken at cdt1. Closing stock further down is taken at cdt2 plus one
             ' more day.
-            H1str13 = ReturnOpeningStock_Oledb(Val(dtproduct.Rows(irow1).Item("pNO1").ToString), cdt1, G_con.ConnectionString, "", "'" & H1str6 & "'") 'Openingstock
+            H1str13 = ReturnOpeningStock_Oledb(Val(dtproduct.Rows(irow1).Item("pNO1").ToString), cdt1, G_con.ConnectionString, "", "") 'Openingstock
             Dim dtsal As New DataTable
             Dim sqt2, fr, pur, prq, tc, op As String
             Dim typ1 As Integer = 0
@@ -1050,7 +1050,7 @@ Partial Module clsConvert
             H1str25 = gv2 - gv1     'Adjustments
 
             ' Closing stock is read at cdt2 plus one day, which is two days after yearto.
-            H1str26 = ReturnOpeningStock_Oledb(Val(dtproduct.Rows(irow1).Item("pNO1").ToString), cdt2.AddDays(1), G_con.ConnectionString, "", "'" & H1str6 & "'") 'ClosingStock
+            H1str26 = ReturnOpeningStock_Oledb(Val(dtproduct.Rows(irow1).Item("pNO1").ToString), cdt2.AddDays(1), G_con.ConnectionString, "", "") 'ClosingStock
             H1str27 = "0"   'InstitutionalSales
             If typ1 = 1 Then
                 ' Column order matches the T1 caption, with the company code before the company

@@ -278,12 +278,11 @@ Partial Module clsConvert
         _dao_rs7.Fields("acode").Value = code_n
         _dao_rs7.Update()
         Mrs1.Open("select product.* from product where company in (select dinteger from temp)", G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
-        ' The Mid calls assume cdt1 and cdt2 turn into dd/MM/yyyy strings with two-digit day and
-        ' month. They rebuild each date as MM-dd-yyyy inside # #, which Jet reads month first. For
-        ' example, 31/03/2018 becomes #03-31-2018#. Every date filter below is built the same way.
-        sql6 = "select saledetail.* from saledetail where ((invno in (select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#)) and (pno1 in (select pno1 from product where company in (select dinteger from temp))))"
+        ' Each date is written as MM-dd-yyyy inside # #, which Jet reads month first. For example,
+        ' 31/03/2018 becomes #03-31-2018#. Every date filter below is built the same way.
+        sql6 = "select saledetail.* from saledetail where ((invno in (select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#)) and (pno1 in (select pno1 from product where company in (select dinteger from temp))))"
         Mrs2.Open(sql6, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
-        sql7 = "select creditdetail.* from creditdetail where ((creditno in (select credit.creditno from credit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#)) and (pno1 in (select pno1 from product where company in (select dinteger from temp))))"
+        sql7 = "select creditdetail.* from creditdetail where ((creditno in (select credit.creditno from credit where creditdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#)) and (pno1 in (select pno1 from product where company in (select dinteger from temp))))"
         Mrs_t.Open(sql7, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
         If (Mrs1.RecordCount > 0) Then Mrs1.MoveFirst()
         If (Mrs2.RecordCount > 0) Then Mrs2.MoveFirst()
@@ -308,7 +307,7 @@ Partial Module clsConvert
             _dao_rs2.Fields("item_name").Value = Mrs1.Fields("pname").Value
             ' For example, pack1 10 and pack2 15 give "10x15".
             _dao_rs2.Fields("pack_size").Value = LTrim(Str(Mrs1.Fields("pack1").Value)) + "x" + LTrim(Str(Mrs1.Fields("pack2").Value))
-            sql8 = "select sum(quantity) as qt1 from saledetail where invno in (select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(mlibno))
+            sql8 = "select sum(quantity) as qt1 from saledetail where invno in (select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) and pno1 = " & LTrim(Str(mlibno))
             MRST.Open(sql8, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
             If MRST.RecordCount > 0 Then
                 MRST.MoveFirst()
@@ -325,7 +324,7 @@ Partial Module clsConvert
             _dao_rs2.Fields("sale_Qty").Value = sqt1
             If MRST.State = 1 Then MRST.Close()
             MRST = New ADODB.Recordset
-            sql1 = "Select sum(freequantity) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(mlibno))
+            sql1 = "Select sum(freequantity) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(mlibno))
             MRST.Open(sql1, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
             If MRST.RecordCount > 0 Then
                 MRST.MoveFirst()
@@ -343,7 +342,7 @@ Partial Module clsConvert
             MRST = New ADODB.Recordset
             ' These three values are maxima over the period, not sums or averages. They are the
             ' highest discount percent, discount and rate on any sale line of the product.
-            sql2 = "Select max(discountper) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(mlibno))
+            sql2 = "Select max(discountper) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(mlibno))
             MRST.Open(sql2, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
             If MRST.RecordCount > 0 Then
                 MRST.MoveFirst()
@@ -359,7 +358,7 @@ Partial Module clsConvert
             _dao_rs2.Fields("Dis_perc").Value = dis_perc
             If MRST.State = 1 Then MRST.Close()
             MRST = New ADODB.Recordset
-            sql3 = "Select max(discount) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(mlibno))
+            sql3 = "Select max(discount) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(mlibno))
             MRST.Open(sql3, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
             If MRST.RecordCount > 0 Then
                 MRST.MoveFirst()
@@ -375,7 +374,7 @@ Partial Module clsConvert
             _dao_rs2.Fields("Dis_Amt").Value = dis_amt
             If MRST.State = 1 Then MRST.Close()
             MRST = New ADODB.Recordset
-            sql5 = "Select max(rate) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(mlibno))
+            sql5 = "Select max(rate) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(mlibno))
             MRST.Open(sql5, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
             If MRST.RecordCount > 0 Then
                 MRST.MoveFirst()
@@ -393,7 +392,7 @@ Partial Module clsConvert
             MRST = New ADODB.Recordset
             ' When a product was sold under several tax names, only the first row returned is
             ' used. The rate is looked up by name in Mytable70_.
-            sql4 = "Select distinct taxper from saledetail where invno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(mlibno))
+            sql4 = "Select distinct taxper from saledetail where invno In (Select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(mlibno))
             MRST.Open(sql4, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
             If MRST.RecordCount > 0 Then
                 MRST.MoveFirst()
@@ -410,7 +409,7 @@ Partial Module clsConvert
             _dao_rs2.Fields("Stax_perc").Value = Mytable70_.Fields("percent").Value
             If MRST.State = 1 Then MRST.Close()
             MRST = New ADODB.Recordset
-            sql9 = "Select sum(quantity+quantityfree) As qt1 from creditdetail where creditno In (Select credit.creditno from credit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(mlibno))
+            sql9 = "Select sum(quantity+quantityfree) As qt1 from creditdetail where creditno In (Select credit.creditno from credit where creditdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(mlibno))
             MRST.Open(sql9, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
             If MRST.RecordCount > 0 Then
                 MRST.MoveFirst()
@@ -427,7 +426,7 @@ Partial Module clsConvert
             MRST = New ADODB.Recordset
             ' Sales returns are linked through creditno to sale invoice numbers whose invdate lies
             ' in the period. Free quantity is included in the sum.
-            sql10 = "Select sum(quantity+quantityfree) As qt1 from salesreturndetail where creditno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(mlibno))
+            sql10 = "Select sum(quantity+quantityfree) As qt1 from salesreturndetail where creditno In (Select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(mlibno))
             MRST.Open(sql10, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
             If MRST.RecordCount > 0 Then
                 MRST.MoveFirst()
@@ -439,7 +438,7 @@ Partial Module clsConvert
             _dao_rs2.Fields("sret_qty").Value = dqt1
             If MRST.State = 1 Then MRST.Close()
             MRST = New ADODB.Recordset
-            sql12 = "Select sum(quantity+quantityfree) As qt1 from debitdetail where creditno In (Select debit.creditno from debit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(mlibno))
+            sql12 = "Select sum(quantity+quantityfree) As qt1 from debitdetail where creditno In (Select debit.creditno from debit where creditdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(mlibno))
             MRST.Open(sql12, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
             If MRST.RecordCount > 0 Then
                 MRST.MoveFirst()
@@ -454,7 +453,7 @@ Partial Module clsConvert
             End If
             If MRST.State = 1 Then MRST.Close()
             MRST = New ADODB.Recordset
-            sql13 = "Select sum(qtybilled+qtyfree) As qt1 from purchasedetail where sno In (Select purchase.sno from purchase where sdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(mlibno))
+            sql13 = "Select sum(qtybilled+qtyfree) As qt1 from purchasedetail where sno In (Select purchase.sno from purchase where sdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(mlibno))
             MRST.Open(sql13, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
             If MRST.RecordCount > 0 Then
                 MRST.MoveFirst()
@@ -484,7 +483,7 @@ Partial Module clsConvert
             End If
             If MRST.State = 1 Then MRST.Close()
             MRST = New ADODB.Recordset
-            sql6 = "Select sum(qtybilled+qtyfree) As qt1 from purchasedetail where sno In (Select purchase.sno from  purchase where sdate <#" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(mlibno))
+            sql6 = "Select sum(qtybilled+qtyfree) As qt1 from purchasedetail where sno In (Select purchase.sno from  purchase where sdate <#" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(mlibno))
             MRST.Open(sql6, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
             If MRST.RecordCount > 0 Then
                 MRST.MoveFirst()
@@ -499,7 +498,7 @@ Partial Module clsConvert
             End If
             If MRST.State = 1 Then MRST.Close()
             MRST = New ADODB.Recordset
-            sql7 = "Select sum(quantity+quantityfree) As qt1 from debitdetail where creditno In (Select debit.creditno from debit where creditdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(mlibno))
+            sql7 = "Select sum(quantity+quantityfree) As qt1 from debitdetail where creditno In (Select debit.creditno from debit where creditdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(mlibno))
             MRST.Open(sql7, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
             If MRST.RecordCount > 0 Then
                 MRST.MoveFirst()
@@ -514,7 +513,7 @@ Partial Module clsConvert
             End If
             If MRST.State = 1 Then MRST.Close()
             MRST = New ADODB.Recordset
-            sql11 = "Select sum(quantity+quantityfree) As qt1 from creditdetail where creditno In (Select credit.creditno from credit where creditdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(mlibno))
+            sql11 = "Select sum(quantity+quantityfree) As qt1 from creditdetail where creditno In (Select credit.creditno from credit where creditdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(mlibno))
             MRST.Open(sql11, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
             If MRST.RecordCount > 0 Then
                 MRST.MoveFirst()
@@ -529,7 +528,7 @@ Partial Module clsConvert
             End If
             If MRST.State = 1 Then MRST.Close()
             MRST = New ADODB.Recordset
-            sql12l = "Select sum(quantity+quantityfree) As qt1 from salesreturndetail where creditno In (Select sale.invno from sale where invdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(mlibno))
+            sql12l = "Select sum(quantity+quantityfree) As qt1 from salesreturndetail where creditno In (Select sale.invno from sale where invdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(mlibno))
             MRST.Open(sql12l, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
             If MRST.RecordCount > 0 Then
                 MRST.MoveFirst()
@@ -544,7 +543,7 @@ Partial Module clsConvert
             End If
             If MRST.State = 1 Then MRST.Close()
             MRST = New ADODB.Recordset
-            sql13l = "Select sum(quantity) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(mlibno))
+            sql13l = "Select sum(quantity) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(mlibno))
             MRST.Open(sql13l, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
             If MRST.RecordCount > 0 Then
                 MRST.MoveFirst()
@@ -559,7 +558,7 @@ Partial Module clsConvert
             End If
             If MRST.State = 1 Then MRST.Close()
             MRST = New ADODB.Recordset
-            sql14l = "Select sum(freequantity) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(mlibno))
+            sql14l = "Select sum(freequantity) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(mlibno))
             MRST.Open(sql14l, G_con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockPessimistic)
             If MRST.RecordCount > 0 Then
                 MRST.MoveFirst()

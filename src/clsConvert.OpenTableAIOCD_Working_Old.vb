@@ -181,10 +181,9 @@ Partial Module clsConvert
         Dim dtcust, dtcust1, dtbillno, dtbillamt, dp8, dp9, dp10, dp11, dp12, dp13, TAcno, dp1, dtfile3, Dateapp As String
 
         dpd29 = ""
-        ' The Mid calls take the date's text as day/month/year and rebuild it as an Access
-        ' #MM-dd-yyyy# literal. For example, text "dd/MM/yyyy" becomes "#MM-dd-yyyy#". This
-        ' depends on the date converting to text in day-first order.
-        dpd29 = "select saledetail.* from saledetail where invno in (select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#)"
+        ' Each date is written as an Access #MM-dd-yyyy# literal. For example, 31/03/2018
+        ' becomes #03-31-2018#.
+        dpd29 = "select saledetail.* from saledetail where invno in (select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#)"
         ' dtpro has one row per sale-detail line. A product sold on several lines is processed
         ' once per line, with the same totals each time.
         dtpro = mpReturnDatatable(dpd29, G_DtoleCon)
@@ -204,9 +203,15 @@ Partial Module clsConvert
 
         Application.DoEvents()
 
+        ' The product totals go into SALE_DTL.dbf, a fresh copy of the ai.dbf template in WArea,
+        ' which the zip below picks up with the other *DTL.DBF files.
+        FileCopy(WArea & "\ai.dbf", WArea & "\SALE_DTL.dbf")
+        dpd37 = DAODBEngine_definst.Workspaces(0).OpenDatabase(WArea, False, False, "foxpro 2.5;")
+        dpd38 = dpd37.OpenRecordset("SALE_DTL", DAO.RecordsetTypeEnum.dbOpenDynaset)
         y = 0
         While y < dtpro.Rows.Count
             Wait.ProgressBar1.Value = y
+            dpd38.AddNew()
             pa = dtpro.Rows(y)("pno1").ToString
             dtcust = dtpro.Rows(y)("pno1").ToString
             dtcust1 = dtpro.Rows(y)("pno1").ToString
@@ -222,7 +227,7 @@ Partial Module clsConvert
             dp1 = dtpro.Rows(y)("pno1").ToString
             ' Each total is filtered on pa, the current row's pno1. LTrim removes the leading
             ' space that Str puts before non-negative numbers.
-            dtsql4 = "select sum(quantity) as qt1 from saledetail where invno in (select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) and pno1 = " & LTrim(Str(pa))
+            dtsql4 = "select sum(quantity) as qt1 from saledetail where invno in (select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) and pno1 = " & LTrim(Str(pa))
             dtOrd = mpReturnDatatable(dtsql4, G_DtoleCon)
             If dtOrd.Rows.Count > 0 Then
                 If Not IsDBNull(dtOrd.Rows(0)("qt1")) Then
@@ -235,7 +240,7 @@ Partial Module clsConvert
             End If
             dpd38.Fields("sale_Qty").Value = dpd23
             dtOrd = New DataTable
-            dtsql5 = "Select sum(freequantity) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(pa))
+            dtsql5 = "Select sum(freequantity) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(pa))
             dtOrd = mpReturnDatatable(dtsql5, G_DtoleCon)
             If dtOrd.Rows.Count > 0 Then
                 If Not IsDBNull(dtOrd.Rows(0)("qt1")) Then
@@ -250,7 +255,7 @@ Partial Module clsConvert
             dtOrd = New DataTable
             ' The discount percent, discount amount and rate are the maximum over the period, not
             ' a sum or an average.
-            dtsql6 = "Select max(discountper) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(pa))
+            dtsql6 = "Select max(discountper) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(pa))
             dtOrd = mpReturnDatatable(dtsql6, G_DtoleCon)
             If dtOrd.Rows.Count > 0 Then
                 If Not IsDBNull(dtOrd.Rows(0)("qt1")) Then
@@ -263,7 +268,7 @@ Partial Module clsConvert
             End If
             dpd38.Fields("Dis_perc").Value = dpd25
             dtOrd = New DataTable
-            dtsql7 = "Select max(discount) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(pa))
+            dtsql7 = "Select max(discount) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(pa))
             dtOrd = mpReturnDatatable(dtsql7, G_DtoleCon)
             If dtOrd.Rows.Count > 0 Then
                 If Not IsDBNull(dtOrd.Rows(0)("qt1")) Then
@@ -276,7 +281,7 @@ Partial Module clsConvert
             End If
             dpd38.Fields("Dis_Amt").Value = dpd20
             dtOrd = New DataTable
-            dtsql8 = "Select max(rate) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(pa))
+            dtsql8 = "Select max(rate) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(pa))
             dtOrd = mpReturnDatatable(dtsql8, G_DtoleCon)
             If dtOrd.Rows.Count > 0 Then
                 If Not IsDBNull(dtOrd.Rows(0)("qt1")) Then
@@ -291,7 +296,7 @@ Partial Module clsConvert
             dtOrd = New DataTable
             ' Only the first distinct taxper row is used. Its value is looked up by taxname in
             ' Mytable70_, and that row's percent is written.
-            dtsql9 = "Select distinct taxper from saledetail where invno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(pa))
+            dtsql9 = "Select distinct taxper from saledetail where invno In (Select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(pa))
             dtOrd = mpReturnDatatable(dtsql9, G_DtoleCon)
             If dtOrd.Rows.Count > 0 Then
                 If Not IsDBNull(dtOrd.Rows(0)("taxper")) Then
@@ -309,7 +314,7 @@ Partial Module clsConvert
             dpd38.Fields("Stax_perc").Value = Mytable70_.Fields("percent").Value
             dtOrd = New DataTable
             '**************************************************Derived Fields *********************************
-            dtsql10 = "Select sum(quantity+quantityfree) As qt1 from creditdetail where creditno In (Select credit.creditno from credit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(pa))
+            dtsql10 = "Select sum(quantity+quantityfree) As qt1 from creditdetail where creditno In (Select credit.creditno from credit where creditdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(pa))
             dtOrd = mpReturnDatatable(dtsql10, G_DtoleCon)
             If dtOrd.Rows.Count > 0 Then
                 If Not IsDBNull(dtOrd.Rows(0)("qt1")) Then
@@ -325,7 +330,7 @@ Partial Module clsConvert
             dtOrd = New DataTable
             ' Sales returns are matched on creditno against sale invoice numbers in the period,
             ' and free quantity is included.
-            dtsql11 = "Select sum(quantity+quantityfree) As qt1 from salesreturndetail where creditno In (Select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(pa))
+            dtsql11 = "Select sum(quantity+quantityfree) As qt1 from salesreturndetail where creditno In (Select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(pa))
             dtOrd = mpReturnDatatable(dtsql11, G_DtoleCon)
             If dtOrd.Rows.Count > 0 Then
                 If Not IsDBNull(dtOrd.Rows(0)("qt1").ToString) Then
@@ -338,7 +343,7 @@ Partial Module clsConvert
             End If
             dpd38.Fields("sret_qty").Value = myqty1
             dtOrd = New DataTable
-            dtsql12 = "Select sum(quantity+quantityfree) As qt1 from debitdetail where creditno In (Select debit.creditno from debit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(pa))
+            dtsql12 = "Select sum(quantity+quantityfree) As qt1 from debitdetail where creditno In (Select debit.creditno from debit where creditdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(pa))
             dtOrd = mpReturnDatatable(dtsql12, G_DtoleCon)
             If dtOrd.Rows.Count > 0 Then
                 If Not IsDBNull(dtOrd.Rows(0)("qt1").ToString) Then
@@ -350,7 +355,7 @@ Partial Module clsConvert
                 dpd24 = 0
             End If
             dtOrd = New DataTable
-            dtsql13 = "Select sum(qtybilled+qtyfree) As qt1 from purchasedetail where sno In (Select purchase.sno from purchase where sdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#) And pno1 = " & LTrim(Str(pa))
+            dtsql13 = "Select sum(qtybilled+qtyfree) As qt1 from purchasedetail where sno In (Select purchase.sno from purchase where sdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#) And pno1 = " & LTrim(Str(pa))
             dtOrd = mpReturnDatatable(dtsql13, G_DtoleCon)
             If dtOrd.Rows.Count > 0 Then
                 If Not IsDBNull(dtOrd.Rows(0)("qt1").ToString) Then
@@ -378,7 +383,7 @@ Partial Module clsConvert
             dtOrd = New DataTable
             ' The prior-period queries use a strict "<" against cdt1, so cdt1 itself falls only in
             ' the in-period BETWEEN totals.
-            dtsql15 = "Select sum(qtybilled+qtyfree) As qt1 from purchasedetail where sno In (Select purchase.sno from  purchase where sdate <#" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(pa))
+            dtsql15 = "Select sum(qtybilled+qtyfree) As qt1 from purchasedetail where sno In (Select purchase.sno from  purchase where sdate <#" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(pa))
             dtOrd = mpReturnDatatable(dtsql15, G_DtoleCon)
             If dtOrd.Rows.Count > 0 Then
                 If Not IsDBNull(dtOrd.Rows(0)("qt1").ToString) Then
@@ -390,7 +395,7 @@ Partial Module clsConvert
                 dpd13 = 0
             End If
             dtOrd = New DataTable
-            dtsql16 = "Select sum(quantity+quantityfree) As qt1 from debitdetail where creditno In (Select debit.creditno from debit where creditdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(pa))
+            dtsql16 = "Select sum(quantity+quantityfree) As qt1 from debitdetail where creditno In (Select debit.creditno from debit where creditdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(pa))
             dtOrd = mpReturnDatatable(dtsql16, G_DtoleCon)
             If dtOrd.Rows.Count > 0 Then
                 If Not IsDBNull(dtOrd.Rows(0)("qt1").ToString) Then
@@ -402,7 +407,7 @@ Partial Module clsConvert
                 dpd3 = 0
             End If
             dtOrd = New DataTable
-            dtsql17 = "Select sum(quantity+quantityfree) As qt1 from creditdetail where creditno In (Select credit.creditno from credit where creditdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(pa))
+            dtsql17 = "Select sum(quantity+quantityfree) As qt1 from creditdetail where creditno In (Select credit.creditno from credit where creditdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(pa))
             dtOrd = mpReturnDatatable(dtsql17, G_DtoleCon)
             If dtOrd.Rows.Count > 0 Then
                 If Not IsDBNull(dtOrd.Rows(0)("qt1").ToString) Then
@@ -414,7 +419,7 @@ Partial Module clsConvert
                 dpd5 = 0
             End If
             dtOrd = New DataTable
-            dtsql18 = "Select sum(quantity+quantityfree) As qt1 from salesreturndetail where creditno In (Select sale.invno from sale where invdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(pa))
+            dtsql18 = "Select sum(quantity+quantityfree) As qt1 from salesreturndetail where creditno In (Select sale.invno from sale where invdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(pa))
             dtOrd = mpReturnDatatable(dtsql18, G_DtoleCon)
             If dtOrd.Rows.Count > 0 Then
                 If Not IsDBNull(dtOrd.Rows(0)("qt1").ToString) Then
@@ -428,7 +433,7 @@ Partial Module clsConvert
                 dpd5 = 0
             End If
             dtOrd = New DataTable
-            dtsql19 = "Select sum(quantity) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(pa))
+            dtsql19 = "Select sum(quantity) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(pa))
             dtOrd = mpReturnDatatable(dtsql19, G_DtoleCon)
             If dtOrd.Rows.Count > 0 Then
                 If Not IsDBNull(dtOrd.Rows(0)("qt1").ToString) Then
@@ -440,7 +445,7 @@ Partial Module clsConvert
                 dpd7 = 0
             End If
             dtOrd = New DataTable
-            dtsql20 = "Select sum(freequantity) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate < #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#) And pno1 = " & LTrim(Str(pa))
+            dtsql20 = "Select sum(freequantity) As qt1 from saledetail where invno In (Select sale.invno from sale where invdate < #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#) And pno1 = " & LTrim(Str(pa))
             dtOrd = mpReturnDatatable(dtsql20, G_DtoleCon)
             If dtOrd.Rows.Count > 0 Then
                 If Not IsDBNull(dtOrd.Rows(0)("qt1").ToString) Then

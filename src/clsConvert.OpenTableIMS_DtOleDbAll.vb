@@ -370,11 +370,10 @@ Partial Module clsConvert
 
         Dim curdateIMS As String = ""
         Dim curdateIMS1 As String = ""
-        ' The period bounds become Access date literals of the form #MM-dd-yyyy#, cut from cdt1's
-        ' text at fixed positions. This needs cdt1 to read as dd/MM/yyyy text, e.g. 05/03/2024
-        ' gives #03-05-2024#.
-        curdateIMS = "#" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#"
-        curdateIMS1 = "#" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#"
+        ' The period bounds become Access date literals of the form #MM-dd-yyyy#, e.g.
+        ' 05/03/2024 gives #03-05-2024#.
+        curdateIMS = "#" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#"
+        curdateIMS1 = "#" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#"
         Dim strCurrentDateTime As String = Now.ToString & vbNewLine
 
         Dim tax1 As New DataTable

@@ -213,18 +213,18 @@ Partial Module clsConvert
         Loop While mindex <= 90
         If mfound Then
 
-            ' The Mid calls assume cdt1 and cdt2 convert to text as dd/MM/yyyy, and rebuild them
-            ' as #MM-dd-yyyy# literals. For example, 31/03/2018 becomes #03-31-2018#. Parties and
-            ' products are limited to those on sales in the range, not on returns.
-            dtCommand = "select party.* from party where pcode in (select sale.pcode from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#)"
+            ' cdt1 and cdt2 are written as #MM-dd-yyyy# literals. For example, 31/03/2018
+            ' becomes #03-31-2018#. Parties and products are limited to those on sales in the
+            ' range, not on returns.
+            dtCommand = "select party.* from party where pcode in (select sale.pcode from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#)"
             dtParty = mpReturnDatatable(dtCommand, G_DtoleCon)
-            dtCommand = "select product.* from product where pno1 in (select saledetail.pno1 from saledetail where invno in (select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#))"
+            dtCommand = "select product.* from product where pno1 in (select saledetail.pno1 from saledetail where invno in (select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#))"
             dtProduct = mpReturnDatatable(dtCommand, G_DtoleCon)
 
-            dtCommand = "select saledetail.* from saledetail where invno in (select sale.invno from sale where invdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#)"
+            dtCommand = "select saledetail.* from saledetail where invno in (select sale.invno from sale where invdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#)"
             dtSaleG = mpReturnDatatable(dtCommand, G_DtoleCon)
             ' Returns are selected by credit date, not by the date of the original sale.
-            dtCommand = "select creditdetail.* from creditdetail where creditno in (select credit.creditno from credit where creditdate between #" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#)"
+            dtCommand = "select creditdetail.* from creditdetail where creditno in (select credit.creditno from credit where creditdate between #" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#)"
             dtSaleReturnG = mpReturnDatatable(dtCommand, G_DtoleCon)
 
 

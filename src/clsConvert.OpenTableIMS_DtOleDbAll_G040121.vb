@@ -339,8 +339,8 @@ Partial Module clsConvert
         ' that text putting the day in characters 1-2, the month in 4-5 and the year in 7-10. It
         ' then reorders them month first. For example, "05/03/2024" becomes "#03-05-2024#". The
         ' same rule applies to cdate2 on the next line.
-        cdate1 = "#" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#"
-        cdate2 = "#" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#"
+        cdate1 = "#" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#"
+        cdate2 = "#" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#"
 
         Dim TIMESTAMP As String = Now.ToString & vbCrLf
 

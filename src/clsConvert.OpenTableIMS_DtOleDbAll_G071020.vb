@@ -273,12 +273,10 @@ Partial Module clsConvert
         SDate = ""
         EDate = ""
 
-        ' The Mid offsets assume cdt1 converts to text as dd/MM/yyyy. They reorder it into the
-        ' month-first #MM-dd-yyyy# literal used in the SQL below, so day 31, month 03 becomes
-        ' #03-31-yyyy#. A machine whose date format is not day-first would produce a different
-        ' literal.
-        SDate = "#" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#"
-        EDate = "#" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#"
+        ' cdt1 is written as the month-first #MM-dd-yyyy# literal used in the SQL below, so day
+        ' 31, month 03 becomes #03-31-yyyy#.
+        SDate = "#" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#"
+        EDate = "#" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#"
 
         smydata = Now.ToString & vbCrLf
 

@@ -13,8 +13,7 @@ Partial Module clsConvert
     ''' log goes to ImsError.txt.
     ''' </summary>
     Public Sub OpenTableIMS_DtOleDbAll_G08082019()
-        ' With this handler, a failure anywhere below is logged and passed over rather than shown.
-        ' A run that ends with the completion messages does not by itself mean every row was read.
+        ' With this handler, a failure anywhere below is logged, shown, and stops the run.
         ' ImsError.txt records each error and the last row number reached in each section.
         On Error GoTo readerror
         Dim FilePath As String = WArea & "/operation/ImsError.txt"
@@ -166,8 +165,8 @@ Partial Module clsConvert
         ' the year. It only holds when that string starts with a two-digit day and month in
         ' dd/MM/yyyy order, so text shaped DD/MM/YYYY becomes #MM-DD-YYYY#. Every period filter
         ' below uses fccheck0 and fccheck1.
-        fccheck0 = "#" & Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "#"
-        fccheck1 = "#" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#"
+        fccheck0 = "#" & Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "#"
+        fccheck1 = "#" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#"
 
         Dim cmdp As New OleDbCommand
         Dim cmds As New OleDbCommand
@@ -351,7 +350,7 @@ Partial Module clsConvert
 
         sqlstr8 = "select prodstockopening.*" _
         + " from prodstockopening where pno1 in (select saledetail.pno1 from saledetail where invno in (select sale.invno from sale where invdate between #" _
-        + Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# and #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#" _
+        + Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# and #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#" _
         + "))"
 
         '****************     party     ********************
@@ -540,7 +539,7 @@ Partial Module clsConvert
         sqlstr10 = "select product.*,s.batchno,s.salerate as pts,s.traderate as ptr,s.mrp as smrp,s.batchno,s.expdate" _
           + " from  (product  left join stock as s on product.pno1=s.pno1) where product.pno1 in " _
           + " (select saledetail.pno1 from saledetail where invno in  (select sale.invno from sale where invdate between #" _
-          + Mid(cdt1, 4, 2) & "-" & Mid(cdt1, 1, 2) & "-" & Mid(cdt1, 7, 4) & "# And #" & Mid(cdt2, 4, 2) & "-" & Mid(cdt2, 1, 2) & "-" & Mid(cdt2, 7, 4) & "#" _
+          + Format(cdt1, "MM") & "-" & Format(cdt1, "dd") & "-" & Format(cdt1, "yyyy") & "# And #" & Format(cdt2, "MM") & "-" & Format(cdt2, "dd") & "-" & Format(cdt2, "yyyy") & "#" _
           + "))"
         Wait.ProgressBar1.Maximum = Mytable1.Rows.Count + 1
         Wait.ProgressBar1.Minimum = 0
@@ -628,7 +627,7 @@ Partial Module clsConvert
             End If
 
             HSNCODE = Mytable1.Rows(rowindex)("ProdPack").ToString
-            PRODUCT_IUC = Mytable1.Rows(rowindex)("product_iuc").ToString
+            PRODUCT_IUC = Mytable1.Rows(rowindex)("iuc").ToString
 
             Wait.ProgressBar1.Value = rowindex
             sqlstr11 = "insert into " & dd_P & ".dbf(STK_CODE,comp_CODE,comp_NAME,prod_code,prod_name,pack_name,PTS,PTR,MRP,HSNCODE,GST,PRODUCT_IUC) values(?,?,?,?,?,?,?,?,?,?,?,?)"
@@ -1677,16 +1676,16 @@ Partial Module clsConvert
         Exit Sub
 
 ' Every runtime error in this method lands here. The description and number are logged to
-' ImsError.txt, and Resume Next continues with the statement after the one that failed. The export
-' therefore never stops on a bad row. An assignment that raised is skipped, so its variable keeps
-' the value it held for the previous row.
+' ImsError.txt and shown, and the export stops, so no row is written with a value left over from
+' the previous row.
 readerror:
         If System.IO.File.Exists(FilePath) Then
             mpWriteToTextFile(FilePath, Err.Description & " " & Err.Number, 1)
         Else
             mpWriteToTextFile(FilePath, Err.Description & " " & Err.Number, 0)
         End If
-        Resume Next
+        MsgBox(Err.Description)
+        Wait.Close()
     End Sub
 
 End Module

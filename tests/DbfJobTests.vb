@@ -37,6 +37,20 @@ Public Class DbfJobTests
         Using zip = ZipFile.Read(Path.Combine(Sample.Folder, "45670130.116.zip"))
             Assert.Equal({"DIST_DTL.dbf", "SALE_DTL.dbf"}, zip.Entries.Select(Function(e) e.FileName).OrderBy(Function(n) n).ToArray())
         End Using
+
+        ' On a machine whose short date is month first, the period's queries and the opening
+        ' and closing stock give the same figures.
+        Dim saved = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Try
+            Run("4567", {"Alpha Pharma", "Beta Labs"}, Nothing)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = saved
+        End Try
+        db = New DAO.DBEngine().Workspaces(0).OpenDatabase(Sample.Folder, False, False, "foxpro 2.5;")
+        Assert.Equal(sales.Select(Function(r) r.Substring(0, r.IndexOf("|4567|"))),
+                     Rows(db.OpenRecordset("SALE_DTL", DAO.RecordsetTypeEnum.dbOpenDynaset), "sale_Qty", "bon_qty", "Dis_perc", "Dis_Amt", "Spr_ptr", "Stax_perc", "sret_qty", "op_bal", "cl_bal"))
+        db.Close()
     End Sub
 
     ''' <summary>
