@@ -223,11 +223,11 @@ Partial Module Module17
     End Sub
 
     ''' <summary>
-    ''' Runs WArea\pkzip with the arguments given and waits for it. Returns its exit code: zero means
-    ''' the archive was written.
+    ''' Runs the archiver program in WArea (pkzip, rar) with the arguments given and waits for it.
+    ''' Returns its exit code: zero means the archive was written.
     ''' </summary>
-    Private Function RunPkzip(ByVal arguments As String) As Integer
-        Dim zipInfo As New System.Diagnostics.ProcessStartInfo(WArea & "\pkzip", arguments)
+    Private Function RunWAreaProgram(ByVal program As String, ByVal arguments As String) As Integer
+        Dim zipInfo As New System.Diagnostics.ProcessStartInfo(WArea & "\" & program, arguments)
         zipInfo.UseShellExecute = False
         Using zipProc As System.Diagnostics.Process = System.Diagnostics.Process.Start(zipInfo)
             zipProc.WaitForExit()

@@ -914,9 +914,7 @@ Partial Module Module17
         Backup = "a -y-std-av " + yr + "  " + WArea + "\?" + Format(Today, "ddMMyy") + "1" + ".Txt"
         ' rar is waited for, and only an exit code of zero counts as a written archive.
         Pp = -1
-        Dim rar As System.Diagnostics.Process = System.Diagnostics.Process.Start(WArea & "\rar", Backup)
-        rar.WaitForExit()
-        Pp = rar.ExitCode
+        Pp = RunWAreaProgram("rar", Backup)
 
         If Pp = 0 Then
             MsgBox("!! Back Up Completed !!")

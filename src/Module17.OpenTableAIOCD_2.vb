@@ -320,7 +320,7 @@ Partial Module Module17
         r = Chr(34) & WArea & "\" + sqlf + Chr(34) & " " & Chr(34) & WArea + "\A*.DBF" & Chr(34)
         ' pkzip is waited for, and only an exit code of zero counts as a written archive.
         e = -1
-        e = RunPkzip(r)
+        e = RunWAreaProgram("pkzip", r)
         If e = 0 Then
             MsgBox("!! Back Up Completed !!")
         Else

@@ -438,7 +438,7 @@ Partial Module Module17
         QS1 = Chr(34) & WArea & "\" + TF1 + Chr(34) & " " & Chr(34) & WArea + "\?????DTL.DBF" & Chr(34)
         ' pkzip is waited for, and only an exit code of zero counts as a written archive.
         DW = -1
-        DW = RunPkzip(QS1)
+        DW = RunWAreaProgram("pkzip", QS1)
 
         If DW = 0 Then
             MsgBox("!! Back Up Completed !!")

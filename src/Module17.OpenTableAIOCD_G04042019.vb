@@ -471,7 +471,7 @@ Partial Module Module17
 
             ' pkzip is waited for, and only an exit code of zero counts as a written archive.
             x = -1
-            x = RunPkzip(s1)
+            x = RunWAreaProgram("pkzip", s1)
             If x = 0 Then
                 MsgBox("!! Back Up Completed !!")
             Else

@@ -234,7 +234,7 @@ Partial Module Module17
         shellcmd = Chr(34) & WArea + "\AIZIP" & Chr(34) & " " & Chr(34) & WArea + "\A*.DBF" & Chr(34)
         ' pkzip is waited for, and only an exit code of zero counts as a written archive.
         shell1 = -1
-        shell1 = RunPkzip(shellcmd)
+        shell1 = RunWAreaProgram("pkzip", shellcmd)
         If shell1 = 0 Then
             MsgBox("!! Back Up Completed !!")
         Else

@@ -323,7 +323,7 @@ Partial Module Module17
             Dim cmdString As String = Chr(34) & targetFile1 & Chr(34) & "  " & Chr(34) & WArea & "\" & "?" & LTrim(fileNo) & LTrim(Format(Month(cdt1), "00")) & Mid(LTrim(Str(Year(cdt1))), 4, 1) & ".dbf" & Chr(34)
             ' pkzip is waited for, and only an exit code of zero counts as a written archive.
             Dim ret As Integer = -1
-            ret = RunPkzip(cmdString)
+            ret = RunWAreaProgram("pkzip", cmdString)
             If ret = 0 Then
                 MsgBox("!! Back Up Completed !!")
             Else

@@ -171,7 +171,7 @@ Partial Module Module17
         ' The ? wildcard matches both the D and T tables, so one archive named after dfname
         ' receives both.
         sfname = Chr(34) & dfname & Chr(34) & "  " & Chr(34) & WArea & "\" & "?" & LTrim(stscode) & LTrim(Format(Month(cdt1), "00")) & Mid(LTrim(Str(Year(cdt1))), 4, 1) & ".dbf" & Chr(34)
-        X = RunPkzip(sfname)
+        X = RunWAreaProgram("pkzip", sfname)
         ' The zip tool is run to completion, and its exit code of zero means the archive was
         ' written.
         If X = 0 Then

@@ -347,7 +347,7 @@ Partial Module Module17
 
         ' pkzip is waited for, and only an exit code of zero counts as a written archive.
         ret = -1
-        ret = RunPkzip(fname)
+        ret = RunWAreaProgram("pkzip", fname)
         If ret = 0 Then
             MsgBox("!! Back Up Completed !!")
         Else

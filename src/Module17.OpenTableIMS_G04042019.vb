@@ -461,7 +461,7 @@ Partial Module Module17
             StkAex1 = Chr(34) & g4g44 & Chr(34) & "  " & Chr(34) & WArea & "\" & "?" & LTrim(StkCode) & LTrim(Format(Month(cdt1), "00")) & Mid(LTrim(Str(Year(cdt1))), 4, 1) & ".dbf" & Chr(34)
 
             Dim RetValx1 As Integer = -1
-            RetValx1 = RunPkzip(StkAex1)
+            RetValx1 = RunWAreaProgram("pkzip", StkAex1)
 
             ' pkzip is waited for, and only an exit code of zero counts as a written archive.
             If RetValx1 = 0 Then
