@@ -331,7 +331,7 @@ Partial Module Module17
             ' The manufacturer name comes from the party row whose key equals the product's
             ' company code.
             Mytable3.Seek("=", rsproduct1.Fields("company").Value)
-            If Len(LTrim(Mytable3.Fields("pName").Value)) > 0 Then
+            If Not Mytable3.NoMatch AndAlso Len(LTrim(Mytable3.Fields("pName").Value)) > 0 Then
                 Print(2, LTrim(Mytable3.Fields("pName").Value) & "|")
             Else
                 Print(2, "0" & "|")
@@ -447,7 +447,7 @@ Partial Module Module17
                 ' The row's tax code is looked up in the tax plan table and its percent is
                 ' written; the code itself is not exported.
                 Mytable70.Seek("=", v)
-                If Mytable70.Fields("percent").Value <> 0 Then
+                If Not Mytable70.NoMatch AndAlso Mytable70.Fields("percent").Value <> 0 Then
                     Print(3, LTrim(Str(Mytable70.Fields("percent").Value)) & "|")
                 Else
                     Print(3, "0" & "|")
@@ -532,7 +532,7 @@ Partial Module Module17
                     v = rssaleret.Fields("taxper").Value
                     Mytable70.Seek("=", v)
 
-                    If Val(Mytable70.Fields("percent").Value) <> 0 Then
+                    If Not Mytable70.NoMatch AndAlso Val(Mytable70.Fields("percent").Value) <> 0 Then
 
                         Print(3, LTrim(Str(Mytable70.Fields("percent").Value)) & "|")
 
@@ -620,7 +620,7 @@ Partial Module Module17
                     v = rscredit.Fields("taxper").Value
                     Mytable70.Seek("=", v)
 
-                    If Mytable70.Fields("percent").Value <> 0 Then
+                    If Not Mytable70.NoMatch AndAlso Mytable70.Fields("percent").Value <> 0 Then
                         Print(3, LTrim(Str(Mytable70.Fields("percent").Value)) & "|")
                     Else
                         Print(3, "0" & "|")
@@ -703,7 +703,7 @@ Partial Module Module17
                 Print(3, (Format(rspur.Fields("rate").Value, "######0.00")) & "|")
                 v = rspur.Fields("taxper").Value
                 Mytable70.Seek("=", v)
-                If Val(Mytable70.Fields("percent").Value) <> 0 Then
+                If Not Mytable70.NoMatch AndAlso Val(Mytable70.Fields("percent").Value) <> 0 Then
                     Print(3, LTrim(Str(Mytable70.Fields("percent").Value)) & "|")
                 Else
                     Print(3, "0" & "|")
@@ -785,7 +785,7 @@ Partial Module Module17
                     v = rscreditret.Fields("taxper").Value
                     Mytable70.Seek("=", v)
 
-                    If Mytable70.Fields("percent").Value <> 0 Then
+                    If Not Mytable70.NoMatch AndAlso Mytable70.Fields("percent").Value <> 0 Then
                         Print(3, LTrim(Str(Mytable70.Fields("percent").Value)) & "|")
                     Else
                         Print(3, "0" & "|")
@@ -873,7 +873,7 @@ Partial Module Module17
                     v = rspurret.Fields("taxper").Value
                     Mytable70.Seek("=", v)
 
-                    If Mytable70.Fields("percent").Value <> 0 Then
+                    If Not Mytable70.NoMatch AndAlso Mytable70.Fields("percent").Value <> 0 Then
                         Print(3, LTrim(Str(Mytable70.Fields("percent").Value)) & "|")
                     Else
                         Print(3, "0" & "|")

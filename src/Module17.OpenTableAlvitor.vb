@@ -21,6 +21,9 @@ Partial Module Module17
 
         ' The folder is opened as a FoxPro 2.5 database, and each .dbf file in it reads as a table
         ' of the same name.
+        ' A folder that can't be opened, or that lacks imast or pgroup, stops the conversion at
+        ' Err_Handler.
+        On Error GoTo Err_Handler
         bas = DAODBEngine_definst.Workspaces(0).OpenDatabase(rsname, False, False, "foxpro 2.5;")
         rsimast = "imast"
         rsstock = "stock"
@@ -28,6 +31,7 @@ Partial Module Module17
         rspgroup = "pgroup"
         rsmast = bas.OpenRecordset(rsimast, DAO.RecordsetTypeEnum.dbOpenDynaset)
         grp = bas.OpenRecordset("pgroup", DAO.RecordsetTypeEnum.dbOpenDynaset)
+        On Error Resume Next
         ' New product numbers carry on after the highest pno1 already present, or start at 1 when
         ' product is empty.
         mytemp = db.OpenRecordset("select max(product.pno1) as sn from " & FILE & ".product ", DAO.RecordsetTypeEnum.dbOpenDynaset)
@@ -266,6 +270,5 @@ Partial Module Module17
         Exit Sub
 Err_Handler:
         MsgBox(Err.Description)
-        Resume Next
     End Sub
 End Module

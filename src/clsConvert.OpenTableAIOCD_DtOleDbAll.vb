@@ -15,10 +15,9 @@ Partial Module clsConvert
         ' Called here and again just before zipping. The export files are deleted and rewritten
         ' between the two calls.
         Call AioCdBufferedFileWriter.CloseAll()
-        ' From here on, any runtime error is skipped and the next statement runs. A failed query
-        ' leaves its DataTable empty, as created by New. The files are then still written with
-        ' headers and footers only, and the upload is still attempted.
-        On Error Resume Next
+        ' Up to the upload, a runtime error goes to Label1, which shows it and ends the run, so no
+        ' partial package is uploaded and the saved date stays. Set again at AioCdRetryLoop.
+        On Error GoTo Label1
         Dim Dialog As String = ""
         ' Taken once per call. Every pass through AioCdRetryLoop plans against this same date, so
         ' a run that crosses midnight keeps its starting day as the target.
@@ -49,6 +48,7 @@ Partial Module clsConvert
 ' keep their values across passes. The settings and every query result below are read again on
 ' each pass.
 AioCdRetryLoop:
+        On Error GoTo Label1
         Using Sqladaptertestcom As New OleDb.OleDbDataAdapter("select * from ExportDetail_AI where UserIdEx<>''", G_DtoleCon)
 
             ' The settings are re-read on every pass, so the LastUploadDateTime saved by the
@@ -1843,6 +1843,9 @@ AioCdRetryLoop:
         log.LogMessage("Step-16", "OpenTableAIOCD_DtOleDbAll", "Convert.vb", False, "pmspatch")
 
         getval = uploadFile(StckFlNm, G_DtoleCon)
+        ' From the upload on, a failing step is skipped again: the update of the "ArAi"-less twin
+        ' below fails where no such database exists, and the accepted upload is still reported.
+        On Error Resume Next
 
         Call AutoUploadDiagnostics.LogDecision(
     "AIOCD.All.Upload",
@@ -2042,8 +2045,8 @@ Label14:
             End
         End If
         Exit Sub
-' Reached after any prompted run, and after a scheduled failure with no fallback. A scheduled run
-' closes G_DtoleCon and ends the process.
+' Reached after any prompted run, after a scheduled failure with no fallback, and from Label1
+' after an error. A scheduled run closes G_DtoleCon and ends the process.
 Label10:
         log.LogMessage("Step-19", "OpenTableAIOCD_DtOleDbAll", "Convert.vb", False, "pmspatch")
         If System.IO.File.Exists(StckFlNm) Then
@@ -2055,11 +2058,12 @@ Label10:
 
 Label1:
         If CallingSource = False Then
+            JK_CloseProgressbar()
             MsgBox(Err.Description)
 
         End If
 
-        Resume Next
+        Resume Label10
     End Sub
 
 

@@ -518,7 +518,7 @@ Partial Module clsConvert
             ' parse. vare9 holds the party code only until this lookup; it is then reused for the
             ' amount.
             Mytable3_.Find("pcode=" & vare9)
-            vare1 = Mytable3_.Fields("pincode").Value
+            vare1 = Mytable3_.Fields("pincode").Value.ToString
             vare2 = dt.Rows(i8)("pno1").ToString
 
             vare6 = dt.Rows(i8)("quantity").ToString
@@ -592,7 +592,7 @@ Partial Module clsConvert
             vare9 = Mytable18_.Fields("pcode").Value.ToString()
             Mytable3_.MoveFirst()
             Mytable3_.Find("pcode=" & vare9)
-            vare1 = Mytable3_.Fields("pincode").Value
+            vare1 = Mytable3_.Fields("pincode").Value.ToString
             vare2 = dtcredit.Rows(i8)("pno1").ToString
 
             vare6 = dtcredit.Rows(i8)("quantity").ToString
@@ -828,14 +828,8 @@ Partial Module clsConvert
             CRDT1 = LTrim(Str(dtbatch.Rows(i10)("pts").ToString))
             CRDT2 = dtbatch.Rows(i10)("ptr").ToString
             CT1 = LTrim(Str(dtbatch.Rows(i10)("smrp").ToString))
-            rtblstock.Filter = "pno1=" & Val(dtbatch.Rows(i10)("pNO1").ToString) & " And batchno='" & S_ & "'"
-            PR1 = 0
-            If IsDBNull(rtblstock.Fields("QTY").Value) = False Then
-                PR1 = rtblstock.Fields("QTY").Value
-            Else
-                PR1 = 0
-            End If
-            rtblstock.Filter = ADODB.FilterGroupEnum.adFilterNone
+            ' Opening stock is the batch's stock at the start of cdt1.
+            PR1 = ReturnOpeningStock_Oledb(Val(dtbatch.Rows(i10)("pNO1").ToString), cdt1, G_con.ConnectionString, "", "'" & S_.Replace("'", "''") & "'")
             Str1 = ""
             ' Totals are summed per product (pno1) across all batches and are not split by batch,
             ' so every T1 row of one product carries the same movement figures. Each branch tags
@@ -1050,15 +1044,8 @@ Partial Module clsConvert
             'Adjustment
             BB = Sh2 - Sh1
 
-            RtblstockCR.Filter = "pno1=" & Val(dtbatch.Rows(i10)("pNO1").ToString) & " And batchno='" & S_ & "'"
-            CQty = "0"
-
-            If IsDBNull(RtblstockCR.Fields("QTY").Value) = False Then
-                CQty = RtblstockCR.Fields("QTY").Value
-            Else
-                CQty = "0"
-            End If
-            RtblstockCR.Filter = ADODB.FilterGroupEnum.adFilterNone
+            ' Closing stock is the batch's stock at the start of cdt2, the day the period excludes.
+            CQty = ReturnOpeningStock_Oledb(Val(dtbatch.Rows(i10)("pNO1").ToString), cdt2, G_con.ConnectionString, "", "'" & S_.Replace("'", "''") & "'")
             By_ = "0"
 
             If paa = 1 Then

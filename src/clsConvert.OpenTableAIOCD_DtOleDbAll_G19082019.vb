@@ -483,7 +483,7 @@ Partial Module clsConvert
             Mytable3_.Find("pcode=" & pcode_p_q)
             ' Pin code comes from the party record of the invoice's pcode. Find uses an unquoted
             ' pcode, so it matches numerically. The pin code is padded to 6.
-            pincode_p_q = Mytable3_.Fields("pincode").Value
+            pincode_p_q = Mytable3_.Fields("pincode").Value.ToString
 
             SAIDD_q = dtsaledetail.Rows(invid_p)("pno1").ToString
             qty_p_q = dtsaledetail.Rows(invid_p)("quantity").ToString
@@ -551,7 +551,7 @@ Partial Module clsConvert
 
             Mytable3_.MoveFirst()
             Mytable3_.Find("pcode=" & pcode_p_q)
-            pincode_p_q = Mytable3_.Fields("pincode").Value
+            pincode_p_q = Mytable3_.Fields("pincode").Value.ToString
             SAIDD_q = dts1.Rows(invid_p)("pno1").ToString
             qty_p_q = dts1.Rows(invid_p)("quantity").ToString
             FREEqty_p_q = dts1.Rows(invid_p)("quantityfree").ToString

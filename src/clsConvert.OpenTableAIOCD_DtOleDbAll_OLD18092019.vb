@@ -541,7 +541,7 @@ Partial Module clsConvert
                 ' from the first party row.
                 Mytable3_.MoveFirst()
                 Mytable3_.Find("pcode=" & PinBuyerCode)
-                Pincode = Mytable3_.Fields("pincode").Value
+                Pincode = Mytable3_.Fields("pincode").Value.ToString
                 pno1 = dtsale.Rows(SrNo).Item("pno1").ToString
                 Qty = dtsale.Rows(SrNo).Item("quantity").ToString
                 Freeqty = dtsale.Rows(SrNo).Item("freequantity").ToString
@@ -606,7 +606,7 @@ Partial Module clsConvert
                 PinBuyerCode = Mytable18_.Fields("pcode").Value.ToString()
                 Mytable3_.MoveFirst()
                 Mytable3_.Find("pcode=" & PinBuyerCode)
-                Pincode = Mytable3_.Fields("pincode").Value
+                Pincode = Mytable3_.Fields("pincode").Value.ToString
                 pno1 = dtsalereturn.Rows(SrNo).Item("pno1").ToString
                 Qty = dtsalereturn.Rows(SrNo).Item("quantity").ToString
                 Freeqty = dtsalereturn.Rows(SrNo).Item("quantityfree").ToString

@@ -532,7 +532,7 @@ Partial Module clsConvert
                 ' MoveFirst lets Find scan from the start.
                 Mytable3_.Find("pcode=" & pcodesm)
 
-                PcpinExcel = Mytable3_.Fields("pincode").Value
+                PcpinExcel = Mytable3_.Fields("pincode").Value.ToString
 
                 MItemNumber = dt.Rows(rowindex).Item("pno1").ToString
 
@@ -613,7 +613,7 @@ Partial Module clsConvert
                 Mytable3_.MoveFirst()
                 Mytable3_.Find("pcode=" & pcodesm)
 
-                PcpinExcel = Mytable3_.Fields("pincode").Value
+                PcpinExcel = Mytable3_.Fields("pincode").Value.ToString
 
                 MItemNumber = ds.Rows(rowindex).Item("pno1").ToString
 

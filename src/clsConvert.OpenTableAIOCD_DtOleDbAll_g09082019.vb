@@ -497,7 +497,7 @@ Partial Module clsConvert
             Mytable3_.MoveFirst()
             ' pcode is compared unquoted, so party codes must be numeric.
             Mytable3_.Find("pcode=" & pcode, 0, ADODB.SearchDirectionEnum.adSearchForward)
-            Pincode = Mytable3_.Fields("pincode").Value
+            Pincode = Mytable3_.Fields("pincode").Value.ToString
             productcode = dt.Rows(irow).Item("pno1").ToString
             qty1 = dt.Rows(irow).Item("quantity").ToString
             frqty1 = dt.Rows(irow).Item("freequantity").ToString
@@ -565,7 +565,7 @@ Partial Module clsConvert
             pcode = Mytable18_.Fields("pcode").Value.ToString
             Mytable3_.MoveFirst()
             Mytable3_.Find("pcode=" & pcode, 0, ADODB.SearchDirectionEnum.adSearchForward)
-            Pincode = Mytable3_.Fields("pincode").Value
+            Pincode = Mytable3_.Fields("pincode").Value.ToString
             productcode = dtcredit.Rows(irow).Item("pno1").ToString
             qty1 = dtcredit.Rows(irow).Item("quantity").ToString
             frqty1 = dtcredit.Rows(irow).Item("quantityfree").ToString

@@ -1486,12 +1486,12 @@ Partial Module clsConvert
             ' Every lookup in this loop uses the same filter: product number, batch and the
             ' company's party name must all match. With no match the sum is DBNull, ToString gives
             ' "" and Val turns that into 0 opening stock.
-            dblQty = Val(mytempop.Compute("sum(Qty)", "pno1=" & Val(str5) & " And batchno='" & bacthno.Replace("'", "''") & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString & "'").ToString)
+            dblQty = Val(mytempop.Compute("sum(Qty)", "pno1=" & Val(str5) & " And batchno='" & bacthno.Replace("'", "''") & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString.Replace("'", "''") & "'").ToString)
             open_qty = 0
             open_qty = dblQty.ToString
             purqty = "0"
 
-            PTRRows = mypur.Select("pno1=" & Val(str5) & " and batchno='" & bacthno.Replace("'", "''") & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString & "'")
+            PTRRows = mypur.Select("pno1=" & Val(str5) & " and batchno='" & bacthno.Replace("'", "''") & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString.Replace("'", "''") & "'")
 
             If PTRRows.Length > 0 Then
                 If Not IsDBNull(PTRRows(0).Item("qt1")) Then
@@ -1512,7 +1512,7 @@ Partial Module clsConvert
 
             Dim tinqty As String = "0"
             Dim tinfreeqty As String = "0"
-            PTRRows = mytrfin.Select("pno1=" & Val(str5) & " and batchno='" & bacthno.Replace("'", "''") & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString & "'")
+            PTRRows = mytrfin.Select("pno1=" & Val(str5) & " and batchno='" & bacthno.Replace("'", "''") & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString.Replace("'", "''") & "'")
 
             If PTRRows.Length > 0 Then
                 If Not IsDBNull(PTRRows(0).Item("qt1")) Then
@@ -1540,7 +1540,7 @@ Partial Module clsConvert
             purreturnqty = "0"
             purreturnfreeqty = "0"
 
-            PTRRows = mycdn.Select("pno1=" & Val(str5) & " and batchno='" & bacthno.Replace("'", "''") & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString & "'")
+            PTRRows = mycdn.Select("pno1=" & Val(str5) & " and batchno='" & bacthno.Replace("'", "''") & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString.Replace("'", "''") & "'")
 
             If PTRRows.Length > 0 Then
                 If Not IsDBNull(PTRRows(0).Item("qt1")) Then
@@ -1561,7 +1561,7 @@ Partial Module clsConvert
 
             salereturnqty = "0"
             salereturnfreeqty = "0"
-            PTRRows = mycredit.Select("pno1=" & Val(str5) & " and batchno='" & bacthno.Replace("'", "''") & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString & "'")
+            PTRRows = mycredit.Select("pno1=" & Val(str5) & " and batchno='" & bacthno.Replace("'", "''") & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString.Replace("'", "''") & "'")
 
             If PTRRows.Length > 0 Then
                 If Not IsDBNull(PTRRows(0).Item("qt1")) Then
@@ -1580,7 +1580,7 @@ Partial Module clsConvert
                 salereturnfreeqty = "0"
             End If
 
-            PTRRows = mysale.Select("pno1=" & Val(str5) & " and batchno='" & bacthno.Replace("'", "''") & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString & "'")
+            PTRRows = mysale.Select("pno1=" & Val(str5) & " and batchno='" & bacthno.Replace("'", "''") & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString.Replace("'", "''") & "'")
 
             If PTRRows.Length > 0 Then
                 If Not IsDBNull(PTRRows(0).Item("qt1")) Then
@@ -1601,7 +1601,7 @@ Partial Module clsConvert
 
             Dim trfoutqty As String = "0"
             Dim trfoutfreeqty As String = "0"
-            PTRRows = mytrfout.Select("pno1=" & Val(str5) & " and batchno='" & bacthno.Replace("'", "''") & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString & "'")
+            PTRRows = mytrfout.Select("pno1=" & Val(str5) & " and batchno='" & bacthno.Replace("'", "''") & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString.Replace("'", "''") & "'")
 
             If PTRRows.Length > 0 Then
                 If Not IsDBNull(PTRRows(0).Item("qt1")) Then
@@ -1626,7 +1626,7 @@ Partial Module clsConvert
             sscfreeqty = Val(sscfreeqty) + Val(trfoutfreeqty)
 
             Dim trfoutadjqty As String = "0"
-            PTRRows = mytrfout.Select("pno1=" & Val(str5) & " and batchno='" & bacthno.Replace("'", "''") & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString & "'")
+            PTRRows = mytrfout.Select("pno1=" & Val(str5) & " and batchno='" & bacthno.Replace("'", "''") & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString.Replace("'", "''") & "'")
 
             If PTRRows.Length > 0 Then
                 If Not IsDBNull(PTRRows(0).Item("qt1")) Then
@@ -1639,7 +1639,7 @@ Partial Module clsConvert
             End If
 
             Dim adjinqty As String = "0"
-            PTRRows = myadj.Select("pno1=" & Val(str5) & " and batchno='" & bacthno.Replace("'", "''") & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString & "'")
+            PTRRows = myadj.Select("pno1=" & Val(str5) & " and batchno='" & bacthno.Replace("'", "''") & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString.Replace("'", "''") & "'")
 
             If PTRRows.Length > 0 Then
                 If Not IsDBNull(PTRRows(0).Item("qt1")) Then
@@ -1660,7 +1660,7 @@ Partial Module clsConvert
             adjustmentqty = CStr(CDbl(adjinqty) - CDbl(trfoutadjqty))
 
             dblQty = 0.0
-            dblQty = Convert.ToDouble(mytempcls.Compute("sum(Qty)", "pno1=" & Val(prodcutcode) & " And batchno='" & bacthno.Replace("'", "''") & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString & "'").ToString)
+            dblQty = Convert.ToDouble(mytempcls.Compute("sum(Qty)", "pno1=" & Val(prodcutcode) & " And batchno='" & bacthno.Replace("'", "''") & "' And company='" & mytemp6.Rows(I).Item("CompanyName").ToString.Replace("'", "''") & "'").ToString)
 
             closinstockqty = 0
             closinstockqty = dblQty.ToString

@@ -484,7 +484,7 @@ Partial Module clsConvert
             PTR1 = prodRow("ptr").ToString
             MRP1 = LTrim(Str(prodRow("smrp").ToString))
             HSNCODE1 = prodRow("ProdPack").ToString
-            PRODUCT_IUC1 = dtPROD.Rows(i)("product_iuc").ToString
+            PRODUCT_IUC1 = dtPROD.Rows(i)("iuc").ToString
 
             Wait.ProgressBar1.Value = i
 

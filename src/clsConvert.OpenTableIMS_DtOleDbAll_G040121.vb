@@ -1376,13 +1376,13 @@ Partial Module clsConvert
             End If
 
             '************For OPENING STOCK********************
-            tempQty = Val(dtopen.Compute("sum(Qty)", "pno1=" & Val(ProductCode) & " And batchno='" & BATCHNO.Replace("'", "''") & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString & "'").ToString)
+            tempQty = Val(dtopen.Compute("sum(Qty)", "pno1=" & Val(ProductCode) & " And batchno='" & BATCHNO.Replace("'", "''") & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString.Replace("'", "''") & "'").ToString)
             OPENINGSTK = 0
             OPENINGSTK = tempQty.ToString
 
             '************For GOODS RECEIVED********************
             GRECEIVED = "0"
-            rowsFound = dtpo1.Select("pno1=" & Val(ProductCode) & " and batchno='" & BATCHNO.Replace("'", "''") & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString & "'")
+            rowsFound = dtpo1.Select("pno1=" & Val(ProductCode) & " and batchno='" & BATCHNO.Replace("'", "''") & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString.Replace("'", "''") & "'")
             If rowsFound.Length > 0 Then
                 If Not IsDBNull(rowsFound(0)("qt1")) Then
                     GRECEIVED = rowsFound(0)("qt1").ToString
@@ -1401,7 +1401,7 @@ Partial Module clsConvert
 
             tempTrIn = "0"
             tempTrInFree = "0"
-            rowsFound = dtpo2.Select("pno1=" & Val(ProductCode) & " and batchno='" & BATCHNO.Replace("'", "''") & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString & "'")
+            rowsFound = dtpo2.Select("pno1=" & Val(ProductCode) & " and batchno='" & BATCHNO.Replace("'", "''") & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString.Replace("'", "''") & "'")
             If rowsFound.Length > 0 Then
                 If Not IsDBNull(rowsFound(0)("qt1")) Then
                     tempTrIn = rowsFound(0)("qt1").ToString
@@ -1426,7 +1426,7 @@ Partial Module clsConvert
             '************For PURCHASE RETURN********************
             PRETURN = "0"
             PRETURNFREE = "0"
-            rowsFound = dtpo3.Select("pno1=" & Val(ProductCode) & " and batchno='" & BATCHNO.Replace("'", "''") & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString & "'")
+            rowsFound = dtpo3.Select("pno1=" & Val(ProductCode) & " and batchno='" & BATCHNO.Replace("'", "''") & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString.Replace("'", "''") & "'")
             If rowsFound.Length > 0 Then
                 If Not IsDBNull(rowsFound(0)("qt1")) Then
                     PRETURN = rowsFound(0)("qt1").ToString
@@ -1446,7 +1446,7 @@ Partial Module clsConvert
             '**********For SECONDARY SALES RETURN*****************
             SRETURN = "0"
             SRETURNFREE = "0"
-            rowsFound = dtpo4.Select("pno1=" & Val(ProductCode) & " and batchno='" & BATCHNO.Replace("'", "''") & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString & "'")
+            rowsFound = dtpo4.Select("pno1=" & Val(ProductCode) & " and batchno='" & BATCHNO.Replace("'", "''") & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString.Replace("'", "''") & "'")
             If rowsFound.Length > 0 Then
                 If Not IsDBNull(rowsFound(0)("qt1")) Then
                     ' SRETURN is still "0" at this point, so the sum is just the credit-note
@@ -1466,7 +1466,7 @@ Partial Module clsConvert
             End If
 
             '************For SECONDARY SALES********************
-            rowsFound = dtpr3.Select("pno1=" & Val(ProductCode) & " and batchno='" & BATCHNO.Replace("'", "''") & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString & "'")
+            rowsFound = dtpr3.Select("pno1=" & Val(ProductCode) & " and batchno='" & BATCHNO.Replace("'", "''") & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString.Replace("'", "''") & "'")
             If rowsFound.Length > 0 Then
                 If Not IsDBNull(rowsFound(0)("qt1")) Then
                     SECONDARYSALES = rowsFound(0)("qt1").ToString
@@ -1485,7 +1485,7 @@ Partial Module clsConvert
 
             tempTrOut = "0"
             tempTrOutFree = "0"
-            rowsFound = dtpr4.Select("pno1=" & Val(ProductCode) & " and batchno='" & BATCHNO.Replace("'", "''") & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString & "'")
+            rowsFound = dtpr4.Select("pno1=" & Val(ProductCode) & " and batchno='" & BATCHNO.Replace("'", "''") & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString.Replace("'", "''") & "'")
             If rowsFound.Length > 0 Then
                 If Not IsDBNull(rowsFound(0)("qt1")) Then
                     tempTrOut = rowsFound(0)("qt1").ToString
@@ -1508,7 +1508,7 @@ Partial Module clsConvert
 
             '**********For ADJUSTMENT************************************
             tempAdjOut = "0"
-            rowsFound = dtpr4.Select("pno1=" & Val(ProductCode) & " and batchno='" & BATCHNO.Replace("'", "''") & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString & "'")
+            rowsFound = dtpr4.Select("pno1=" & Val(ProductCode) & " and batchno='" & BATCHNO.Replace("'", "''") & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString.Replace("'", "''") & "'")
             If rowsFound.Length > 0 Then
                 If Not IsDBNull(rowsFound(0)("qt1")) Then
                     tempAdjOut = rowsFound(0)("qt1").ToString
@@ -1520,7 +1520,7 @@ Partial Module clsConvert
             End If
 
             tempAdjIn = "0"
-            rowsFound = dtpr5.Select("pno1=" & Val(ProductCode) & " and batchno='" & BATCHNO.Replace("'", "''") & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString & "'")
+            rowsFound = dtpr5.Select("pno1=" & Val(ProductCode) & " and batchno='" & BATCHNO.Replace("'", "''") & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString.Replace("'", "''") & "'")
             ' dtpr5 is a UNION ALL of five sources, so every matching row is added.
             For Each rAdj As DataRow In rowsFound
                 If Not IsDBNull(rAdj("qt1")) Then tempAdjIn = (CDbl(tempAdjIn) + CDbl(rAdj("qt1"))).ToString
@@ -1532,7 +1532,7 @@ Partial Module clsConvert
 
             '**********For CLOSING STOCK************************************
             tempQty = 0
-            tempQty = Val(dtcls.Compute("sum(Qty)", "pno1=" & Val(PRODCODE) & " And batchno='" & BATCHNO.Replace("'", "''") & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString & "'").ToString)
+            tempQty = Val(dtcls.Compute("sum(Qty)", "pno1=" & Val(PRODCODE) & " And batchno='" & BATCHNO.Replace("'", "''") & "' And company='" & dtStockTran.Rows(j)("CompanyName").ToString.Replace("'", "''") & "'").ToString)
             CLOSINGSTOCK = 0
             CLOSINGSTOCK = tempQty.ToString
 

@@ -1395,13 +1395,13 @@ Partial Module clsConvert
             End If
 
             ' Opening
-            mClose = Val(dtOpening.Compute("sum(Qty)", "pno1=" & Val(lPnoA) & " And batchno='" & mBATCH_NUMBER.Replace("'", "''") & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString & "'").ToString)
+            mClose = Val(dtOpening.Compute("sum(Qty)", "pno1=" & Val(lPnoA) & " And batchno='" & mBATCH_NUMBER.Replace("'", "''") & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString.Replace("'", "''") & "'").ToString)
             mOPENING_STOCK = 0
             mOPENING_STOCK = mClose.ToString
 
             mGOODS_RECEIVED = "0"
 
-            drCol = dtPurchase.Select("pno1=" & Val(lPnoA) & " and batchno='" & mBATCH_NUMBER.Replace("'", "''") & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString & "'")
+            drCol = dtPurchase.Select("pno1=" & Val(lPnoA) & " and batchno='" & mBATCH_NUMBER.Replace("'", "''") & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString.Replace("'", "''") & "'")
 
             If drCol.Length > 0 Then
                 If Not IsDBNull(drCol(0)("qt1")) Then
@@ -1425,7 +1425,7 @@ Partial Module clsConvert
             Dim TinQty As String = "0"
             Dim TinFree As String = "0"
 
-            drCol = dtTrsIn.Select("pno1=" & Val(lPnoA) & " and batchno='" & mBATCH_NUMBER.Replace("'", "''") & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString & "'")
+            drCol = dtTrsIn.Select("pno1=" & Val(lPnoA) & " and batchno='" & mBATCH_NUMBER.Replace("'", "''") & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString.Replace("'", "''") & "'")
             If drCol.Length > 0 Then
                 If Not IsDBNull(drCol(0)("qt1")) Then
                     TinQty = drCol(0)("qt1").ToString
@@ -1454,7 +1454,7 @@ Partial Module clsConvert
             mPURCHASE_RETURN_FREE = "0"
 
             ' Debit notes (status F) supply the purchase return figures.
-            drCol = dtDC3.Select("pno1=" & Val(lPnoA) & " and batchno='" & mBATCH_NUMBER.Replace("'", "''") & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString & "'")
+            drCol = dtDC3.Select("pno1=" & Val(lPnoA) & " and batchno='" & mBATCH_NUMBER.Replace("'", "''") & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString.Replace("'", "''") & "'")
 
             If drCol.Length > 0 Then
                 If Not IsDBNull(drCol(0)("qt1")) Then
@@ -1479,7 +1479,7 @@ Partial Module clsConvert
             mSALES_RETURN_FREE = "0"
 
             ' Credit notes (status F) supply the sales return figures.
-            drCol = dtCN3.Select("pno1=" & Val(lPnoA) & " and batchno='" & mBATCH_NUMBER.Replace("'", "''") & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString & "'")
+            drCol = dtCN3.Select("pno1=" & Val(lPnoA) & " and batchno='" & mBATCH_NUMBER.Replace("'", "''") & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString.Replace("'", "''") & "'")
 
             If drCol.Length > 0 Then
                 If Not IsDBNull(drCol(0)("qt1")) Then
@@ -1499,7 +1499,7 @@ Partial Module clsConvert
                 mSALES_RETURN_FREE = "0"
             End If
 
-            drCol = dtSale3.Select("pno1=" & Val(lPnoA) & " and batchno='" & mBATCH_NUMBER.Replace("'", "''") & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString & "'")
+            drCol = dtSale3.Select("pno1=" & Val(lPnoA) & " and batchno='" & mBATCH_NUMBER.Replace("'", "''") & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString.Replace("'", "''") & "'")
 
             If drCol.Length > 0 Then
                 If Not IsDBNull(drCol(0)("qt1")) Then
@@ -1522,7 +1522,7 @@ Partial Module clsConvert
 
             Dim TinRQty As String = "0"
             Dim TinRFree As String = "0"
-            drCol = dtNe3.Select("pno1=" & Val(lPnoA) & " and batchno='" & mBATCH_NUMBER.Replace("'", "''") & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString & "'")
+            drCol = dtNe3.Select("pno1=" & Val(lPnoA) & " and batchno='" & mBATCH_NUMBER.Replace("'", "''") & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString.Replace("'", "''") & "'")
 
             If drCol.Length > 0 Then
                 If Not IsDBNull(drCol(0)("qt1")) Then
@@ -1550,7 +1550,7 @@ Partial Module clsConvert
 
             Dim sqourcerever As String = "0"
 
-            drCol = dtNe3.Select("pno1=" & Val(lPnoA) & " and batchno='" & mBATCH_NUMBER.Replace("'", "''") & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString & "'")
+            drCol = dtNe3.Select("pno1=" & Val(lPnoA) & " and batchno='" & mBATCH_NUMBER.Replace("'", "''") & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString.Replace("'", "''") & "'")
 
             If drCol.Length > 0 Then
                 If Not IsDBNull(drCol(0)("qt1")) Then
@@ -1567,7 +1567,7 @@ Partial Module clsConvert
 
             ' dtSH is a UNION ALL of five sources, so several rows can match one batch. Every
             ' matching row is added here.
-            drCol = dtSH.Select("pno1=" & Val(lPnoA) & " and batchno='" & mBATCH_NUMBER.Replace("'", "''") & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString & "'")
+            drCol = dtSH.Select("pno1=" & Val(lPnoA) & " and batchno='" & mBATCH_NUMBER.Replace("'", "''") & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString.Replace("'", "''") & "'")
 
             If drCol.Length > 0 Then
                 Dim mAdjSum As Double = 0
@@ -1589,7 +1589,7 @@ Partial Module clsConvert
             ' by the error handler leaves 0 rather than the opening figure.
             mClose = 0
 
-            mClose = Convert.ToDouble(dtClosing.Compute("sum(Qty)", "pno1=" & Val(mProd_Code) & " And batchno='" & mBATCH_NUMBER.Replace("'", "''") & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString & "'").ToString)
+            mClose = Convert.ToDouble(dtClosing.Compute("sum(Qty)", "pno1=" & Val(mProd_Code) & " And batchno='" & mBATCH_NUMBER.Replace("'", "''") & "' And company='" & dtTrans.Rows(Mycount)("CompanyName").ToString.Replace("'", "''") & "'").ToString)
 
             mCLOSING_STOCK = "0"
             mCLOSING_STOCK = mClose.ToString

@@ -8,9 +8,8 @@ Partial Module clsConvert
     ''' under WArea.
     ''' </summary>
     Public Sub OpenTableIMS_DtOleDbAll_dbf_G05072019()
-        ' Any run-time error jumps to ErrFile1, which logs it and resumes at the next statement,
-        ' so one failing row or lookup does not stop the export; later parameters or rows may be
-        ' missing instead.
+        ' Any run-time error jumps to ErrFile1, which logs it, shows it and stops the export, so
+        ' no completion is reported for rows that were not written.
         On Error GoTo ErrFile1
         Dim mpErrFile As String
         mpErrFile = WArea & "/operation/ImsError.txt"
@@ -339,7 +338,7 @@ Partial Module clsConvert
                     prcmd.Parameters.AddWithValue("@comp_CODE", LTrim(Str(tbl_product.Rows(i_).Item("company").ToString)))
                     ' Find searches forward from the current record, so the recordset is moved to
                     ' the first record before each lookup. With no match it sits at EOF and
-                    ' reading pname raises an error that the handler logs.
+                    ' reading pname raises an error that ends the export at the handler.
                     Mytable3_.MoveFirst()
                     Mytable3_.Find("pcode=" & Val(tbl_product.Rows(i_).Item("company").ToString))
                     prcmd.Parameters.AddWithValue("@comp_NAME", Mytable3_.Fields("pname").Value)
@@ -562,7 +561,7 @@ Partial Module clsConvert
                     Dim dtstock As DataTable
                     ' Single quotes in the batch number are doubled so they fit inside the quoted
                     ' SQL literal. When no stock row matches this product and batch, reading
-                    ' Rows(0) raises an error that the handler logs.
+                    ' Rows(0) raises an error that ends the export at the handler.
                     dtstock = mpReturnDatatable("select stock.purchaserate from stock where pno1=" & LTrim(Str(tbl_sale.Rows(i_).Item("pNO1").ToString)) & " and batchno='" & Replace(tbl_sale.Rows(i_).Item("batchno").ToString, "'", "''") & "'", G_DtoleCon)
                     mcmd.Parameters.AddWithValue("@pts", dtstock.Rows(0).Item("purchaserate").ToString)
                     mcmd.Parameters.AddWithValue("@ptr", tbl_sale.Rows(i_).Item("rate").ToString)
@@ -636,8 +635,8 @@ ErrFile1:
             mpWriteToTextFile(mpErrFile, Err.Description & " " & Err.Number, 0)
 
         End If
-        ' Execution goes on with the statement after the one that failed.
-        Resume Next
+        MsgBox(Err.Description)
+        Wait.Close()
 
     End Sub
 

@@ -451,7 +451,7 @@ Partial Module clsConvert
             ' HSNCODE is filled from the ProdPack column.
             prodpack = dtProduct.Rows(varSaleRow)("ProdPack").ToString
 
-            prodiuc = dtProduct.Rows(varSaleRow)("product_iuc").ToString
+            prodiuc = dtProduct.Rows(varSaleRow)("iuc").ToString
 
             Wait.ProgressBar1.Value = varSaleRow
 

@@ -105,6 +105,33 @@ Public Class AiocdJobTests
     End Sub
 
     ''' <summary>
+    ''' An export file that can't be written (a folder stands where the sales file goes) stops the
+    ''' run with its error: nothing is uploaded and the last upload date stays.
+    ''' </summary>
+    <Fact>
+    Public Sub NewPatchStopsWithTheErrorWhenAnExportFileCannotBeWritten()
+        Sample.Reset()
+        Sample.EnsureService()
+        ClearOutput()
+        Sample.OpenCompany()
+        Dim uploadsBefore = Stored()
+        Dim blocked = Path.Combine(Sample.Folder, "P01301126.txt")
+        Directory.CreateDirectory(blocked)
+        Dim messages As New List(Of String)
+        Try
+            Using New Sample.Answerer(Say("Yes", messages), AddressOf PickNovember, AddressOf TickAlphaAndGamma, Say("OK", messages), Say("OK", messages))
+                clsConvert.OpenTableAIOCD_DtOleDbAll(Nothing, Nothing, 0, "")
+            End Using
+        Finally
+            Directory.Delete(blocked)
+        End Try
+        Assert.Equal(2, messages.Count)
+        Assert.Contains("P01301126.txt", messages(1))
+        Assert.Empty(Stored().Except(uploadsBefore))
+        Assert.Equal(New Date(2026, 11, 1), LastUpload("pms01.mdb"))
+    End Sub
+
+    ''' <summary>
     ''' A company name with an apostrophe still finds its stock rows, and a posted replacement-out
     ''' in October (4 + 1 free of Alphamox A2001) leaves the stock: opening 50 - 5 = 45, closing 35.
     ''' </summary>
