@@ -22,9 +22,7 @@ Partial Module clsConvert
         Dim findok As Boolean
         Dim msgf As MsgBoxResult
         '----pk Data 
-        Dim rtblstock As New ADODB.Recordset
         Dim pkdt As New DataTable
-        Dim RtblstockCR As New ADODB.Recordset
         Dim PK As Integer = 0
         Dim CPNAME, CPCODE, FromDate, ToDate As String
         Dim dd1, dd2, mm2, yy2 As String
